@@ -217,7 +217,7 @@ Partial Class Form1
             Forma5.NumericUpDown_Procent.Value = 0
             Forma5.NumericUpDown1.Value = 0
 
-            If Label6.Text = "Brak kontrahenta w Optimie, użyję: !NIEOKREŚLONY!" Then
+            If Label6.Text = "Brak kontrahenta w Optimie, użyję: !NIEOKREŚLONY!" OrElse Label6.Text = "Brak kontrahenta w Optimie, zostanie założony." Then
                 Forma5.ComboBox_KNT_Text = "!NIEOKREŚLONY!"
             Else
                 ' This drops the first character and takes the text up to "]". Example: "[ABC]

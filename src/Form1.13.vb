@@ -46,7 +46,7 @@ Partial Public Class Form1
 
         JK_Progres.Label.Text = "Wyświetlanie pozycji towarowych..." : Application.DoEvents()
 
-        DGV_Pozycje.Columns("ItemNameColumn").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+        DGV_Pozycje.Columns("DGV_Pozycje_Nazwa").AutoSizeMode = DataGridViewAutoSizeColumnMode.None
         DGV_Pozycje.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
         DGV_Pozycje.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.None
         ' The grid stays hidden while rows are added and auto-sizing is off, so it is not re-laid
@@ -93,7 +93,7 @@ Partial Public Class Form1
             DGV_Pozycje_ID = DGV_Pozycje.Rows.Add(1)
             _Dokument.Pozycje(Idg).Mapowania_DGV_RowID = DGV_Pozycje_ID
             'kod
-            DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("ItemCodeColumn").Value = _Dokument.Pozycje(Idg).KodTowaru & vbCr _
+            DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_Kod").Value = _Dokument.Pozycje(Idg).KodTowaru & vbCr _
                                                                             & _Dokument.Pozycje(Idg).EAN & vbCr _
                                                                             & _Dokument.Pozycje(Idg).NrKatalogowy & vbCr _
                                                                             & _Dokument.Pozycje(Idg).Kod_u_Dostawcy
@@ -122,7 +122,7 @@ Partial Public Class Form1
             'JM
             DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Value = _Dokument.Pozycje(Idg).JM & _Dokument.Pozycje(Idg).Przelicznik
             'Nazwa
-            DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("ItemNameColumn").Value = _Dokument.Pozycje(Idg).Nazwa
+            DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_Nazwa").Value = _Dokument.Pozycje(Idg).Nazwa
 
             'filtr
             Dim filtr As String
@@ -236,7 +236,7 @@ Partial Public Class Form1
                 ' Cell text is KodTowaru, EAN, NrKatalogowy and Kod_u_Dostawcy joined by vbCr, so
                 ' index 0 is the file code and index 1 the file EAN. The layout set above must
                 ' stay in this order.
-                EAN_Temp = DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("ItemCodeColumn").Value.ToString.Split(vbCr)
+                EAN_Temp = DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCr)
                 ' An empty file EAN, or one equal to the item's main EAN, means the base unit at
                 ' 1/1. Otherwise the EAN is looked up among extra EANs of all loaded items.
                 If EAN_Temp(1).Trim = "" Or EAN_Temp(1).Trim = DV_Temp(0)("Twr_EAN") & "" Then
@@ -304,7 +304,7 @@ Partial Public Class Form1
                 ' The STATUS text is the marker between the two passes.
                 If _Dokument.Pozycje(Idg).STATUS = "brak w OPT" Then
                     Dim EAN_Temp As String()
-                    EAN_Temp = DGV_Pozycje.Rows(Idg).Cells("ItemCodeColumn").Value.ToString.Split(vbCr)
+                    EAN_Temp = DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCr)
                     ' A mapping's Wartosc1 is compared with the file's item code (index 0), the
                     ' same value saved as Mapowania_Wartosc_Plik above.
                     Tbl2_RowFilter.RowFilter = "(JK_XML2OPT_PZ_Mapowania_Wartosc1 = '" & EAN_Temp(0) & "')"
@@ -341,7 +341,7 @@ Partial Public Class Form1
 
 
                         Dim EAN_Temp2 As String()
-                        EAN_Temp2 = DGV_Pozycje.Rows(Idg).Cells("ItemCodeColumn").Value.ToString.Split(vbCr)
+                        EAN_Temp2 = DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCr)
                         If EAN_Temp2(1).Trim = "" Or EAN_Temp2(1).Trim = Tbl2_RowFilter(0)("Twr_EAN") Then
                             DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Value = Tbl2_RowFilter(0)("Twr_JM") & " (1/1)"
                             _Dokument.Pozycje(Idg).JM = CStr(Tbl2_RowFilter(0)("Twr_JM"))
@@ -368,7 +368,7 @@ Partial Public Class Form1
         End If
         '] END POZYCJE Z MAPOWANIAMI JEDNOSTEK MIARY
 
-        DGV_Pozycje.Columns("ItemNameColumn").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+        DGV_Pozycje.Columns("DGV_Pozycje_Nazwa").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         DGV_Pozycje.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells
         DGV_Pozycje.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
         DGV_Pozycje.Columns("DGV_Pozycje_Grupa").Width = 80

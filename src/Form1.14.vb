@@ -44,7 +44,8 @@ Partial Public Class Form1
         DGV_Pozycje.Visible = False
         JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
 
-        Dim _towary_do_nowosci As New Form31
+        ' During an import (Zapisz_Click) the caller is logged in, and Form31 works under that login.
+        Dim _towary_do_nowosci As New Form31 With {._Czy_Wiele_Towarow = Not IsNothing(JK_OPT_Login)}
         Dim _liczba_towarow_do_dodania As Integer = 0
         _numer_aktualnego_dokumentu = -1
         For I = 0 To JK_Dokumenty.Count - 1
@@ -116,6 +117,8 @@ Partial Public Class Form1
 
                 _numer_aktualnego_dokumentu -= 1
             Next
+            ' The reverse pass ends on the first document, which the form now shows.
+            _numer_aktualnego_dokumentu = 0
             JK_Progres_Ukryj(JK_Progres)
         End If
         ' Reached on both OK and cancel, so the form is usable again either way.

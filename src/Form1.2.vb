@@ -46,6 +46,7 @@ Partial Public Class Form1
         MyApp_Par_Dodatkowe.AddNew("Rodzaj dokumentu sprzedaży", "302000", "Refaktoring")
         MyApp_Par_Dodatkowe.AddNew("Typ dokumentu sprzedaży", "302", "Refaktoring")
         MyApp_Par_Dodatkowe.AddNew("Symbol dokumentu sprzedaży", "FA", "Refaktoring")
+        MyApp_Par_Dodatkowe.AddNew("Procent podniesienia ceny", "0", "Refaktoring")
 
         MyApp_Par_Dodatkowe.AddNew("Włącz generowanie dokumentu dodatkowych", "Tak", "Refaktoring", JK_Bibliotekax_4.JK_Struktury.MyApp_Par_Dodatkowe_Class.Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.Przelacznik, {"Tak", "Nie"})
         ' The three default lists line up by position: 302000, 302 and FA first, then 306000, 306

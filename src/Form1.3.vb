@@ -189,7 +189,8 @@ Partial Public Class Form1
         ' Lets pending window messages run before the product grid refresh is triggered.
         My.Application.DoEvents()
 
-        Button_Odswiez.PerformClick()
+        ' The form is not shown yet, so PerformClick would do nothing; the click is raised directly.
+        InvokeOnClick(Button_Odswiez, EventArgs.Empty)
 
         ' Uzupełnianie "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>" wg typów jednostki miar <Gru_Typ = 32> z tabeli <CDN.Grupy>.
         Dim T0 As DataTable = Tabela_Select("Gru_Nazwa", "CDN.Grupy", "(Gru_Typ = 32)", "", False, 0)

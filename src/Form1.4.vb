@@ -125,7 +125,7 @@ Partial Public Class Form1
                     JK_Dok = JK_OPT_Sesja.CreateObject("CDN.DokumentyHaMag").Item("TrN_TrNID=" & JK_Dokument_PZ_TrnID)
                     Form_Status_Dodaj_Opis("Przygotowano dokument: " & JK_Dok.NumerPelny, False, "", False, False)
 
-                    JK_Dok.MagazynZrodlowyID = ComboBox_Magazyn.SelectedItem.Value
+                    JK_Dok.MagazynZrodlowyID = ComboBox_Magazyn.SelectedValue
                     JK_Dok.NumerObcy = JK_Dokument.Naglowek.NumerObcy
                     ' Single quotes are doubled for the SQL literal. Only an active document
                     ' definition with this symbol is taken.
@@ -231,7 +231,7 @@ Partial Public Class Form1
                                         If Not JK_Element.JM = pom_Jm Then JK_Element.JM = Oddaj_Mapowanie_JM(Pozycja.JM.Split(" ")(0), DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
                                     End If
                                 End If
-                                If Pozycja.Waluta.Trim <> "" Or (Pozycja.Waluta.Trim.ToUpper <> "PLN") OrElse (JK_Dokument.Naglowek.Waluta.Trim.ToUpper <> "PLN") Then
+                                If (Pozycja.Waluta & "").Trim <> "" Or ((Pozycja.Waluta & "").Trim.ToUpper <> "PLN") OrElse ((JK_Dokument.Naglowek.Waluta & "").Trim.ToUpper <> "PLN") Then
                                     JK_Element.CenaW = Pozycja.Cena
                                 Else
                                     JK_Element.CenaT = Pozycja.Cena

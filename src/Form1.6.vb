@@ -131,7 +131,7 @@ Partial Public Class Form1
                             AB_SPOLKA_AKCYJNA(Zawartość, False)
                         Case "Incom Group S.A. (np. IGSP_166400.xml)"
                             Incom_Group_S_A(Zawartość, False)
-                        Case "DAN-MARK Ewa Nowicka (np. D_FA_17_0811.xml)"
+                        Case "LIS-POL Ewa Nowicka (np. D_FA_17_0811.xml)"
                             DAN_MARK_Joanna_Danys(Zawartość, False)
                         Case "Biurfol (np. Faktura_FS2019_2_H2_5.xml)", "Sarantis (np. fk_2310751961.xml)", "CDC (np. FV1904-00123.xml)", "PATIO DYSTRYBUCJA SP. Z O.O. (np. FA_5975_L_17.xml)", "MILAN Polska Sp. z o.o. (np. FA_5975_L_17.xml)", "Rystor (np. FA_5975_L_17.xml)", "W.P.C. (np. FA_5975_L_17.xml)"
                             PATIO_DYSTRYBUCJA_SP_ZOO(Zawartość, False)

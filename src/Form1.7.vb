@@ -122,7 +122,7 @@ Partial Public Class Form1
             ' A document is skipped when its number contains any non-empty fragment from the
             ' semicolon-separated registry setting. Empty entries are ignored, so an empty setting
             ' or a trailing ";" skips nothing.
-            If towar <> "" AndAlso InStr(JK_Dokument.Naglowek.NrDokumentu, towar) > 0 Then
+            If towar <> "" AndAlso InStr(JK_Dokument.Naglowek.NumerObcy, towar) > 0 Then
                 pomijac = True
                 Exit For
             End If
@@ -152,7 +152,14 @@ Partial Public Class Form1
         ' Adding products runs before the status check below. The check therefore reads the grid
         ' as it is after products have been added.
         If zakladac_towary = True Then
-            Button_DodajTowar_Wiele.PerformClick()
+            ' Called directly, because PerformClick does nothing while the form is disabled. It
+            ' walks every document, so the one being imported is decoded again afterwards.
+            Dim _numer_importowanego_dokumentu As Integer = _numer_aktualnego_dokumentu
+            Call Button_DodajTowar_Wiele_Click(Button_DodajTowar_Wiele, EventArgs.Empty)
+            _numer_aktualnego_dokumentu = _numer_importowanego_dokumentu
+            Call Dekodowanie_Dokumentu(JK_Module_XML2OPT_PZ.JK_Dokumenty(_numer_aktualnego_dokumentu), _Wybrany_Format, True)
+            JK_Module_XML2OPT_PZ.JK_Dokument = JK_Module_XML2OPT_PZ.JK_Dokumenty(_numer_aktualnego_dokumentu)
+            Me.Enabled = False
         End If
 
         ' An empty grid blocks saving. So does any row marked "brak w OPT", including rows hidden

@@ -12,7 +12,7 @@ Partial Public Class Form1
 
 #Region "Przeksztłtenie na nr z nazwy"
     ''' <summary>
-    ''' Maps a format label to its number. Numbers run 0 to 57 without gaps, one per label.
+    ''' Maps a format label to its number, one per label. ZIBI_nowy was given 58 after 0 to 57 were in use.
     ''' </summary>
     Private Function Oddaj_Numer_Formatu(ByVal pom As String) As Integer
         ' A name that matches no case, including Nothing or an empty string, keeps this 0. That is
@@ -37,7 +37,7 @@ Partial Public Class Form1
                 zwrot = 4
             Case "Incom Group S.A. (np. IGSP_166400.xml)"
                 zwrot = 5
-            Case "DAN-MARK Ewa Kowalska (np. D_FA_17_0811.xml)"
+            Case "LIS-POL Ewa Nowicka (np. D_FA_17_0811.xml)"
                 zwrot = 6
             ' Formats 7, 8, 19 and 20 give the same example file name, so only the supplier part
             ' of the label tells them apart.
@@ -145,6 +145,8 @@ Partial Public Class Form1
                 zwrot = 56
             Case "TEKNOMET_Zakup_xls"
                 zwrot = 57
+            Case "ZIBI_nowy"
+                zwrot = 58
         End Select
 
         Return zwrot

@@ -16,7 +16,7 @@ Public Class Form31
     Public Cena_Pierwotna As String
     Public Stawka_VAT As String
     Public GridController As JKDGV_Class
-    Public pTowary_Class As JK_Struktury.Towary_Class = Nothing
+    Public pTowary_Class As New JK_Struktury.Towary_Class
     Public pTowar_Class As JK_Struktury.Towary_Class.Towar_Class = Nothing
     Dim pom_tab_KNT As New DataTable
     Public _Czy_Wiele_Towarow As Boolean
@@ -167,7 +167,7 @@ Public Class Form31
 
         ' pTowary_Class must be set before the form loads, because its Towary list is the grid's
         ' data source.
-        GridController = New JKDGV_Class(DGV_Towary, pom_Kolumny_Towary, CheckBox_EditOnGrid, Button_Towary_Filtruj, Button_Towary_FiltrujKasuj, TextBox2, New CheckBox() With {.Name = "CheckBox_AutoSzukanie", .Checked = True}, New Button() With {.Name = "Button_Odswiez"}, True, Nothing, Nothing, Nothing, Nothing, Nothing, JKDGV_Class.DataSource_Type_Enum.Tabela_w_SQL, Nothing, "", "", "", False, -1, Nothing, pTowary_Class.Towary)
+        GridController = New JKDGV_Class(DGV_Towary, pom_Kolumny_Towary, CheckBox_EditOnGrid, Button_Towary_Filtruj, Button_Towary_FiltrujKasuj, TextBox2, New CheckBox() With {.Name = "CheckBox_AutoSzukanie", .Checked = True}, Button_Odswiez, True, Nothing, Nothing, Nothing, Nothing, Nothing, JKDGV_Class.DataSource_Type_Enum.Tabela_w_SQL, Nothing, "", "", "", False, -1, Nothing, pTowary_Class.Towary)
 
         pom_Kolumny_Towary.Zmien_Parametry_Kolumny(DGV_Towary, "Nazwa", Nothing, Nothing, False, Nothing, Nothing, Nothing, Nothing, False, Nothing, JKDGV_Class.Kolumny_Class.Kolumna_Class.SQL_DataColumn_Typ_Danych_Enum.Tekst)
         pom_Kolumny_Towary.Zmien_Parametry_Kolumny(DGV_Towary, "GTU", True, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, Nothing, Nothing)
@@ -459,9 +459,8 @@ Public Class Form31
 
         End If
 
-        ' This runs whenever czyPolaczylem is True, including the case where login was skipped for
-        ' several products.
-        If czyPolaczylem = True Then
+        ' Only a login made here is ended here; with several products the caller keeps its login.
+        If czyPolaczylem = True And _Czy_Wiele_Towarow = False Then
             JK_Module_Optima.Wylogowanie(Nothing, False)
         End If
 
@@ -514,7 +513,8 @@ Public Class Form31
         ' characters.
         Dim tab_EAN As DataTable = Tabela_Select("max(TwE_EAN) as EAN", "cdn.TwrEan", "TwE_EAN> '2000000000008' and TwE_EAN< '2999999999991' and LEN(TwE_EAN)=13", "", False, 0)
         If tab_EAN.Rows.Count = 0 OrElse IsDBNull(tab_EAN.Rows(0)("EAN")) Then
-            pom_EAN = "2000000000008"
+            ' The lower bound itself is not read back, so the first EAN is the one above it.
+            pom_EAN = "2000000000015"
         Else
             ' Drops the old check digit, adds 1 to the 12-digit prefix and appends a new check
             ' digit. Because + mixes a string and a number, the addition is numeric. For example,

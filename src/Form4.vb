@@ -146,7 +146,7 @@ Public Class Form4
 
         index = DGV.Rows.Add(1)
         DGV.Rows(index).Cells("DGV_Check_Lic").Value = IIf(Data(6) = "1", True, False)
-        DGV.Rows(index).Cells("DGV_Formaty_Nazwa").Value = "Firma Handlowa Anna Kowalska (np. D_FA_17_0811.xml)"
+        DGV.Rows(index).Cells("DGV_Formaty_Nazwa").Value = "LIS-POL Ewa Nowicka (np. D_FA_17_0811.xml)"
 
         index = DGV.Rows.Add(1)
         DGV.Rows(index).Cells("DGV_Check_Lic").Value = IIf(Data(7) = "1", True, False)
@@ -389,7 +389,7 @@ Public Class Form4
 
         ' Code page 65001 is UTF-8. Every file is decoded as UTF-8 whatever its real encoding, and
         ' all parsers receive that same text.
-        Dim enc As Text.Encoding = Text.Encoding.GetEncoding(65001)
+        Dim enc As Text.Encoding = System.Text.Encoding.GetEncoding(65001)
 
         Dim plik As New StreamReader(Open.FileName, enc)
         Dim dok As String = plik.ReadToEnd()
@@ -489,7 +489,7 @@ Public Class Form4
                     Wynik = JK_Module_XML2OPT_PZ.AB_SPOLKA_AKCYJNA(dok, True)
                 Case "Incom Group S.A. (np. IGSP_166400.xml)"
                     Wynik = JK_Module_XML2OPT_PZ.Incom_Group_S_A(dok, True)
-                Case "Firma Handlowa Anna Kowalska (np. D_FA_17_0811.xml)"
+                Case "LIS-POL Ewa Nowicka (np. D_FA_17_0811.xml)"
                     Wynik = JK_Module_XML2OPT_PZ.DAN_MARK_Joanna_Danys(dok, True)
                 ' These labels all share one parser, so they pass or fail together for the same
                 ' file.
@@ -580,8 +580,14 @@ Public Class Form4
                     Wynik = JK_Module_XML2OPT_PZ.wFirma_csv(dok, True)
                 Case "DIFOX (np. 74994405.csv)"
                     Wynik = JK_Module_XML2OPT_PZ.DIFOX_csv(dok, True)
-                ' Labels without a Case above, such as the last rows of the list, always report
-                ' failure in a test.
+                ' The Excel parsers open the file themselves, so they get its path, not the text.
+                Case "Beck+Heun"
+                    Wynik = JK_Module_XML2OPT_PZ.Beck_Heun_xls(FileName, True)
+                Case "TEKNOMET_Sprzedaz_xls"
+                    Wynik = JK_Module_XML2OPT_PZ.TEKNOMET_Sprzedaz_xls(FileName, True)
+                Case "TEKNOMET_Zakup_xls"
+                    Wynik = JK_Module_XML2OPT_PZ.TEKNOMET_Zakup_xls(FileName, True)
+                ' Labels without a Case above always report failure in a test.
                 Case Else
                     JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                     Wynik = False

@@ -45,7 +45,7 @@ Public Class Form6
         End If
         Wczytaj_Dane()
         DGV_DOK.ClearSelection()
-        Button_OK.Enabled = False
+        If Czy_Pokazac_Dokumenty_Jedenego_Dostawcy = False Then Button_OK.Enabled = False
 
 
         Button_OK.Image = JK_Funkcje_Graficzne.JK_Polacz_Image(My.Resources.Resources.OK, 1, 1, 24, 32, My.Resources.Resources.OK, 8, 1, 28, 32, 32)
@@ -66,9 +66,9 @@ Public Class Form6
         Wybrane_ZD_NumerPelny = ""
 
         For Each OT As DataGridViewRow In DGV_DOK.Rows
-            If OT.Cells("DGV_DOK_Check").Value Then
-                Wybrane_ZD_TrnID &= DGV_DOK.SelectedRows(0).Cells("DGV_DOK_ID").Value & IIf(Not Wybrane_ZD_TrnID.Trim = "", ", ", "")
-                Wybrane_ZD_NumerPelny &= DGV_DOK.SelectedRows(0).Cells("DGV_DOK_Dokument").Value & IIf(Not Wybrane_ZD_NumerPelny.Trim = "", ", ", "")
+            If Czy_Pokazac_Dokumenty_Jedenego_Dostawcy OrElse OT.Cells("DGV_DOK_Check").Value Then
+                Wybrane_ZD_TrnID &= IIf(Not Wybrane_ZD_TrnID.Trim = "", ", ", "") & OT.Cells("DGV_DOK_ID").Value
+                Wybrane_ZD_NumerPelny &= IIf(Not Wybrane_ZD_NumerPelny.Trim = "", ", ", "") & OT.Cells("DGV_DOK_Dokument").Value
             End If
         Next
         If Wybrane_ZD_TrnID.Trim = "" Then
@@ -113,7 +113,7 @@ Public Class Form6
     Private Sub Wczytaj_Dane_Pozycji()
         DGV_Elem.DataSource = Nothing
         DGV_Elem.AutoGenerateColumns = False
-        If Czy_Pokazac_Dokumenty_Jedenego_Dostawcy = True AndAlso DGV_DOK.SelectedRows.Count > 0 Then
+        If Czy_Pokazac_Dokumenty_Jedenego_Dostawcy = True AndAlso DGV_DOK.Rows.Count > 0 Then
             DGV_Elem.DataSource = Module_JK_Tabele.Tabela_Select(" Tre_TrnID, Trn_NumerPelny , " & " TraElem.*", "CDN.TraNag INNER JOIN CDN.TraElem ON CDN.TraNag.TrN_TrNID = CDN.TraElem.TrE_TrNId INNER JOIN CDN.Kontrahenci ON CDN.TraNag.TrN_PodID = CDN.Kontrahenci.Knt_KntId",
                                                                  "Trn_Bufor = 0 and Trn_TypDokumentu = 309 and TrN_ZwroconoCalaIlosc <= 2 and Knt_Nip = '" & Tekst_SQL(pom_Numer_NIP) & "' and  Knt_NipKraj = '" & Tekst_SQL(pom_Numer_NIP_kraj) & "' ",
                                                                  "", False, 0)

@@ -150,6 +150,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             ' The inner Try splits data errors from structure errors thrown by LoadXml, so each
             ' gets its own message.
             Try
+                pom_pozycja_RAYAN = Nothing
                 For Each pom In xmlDoc
                     If TypeOf (pom) Is Xml.XmlElement Then
                         ' Only FormattedAreaPair children of the root element are parsed.
@@ -160,6 +161,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         Next
                     End If
                 Next
+                ' The last item has no later "z1Lpf1" to commit it, so it is added here.
+                If Not IsNothing(pom_pozycja_RAYAN) Then JK_Dokument.DodajPozycje(pom_pozycja_RAYAN) : pom_pozycja_RAYAN = Nothing : Pom_Wynik = True
 
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbNewLine _
                         & "liczba pozycji: " & JK_Dokument.Pozycje.Length

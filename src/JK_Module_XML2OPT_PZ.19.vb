@@ -245,7 +245,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.Podmiot.KodPocztowy = "87-500"
             JK_Dokument.Naglowek.Podmiot.Miasto = "Rypin"
             JK_Dokument.Naglowek.Podmiot.Ustaw_NIP("8921404630")
-            JK_Dokument.Naglowek.NumerObcy = _NumerDokumentu.ToUpper.Replace(".TXT", "")
+            JK_Dokument.Naglowek.NumerObcy = _NumerDokumentu.ToUpper.Replace(".TXT", "").Replace(".CSV", "")
             JK_Dokument.Naglowek.DataWystawienia = Format(Now(), "yyyy-MM-dd")
             JK_Dokument.Naglowek.DataSprzedazy = Format(Now(), "yyyy-MM-dd")
             JK_Dokument.Naglowek.Termin = Format(Now(), "yyyy-MM-dd")

@@ -31,7 +31,6 @@ Partial Module JK_Module_XML2OPT_PZ
                                         Select Case i.Name.ToUpper
                                             Case "DATA_DOKUMENTU".ToUpper
                                                 JK_Dokument.Naglowek.DataWystawienia = CDate(i.InnerText.Trim)
-                                            Case "DATA_DOKUMENTU".ToUpper
                                                 JK_Dokument.Naglowek.DataSprzedazy = CDate(i.InnerText.Trim)
                                             Case "NR_DOKUMENTU".ToUpper
                                                 JK_Dokument.Naglowek.NumerObcy = i.InnerText.Trim

@@ -10,7 +10,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' message is shown and the result tells whether at least one invoice line was read. Otherwise
     ''' a successful read returns True even with no lines.
     ''' </summary>
-    Public Function DALTETEC_Sp_z_oo(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
+    Public Function SBS_Sp_z_oo(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
         Dim czy_pozy_ok As Boolean = False
 
         Try

@@ -8,8 +8,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' lines by Nr. Results are appended to JK_Dokumenty, which is not cleared here and must
     ''' already exist.
     ''' </summary>
-    Public Function MiriDor_xls(ByVal _FileName As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
-        MiriDor_xls = False
+    Public Function Beck_Heun_xls(ByVal _FileName As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
+        Beck_Heun_xls = False
         Dim _Powrot As Boolean = False
         Try
 
@@ -134,13 +134,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     Form1.Button_ZapiszDokumeny.Enabled = True
 
 
-                    ' In test mode this returns _Powrot, which is never set to True here, so the
-                    ' result is False.
+                    ' In test mode the result tells whether at least one document was read.
+                    _Powrot = JK_Dokumenty.Count > 0
                     Return IIf(Czy_Test, _Powrot, True)
                 Catch ex As Exception
                     JK_Progres_Ukryj(JK_Progres)
                     If Czy_Test = False Then
-                        JK_Komunikat(_Tlo.Standard, _Ikona_Wykrzyknik, "Błąd dekodowania danych pliku XLS", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
+                        JK_Komunikat(_Tlo.Standard, _Ikona.Wykrzyknik_1_2, "Błąd dekodowania danych pliku XLS", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                         Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                     End If
 
@@ -153,7 +153,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Else
                 JK_Progres_Ukryj(JK_Progres)
                 If Czy_Test = False Then
-                    JK_Komunikat(_Tlo.Standard, _Ikona_Wykrzyknik, "Błąd dekodowania danych pliku XLS", "Błąd dekodowania danych pliku XLS", "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
+                    JK_Komunikat(_Tlo.Standard, _Ikona.Wykrzyknik_1_2, "Błąd dekodowania danych pliku XLS", "Błąd dekodowania danych pliku XLS", "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                     Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                 End If
 
@@ -165,7 +165,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
             JK_Progres_Ukryj(JK_Progres)
             If Czy_Test = False Then
-                JK_Komunikat(_Tlo.Standard, _Ikona_Wykrzyknik, "Błąd struktury XLS", "Błąd struktury XLS " & ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
+                JK_Komunikat(_Tlo.Standard, _Ikona.Wykrzyknik_1_2, "Błąd struktury XLS", "Błąd struktury XLS " & ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
 
@@ -178,8 +178,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' Builds one document per header row from the invoice-header sheet, taking its lines from the
     ''' invoice-line sheet by document number. Headers with no matching lines are not added at all.
     ''' </summary>
-    Public Function LANVILIO_Sprzedaz_xls(ByVal _FileName As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
-        LANVILIO_Sprzedaz_xls = False
+    Public Function TEKNOMET_Sprzedaz_xls(ByVal _FileName As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
+        TEKNOMET_Sprzedaz_xls = False
         Dim _Powrot As Boolean = False
 
         Try
@@ -290,12 +290,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     Form1.Button_Porownaj_z_ZD.Enabled = True
                     Form1.Button_ZapiszDokumeny.Enabled = True
 
+                    _Powrot = JK_Dokumenty.Count > 0
                     Return IIf(Czy_Test, _Powrot, True)
 
                 Catch ex As Exception
                     JK_Progres_Ukryj(JK_Progres)
                     If Czy_Test = False Then
-                        JK_Komunikat(_Tlo.Standard, _Ikona_Wykrzyknik, "Błąd dekodowania danych pliku XLS", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
+                        JK_Komunikat(_Tlo.Standard, _Ikona.Wykrzyknik_1_2, "Błąd dekodowania danych pliku XLS", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                         Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                     End If
 
@@ -307,7 +308,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Else
                 JK_Progres_Ukryj(JK_Progres)
                 If Czy_Test = False Then
-                    JK_Komunikat(_Tlo.Standard, _Ikona_Wykrzyknik, "Błąd dekodowania danych pliku XLS", "Błąd dekodowania danych pliku XLS", "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
+                    JK_Komunikat(_Tlo.Standard, _Ikona.Wykrzyknik_1_2, "Błąd dekodowania danych pliku XLS", "Błąd dekodowania danych pliku XLS", "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                     Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                 End If
 
@@ -319,7 +320,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
             JK_Progres_Ukryj(JK_Progres)
             If Czy_Test = False Then
-                JK_Komunikat(_Tlo.Standard, _Ikona_Wykrzyknik, "Błąd struktury XLS", "Błąd struktury XLS " & ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
+                JK_Komunikat(_Tlo.Standard, _Ikona.Wykrzyknik_1_2, "Błąd struktury XLS", "Błąd struktury XLS " & ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
 

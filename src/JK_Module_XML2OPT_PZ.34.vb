@@ -206,8 +206,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
     End Structure
 
-    Public Function LANVILIO_Zakup_xls(_FileName As String, Optional Czy_Test As Boolean = False) As Boolean
-        LANVILIO_Zakup_xls = False
+    Public Function TEKNOMET_Zakup_xls(_FileName As String, Optional Czy_Test As Boolean = False) As Boolean
+        TEKNOMET_Zakup_xls = False
 
         Try
 
@@ -331,9 +331,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     Form1.Button_Porownaj_z_ZD.Enabled = True
                     Form1.Button_ZapiszDokumeny.Enabled = True
 
-                    ' In test mode the result is False even on success, although the buttons above
-                    ' are already enabled.
-                    Return IIf(Czy_Test, False, True)
+                    ' In test mode the result tells whether at least one document was read.
+                    Return IIf(Czy_Test, JK_Dokumenty.Count > 0, True)
 
                 Catch ex As Exception
                     JK_Progres_Ukryj(JK_Progres)

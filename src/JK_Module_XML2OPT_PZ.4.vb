@@ -8,8 +8,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' test mode it returns True only if at least one Line-Item was read; otherwise success returns
     ''' True even with no lines. Any failure clears JK_Dokument and returns False.
     ''' </summary>
-    Public Function DALDETIA_SP_ZOO(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
-        DALDETIA_SP_ZOO = False
+    Public Function PATIO_DYSTRYBUCJA_SP_ZOO(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
+        PATIO_DYSTRYBUCJA_SP_ZOO = False
         Dim pozycja_linia As Boolean = False
 
         Try
@@ -176,7 +176,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 End If
                 ' Clear the partly filled document so it cannot be imported.
                 JK_Dokument = Nothing
-                DALDETIA_SP_ZOO = False
+                PATIO_DYSTRYBUCJA_SP_ZOO = False
                 Exit Function
             End Try
         Catch ex As Exception
@@ -189,7 +189,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
             JK_Dokument = Nothing
-            DALDETIA_SP_ZOO = False
+            PATIO_DYSTRYBUCJA_SP_ZOO = False
             Exit Function
         End Try
     End Function

@@ -23,7 +23,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
    ''' must be set before the call. In test mode it returns whether at least one Line-Item was read.
    ''' Otherwise it returns True on success. Any failure returns False and clears JK_Dokument.
    ''' </summary>
-   Public Function DAN_MARK_Torvoza_Pelrator(dok As String, Optional Czy_Test As Boolean = False) As Boolean
+   Public Function DAN_MARK_Joanna_Danys(dok As String, Optional Czy_Test As Boolean = False) As Boolean
       ' This is only a flag. It becomes True on the first Line-Item, whatever its contents.
       Dim Ilosc_zaimportowanych_pozycji As Boolean = False
       Try

@@ -417,12 +417,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                 ' This layout's seller is not parsed, so the seller fields are blanked. The tax ID
                 ' comes from the registry setting, with spaces and dashes stripped as in
-                ' ImportXmlFormat1.
+                ' ImportXmlFormat1. The listed copy of the document is then replaced, so it holds
+                ' them too.
                 JK_Dokument.Naglowek.Podmiot.Nazwa = ""
                 JK_Dokument.Naglowek.Podmiot.Adres = ""
                 JK_Dokument.Naglowek.Podmiot.KodPocztowy = ""
                 JK_Dokument.Naglowek.Podmiot.Miasto = ""
                 JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(JK_Rejestry.Rejestr_Odczytaj("Domyślny NIP kontrahenta dla formatu: 'XML 2 (np. 35660302.xml)'", False).ToString.Trim.Replace(" ", "").Replace("-", ""))
+                JK_Dokumenty(JK_Dokumenty.Count - 1) = JK_Dokument
 
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbNewLine & "liczba pozycji: " & JK_Dokument.Pozycje.Length
                 Form1.Button_Zapisz.Refresh()
