@@ -18,6 +18,6 @@ set_default Serwer_Baza CDN_Demo
 set_default Serwer_Integrated_Security Nie
 set_default Serwer_User sa
 set_default Serwer_Haslo sa
-export LANG=pl_PL.UTF-8 LC_ALL=pl_PL.UTF-8 MONO_IOMAP=all
+export LANG=pl_PL.UTF-8 MONO_IOMAP=all
 exe=src/bin/Debug/net48/JKXML2OPTPZ.exe
 if [ -n "${DISPLAY:-}" ]; then exec mono "$exe" "$@"; else exec xvfb-run -a -s "-screen 0 1600x1000x24" mono "$exe" "$@"; fi

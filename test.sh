@@ -6,7 +6,7 @@ cd "$(dirname "$0")"
 dotnet build tests/JKXML2OPTPZ.Tests.vbproj -v q -nologo || exit 1
 bash stubs/SqlServer/start.sh || exit 1
 bash stubs/SqlServer/reset-db.sh || exit 1
-export LANG=pl_PL.UTF-8 LC_ALL=pl_PL.UTF-8 MONO_IOMAP=all
+export LANG=pl_PL.UTF-8 MONO_IOMAP=all
 runner=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 mkdir -p TestResults
 xvfb-run -a -s "-screen 0 1600x1000x24" mono "$runner" tests/bin/Debug/net48/JKXML2OPTPZ.Tests.dll -noshadow -parallel none "$@" 2>&1 | tee TestResults/last.log

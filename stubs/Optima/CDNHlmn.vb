@@ -904,6 +904,13 @@ Namespace CDNHlmn
             _Flaga = Calkowita(W, "TrE_Flaga")
             _SymbolWaluty = Tekst(W, "TrE_Waluta")
             _Wartosc = If(Dokument.TypNB = 2, Liczba(W, "TrE_WartoscBrutto"), Liczba(W, "TrE_WartoscNetto"))
+            ' The product's codes as its card holds them now; the line's copy when the product is gone.
+            Dim Towar As DataTable = Baza.Tabela("SELECT Twr_EAN, Twr_NumerKat, Twr_KodDostawcy FROM CDN.Towary WHERE Twr_TwrId = @p0", _TwrId)
+            If Towar.Rows.Count > 0 Then
+                _TowarEAN = Tekst(Towar.Rows(0), "Twr_EAN")
+                _TowarNumerKat = Tekst(Towar.Rows(0), "Twr_NumerKat")
+                _TowarKodDostawcy = Tekst(Towar.Rows(0), "Twr_KodDostawcy")
+            End If
             ' The conversion of the line's unit is the product's (CDN.TwrJMZ).
             For Each J As DataRow In Jednostki(Baza).Rows
                 If String.Equals(CStr(J("JM")).Trim, _JM.Trim, StringComparison.OrdinalIgnoreCase) AndAlso CDbl(J("PrzelicznikL")) <> 0 AndAlso CDbl(J("PrzelicznikM")) <> 0 Then
