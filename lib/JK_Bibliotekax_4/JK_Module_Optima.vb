@@ -79,8 +79,10 @@ Public Module JK_Module_Optima
 
     ''' <summary>
     ''' Finds the contractor whose Knt_Nip holds the digits of NIP and whose Knt_NipKraj holds its
-    ''' country prefix (NIP arrives as e.g. "PL1234567890" or "DE123..."). When there is none and
-    ''' the action is Stworz_Nowego, creates it from Podmiot in the session, saves it and returns it.
+    ''' country prefix (NIP arrives as e.g. "PL1234567890" or "DE123..."); with no NIP digits, the one
+    ''' whose Knt_Kod is the code it would be created with. When there is none and the action is
+    ''' Stworz_Nowego, creates it from Podmiot (code: Podmiot.Kod, else the NIP, else the first 20
+    ''' characters of the name), saves it and returns it, read in Sesja.
     ''' </summary>
     Public Function JK_OPT_Odszukaj_Kontrahenta(ByVal Login As Object, ByVal Sesja As Object, ByVal NIP As String,
                                                 ByVal Szukaj_po As JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum,
@@ -98,44 +100,51 @@ Public Module JK_Module_Optima
             If Znak <> "-"c AndAlso Not Char.IsWhiteSpace(Znak) Then Numer &= Znak
         Next
 
-        Dim KntID As Integer = 0
-        If Numer <> "" Then
-            Using Polaczenie As New SqlConnection(Sesja.Connection.ConnectionString)
-                Polaczenie.Open()
-                Using Polecenie As New SqlCommand("SELECT Knt_KntId FROM CDN.Kontrahenci WHERE REPLACE(REPLACE(ISNULL(Knt_Nip, ''), '-', ''), ' ', '') = @Nip AND ISNULL(Knt_NipKraj, '') = @Kraj ORDER BY Knt_KntId", Polaczenie)
-                    Polecenie.Parameters.AddWithValue("@Nip", Numer)
-                    Polecenie.Parameters.AddWithValue("@Kraj", Kraj)
-                    Dim Wynik As Object = Polecenie.ExecuteScalar()
-                    If Not IsNothing(Wynik) AndAlso Not IsDBNull(Wynik) Then KntID = CInt(Wynik)
-                End Using
-            End Using
-        End If
-
-        If KntID <> 0 Then
-            Return Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_KntId = " & KntID.ToString)
-        End If
-
-        ' Created and saved in a session of its own, so that objects still being filled in the
-        ' caller's session (e.g. a new document) are not saved with it; then read in the caller's.
-        Dim Sesja_Kontrahenta As Object = Login.CreateSession()
-        Dim Kontrahent As CDNHeal.Kontrahent = Sesja_Kontrahenta.CreateObject("CDN.Kontrahenci").AddNew()
-        Kontrahent.Kod = ""
-        Kontrahent.Nazwa1 = ""
+        Dim Kod As String = ""
+        Dim Nazwa As String = ""
         If Not IsNothing(Podmiot) Then
-            Kontrahent.Kod = If(Podmiot.Kod, "").Trim
-            Kontrahent.Nazwa1 = If(Podmiot.Nazwa, "").Trim
-            If Not IsNothing(Podmiot.Adres) Then
+            Kod = If(Podmiot.Kod, "").Trim
+            Nazwa = If(Podmiot.Nazwa, "").Trim
+        End If
+        If Kod = "" Then Kod = Kraj & Numer
+        If Kod = "" Then Kod = Left(Nazwa, 20).Trim
+
+        Dim KntID As Integer = 0
+        Using Polaczenie As New SqlConnection(Sesja.Connection.ConnectionString)
+            Polaczenie.Open()
+            Dim Polecenie As SqlCommand
+            If Numer <> "" Then
+                Polecenie = New SqlCommand("SELECT Knt_KntId FROM CDN.Kontrahenci WHERE REPLACE(REPLACE(ISNULL(Knt_Nip, ''), '-', ''), ' ', '') = @Nip AND ISNULL(Knt_NipKraj, '') = @Kraj ORDER BY Knt_KntId", Polaczenie)
+                Polecenie.Parameters.AddWithValue("@Nip", Numer)
+                Polecenie.Parameters.AddWithValue("@Kraj", Kraj)
+            Else
+                Polecenie = New SqlCommand("SELECT Knt_KntId FROM CDN.Kontrahenci WHERE Knt_Kod = @Kod ORDER BY Knt_KntId", Polaczenie)
+                Polecenie.Parameters.AddWithValue("@Kod", Kod)
+            End If
+            Using Polecenie
+                Dim Wynik As Object = Polecenie.ExecuteScalar()
+                If Not IsNothing(Wynik) AndAlso Not IsDBNull(Wynik) Then KntID = CInt(Wynik)
+            End Using
+        End Using
+
+        If KntID = 0 Then
+            ' Created and saved in a session of its own, so that objects still being filled in the
+            ' caller's session (e.g. a new document) are not saved with it.
+            Dim Sesja_Kontrahenta As Object = Login.CreateSession()
+            Dim Kontrahent As CDNHeal.Kontrahent = Sesja_Kontrahenta.CreateObject("CDN.Kontrahenci").AddNew()
+            Kontrahent.Kod = Kod
+            Kontrahent.Nazwa1 = If(Nazwa = "", Kod, Nazwa)
+            Kontrahent.NipKraj = Kraj
+            Kontrahent.Nip = Numer
+            If Not IsNothing(Podmiot) AndAlso Not IsNothing(Podmiot.Adres) Then
                 Kontrahent.Miasto = If(Podmiot.Adres.Miasto, "").Trim
                 Kontrahent.Ulica = If(Podmiot.Adres.Ulica, "").Trim
                 Kontrahent.KodPocztowy = If(Podmiot.Adres.KodPocztowy, "").Trim
             End If
+            Sesja_Kontrahenta.Save()
+            KntID = Kontrahent.ID
         End If
-        If Kontrahent.Kod = "" Then Kontrahent.Kod = Kraj & Numer
-        If Kontrahent.Nazwa1 = "" Then Kontrahent.Nazwa1 = Kontrahent.Kod
-        Kontrahent.NipKraj = Kraj
-        Kontrahent.Nip = Numer
-        Sesja_Kontrahenta.Save()
-        Return Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_KntId = " & Kontrahent.ID.ToString)
+        Return Sesja.CreateObject("CDN.Kontrahenci").Item(KntID)
     End Function
 
 End Module

@@ -91,7 +91,7 @@ Public Class Session
     Public Sub Run()
         Try
             Do
-                Dim type As Byte, reset As Boolean
+                Dim type As Byte = 0, reset As Boolean = False
                 Dim m = ReadMessage(type, reset)
                 If m Is Nothing Then Exit Do
                 If LogSql Then Console.WriteLine($"[{_spid}] message type {type}, {m.Length} bytes")
