@@ -62,11 +62,12 @@ Public Class Form_Ustawienia
                 End If
                 edytor.Tag = p.Nazwa
                 Edytory.Add(edytor, wartosc)
-                Dim etykieta As New Label With {.Text = p.Nazwa, .AutoSize = True, .MaximumSize = New Size(340, 0), .Location = New Point(8, y + 3)}
+                Dim wys_etykiety As Integer = TextRenderer.MeasureText(p.Nazwa, Font, New Size(340, Integer.MaxValue), TextFormatFlags.WordBreak).Height + 4
+                Dim etykieta As New Label With {.Text = p.Nazwa, .AutoSize = False, .Bounds = New Rectangle(8, y + 3, 340, wys_etykiety)}
                 edytor.SetBounds(360, y, 360, edytor.Height)
                 panel.Controls.Add(etykieta)
                 panel.Controls.Add(edytor)
-                y += Math.Max(etykieta.PreferredHeight + 6, edytor.Height) + 8
+                y += Math.Max(wys_etykiety + 6, edytor.Height) + 8
             Next
             strona.Controls.Add(panel)
             TabControl_Grupy.TabPages.Add(strona)

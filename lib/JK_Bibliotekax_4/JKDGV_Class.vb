@@ -77,7 +77,6 @@ Public Class JKDGV_Class
                 If c IsNot Nothing Then
                     k.DGV_ColumnHeaderText = c.HeaderText
                     k.DGV_DomyslnieWidoczna = c.Visible
-                    k.DGV_TylkoDoOdczytu = c.ReadOnly
                 End If
                 Lista.Add(k)
             End If
@@ -320,7 +319,6 @@ Public Class JKDGV_Class
     End Sub
 
     Private Sub Ustaw_Kolumny()
-        Dim zawijanie As Boolean = False
         If _Typ = DataSource_Type_Enum.Zapytanie_SQL Then
             ' kolumny zapytania: widoczne tylko te oznaczone DGV_DomyslnieWidoczna
             For Each c As DataGridViewColumn In DGV.Columns
@@ -341,11 +339,35 @@ Public Class JKDGV_Class
                 End If
             Next
         End If
-        For Each c As DataGridViewColumn In DGV.Columns
-            If c.Visible AndAlso c.DefaultCellStyle.WrapMode = DataGridViewTriState.True Then zawijanie = True
-        Next
-        If zawijanie Then DGV.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.DisplayedCells
         Pokaz_Sumy()
+    End Sub
+
+    ''' <summary>
+    ''' Wiersz ma wysokość wiersza tekstu (nie mniej niż wzorzec siatki), a gdy widoczna kolumna z zawijaniem ma tekst
+    ''' w kilku liniach (np. kod CHAR(13) EAN CHAR(13) nr katalogowy albo długa nazwa), wysokość wszystkich jego linii.
+    ''' </summary>
+    Private Sub Ustaw_Wysokosc_Wierszy()
+        If DGV.AutoSizeRowsMode <> DataGridViewAutoSizeRowsMode.None Then Exit Sub
+        Dim minimum As Integer = Math.Max(DGV.RowTemplate.Height, DGV.Font.Height + 8)
+        DGV.RowTemplate.Height = minimum ' niższy wiersz nie pokazuje tekstu (Mono)
+        Dim zawijane As New List(Of DataGridViewColumn)
+        For Each c As DataGridViewColumn In DGV.Columns
+            If c.Visible AndAlso c.DefaultCellStyle.WrapMode = DataGridViewTriState.True Then zawijane.Add(c)
+        Next
+        For Each r As DataGridViewRow In DGV.Rows
+            Dim wysokosc As Integer = minimum
+            For Each c As DataGridViewColumn In zawijane
+                Dim tekst As String = (r.Cells(c.Index).Value & "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).TrimEnd(CChar(vbLf))
+                If tekst = "" Then Continue For
+                Dim rozmiar As Size = TextRenderer.MeasureText(tekst, DGV.Font, New Size(Math.Max(10, c.Width - 6), Integer.MaxValue), TextFormatFlags.WordBreak)
+                wysokosc = Math.Max(wysokosc, rozmiar.Height + 8)
+            Next
+            If r.Height <> wysokosc Then r.Height = wysokosc
+        Next
+    End Sub
+
+    Private Sub DGV_Sorted(sender As Object, e As EventArgs) Handles DGV.Sorted
+        Ustaw_Wysokosc_Wierszy()
     End Sub
 
 #Region "Filtr"
@@ -359,6 +381,7 @@ Public Class JKDGV_Class
             kolumny.Add(_Dane.Columns(c.DataPropertyName))
         Next
         _Widok.RowFilter = Filtr_Na_Wyrazenie(If(TextBox_Filtr Is Nothing, "", TextBox_Filtr.Text), kolumny)
+        Ustaw_Wysokosc_Wierszy() ' wiersze siatki powstały na nowo
         Pokaz_Sumy()
     End Sub
 

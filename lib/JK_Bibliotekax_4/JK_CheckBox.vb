@@ -61,7 +61,7 @@ Public Class JK_CheckBox
         End Set
     End Property
 
-    ''' <summary>Nazwa pola danych, z którego napis bierze tekst przy wiązaniu danych (Nothing: napis stały).</summary>
+    ''' <summary>Nazwa pola danych napisu, zapamiętana z projektanta formatki (wszystkie formatki podają Nothing; napis jest stały).</summary>
     Public Property Label_Text_DataPropertyName As String
 
     Private Sub CheckBox_Pole_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox_Pole.CheckedChanged

@@ -169,7 +169,7 @@ Public Module Module_Komunikat
             Label_Odliczanie.Text = "(" & _Pozostalo_Sekund & " s)"
             If _Pozostalo_Sekund <= 0 Then
                 Zegar.Stop()
-                DialogResult = _Wynik_Po_Czasie
+                DialogResult = If(_Wynik_Po_Czasie = DialogResult.None, DialogResult.Cancel, _Wynik_Po_Czasie)
             End If
         End Sub
 
