@@ -142,7 +142,9 @@ Partial Public Class Form1
         ' processed.
         If JK_CDN_Logowanie_OPT(_licencje, _ComboBox_Bazy_Wielofirmowosc, New CDNBase.Application, JK_OPT_Login, False, Nothing, False) = True Then
             For Each row As DataGridViewRow In DGV_Pozycje.Rows
-                ' DodajTowar takes no row argument, so the row is marked selected before the call.
+                ' DodajTowar takes no row argument, so the row is made the only selected one before
+                ' the call.
+                DGV_Pozycje.ClearSelection()
                 row.Selected = True
                 If DGV_Pozycje.SelectedRows.Item(0).Cells("DGV_Pozycje_Status").Value = "brak w OPT" Then
                     DodajTowar(True)

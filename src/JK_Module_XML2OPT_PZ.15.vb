@@ -79,7 +79,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                 ' whose decimal separator is a comma. Qty, Price and
                                                 ' the totals all follow the same rule.
                                                 wiersz.Ilosc = CDbl(l.InnerText.Trim.Replace(".", ","))
-                                            ElseIf l.Name = "UnitOfMeasure".ToUpper Then
+                                            ElseIf l.Name = "UnitOfMeasure" Then
                                                 wiersz.JM = Oddaj_Mapowanie_JM(l.InnerText.Trim, DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
                                             ElseIf l.Name = "Price" Then
                                                 wiersz.Cena = CDbl(l.InnerText.Trim.Replace(".", ","))

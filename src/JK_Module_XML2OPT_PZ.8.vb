@@ -162,11 +162,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                     pozycja.Nazwa = xmlGreatGrandChild.InnerText.Trim
                                                 Case "Qty"
                                                     pozycja.Ilosc = xmlGreatGrandChild.InnerText.Trim.Replace(".", ",")
-                                                ' ToUpper makes this match only an element named
-                                                ' exactly UNITOFMEASURE, because Select Case on
-                                                ' strings is case-sensitive here. Without it, JM
-                                                ' stays unset and DefaultUnit is not applied.
-                                                Case "UnitOfMeasure".ToUpper
+                                                Case "UnitOfMeasure"
                                                     pozycja.JM = Oddaj_Mapowanie_JM(xmlGreatGrandChild.InnerText.Trim, DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
                                                 Case "Price"
                                                     pozycja.Cena = xmlGreatGrandChild.InnerText.Trim.Replace(".", ",")
