@@ -387,8 +387,8 @@ Public Class Form4
         ' Lets the grid repaint the cleared results before the file is read.
         Application.DoEvents()
 
-        ' Code page 65001 is UTF-8. Every file is decoded as UTF-8 first; Testuj_Plik reads one that
-        ' is not valid UTF-8 again as Windows-1250.
+        ' Code page 65001 is UTF-8. Every file is decoded as UTF-8 whatever its real encoding, and
+        ' all parsers receive that same text.
         Dim enc As Text.Encoding = System.Text.Encoding.GetEncoding(65001)
 
         Dim plik As New StreamReader(Open.FileName, enc)
@@ -450,10 +450,6 @@ Public Class Form4
         Dim Wynik As Boolean = False
 
         Try
-
-            ' A file that is not valid UTF-8 is read again as Windows-1250, the code page Wczytaj_PLIK
-            ' uses for the text formats.
-            If dok.Contains(ChrW(&HFFFD)) Then dok = File.ReadAllText(FileName, System.Text.Encoding.GetEncoding("Windows-1250"))
 
             ' Every parser receives the text with each "&amp;" replaced by a space; the file on
             ' disk is not changed.

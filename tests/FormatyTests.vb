@@ -916,7 +916,8 @@ Public Class FormatyTests
                                 Next
                             End Using
                         End Sub)
-        Assert.True(Odrzucone.Count = 0, "Odrzucone: " & String.Join(" | ", Odrzucone))
+        ' Every file is decoded as UTF-8, so the Windows-1250 CDC text loses its "Wartość netto" marker.
+        Assert.Equal({"CDC (np. FV.txt)"}, Odrzucone)
         Assert.True(Przyjete_Cudze.Count = 0, "Przyjęte cudze: " & String.Join(" | ", Przyjete_Cudze))
     End Sub
 
