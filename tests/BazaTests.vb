@@ -12,37 +12,6 @@ Public Class BazaTests
 
 #Region "Pomocnicze"
 
-    ''' <summary>
-    ''' Notes and closes with its first button every library message (JK_Komunikat's window, a Form
-    ''' named Form_Komunikat; its type is not public, so Program.Gdy_Otwarte cannot name it) that
-    ''' opens while it lives. Create and dispose it on the forms' thread.
-    ''' </summary>
-    Friend NotInheritable Class Komunikaty
-        Implements IDisposable
-
-        ''' <summary>Title and text of each message, in the order they opened.</summary>
-        Public ReadOnly Lista As New List(Of Tuple(Of String, String))
-        Private ReadOnly Obsluzone As New HashSet(Of Form)
-        Private ReadOnly Zegar As New Timer With {.Interval = 100}
-
-        Public Sub New()
-            AddHandler Zegar.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If f.Visible AndAlso f.Name = "Form_Komunikat" AndAlso Obsluzone.Add(f) Then
-                                               Lista.Add(Tuple.Create(f.Text, f.Controls("Label_Tekst").Text))
-                                               CType(f.Controls("Button_1"), Button).PerformClick()
-                                           End If
-                                       Next
-                                   End Sub
-            Zegar.Start()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Zegar.Stop()
-            Zegar.Dispose()
-        End Sub
-    End Class
-
     ''' <summary>A code no other run has used, e.g. BT-5F3A21C0.</summary>
     Friend Shared Function Nowy_Kod(Przedrostek As String) As String
         Return Przedrostek & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
@@ -88,7 +57,7 @@ Public Class BazaTests
     Public Sub Select_programu_z_konstrukcjami_TSQL()
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New Komunikaty
+                            Using k As New Okna
                                 ' Form1.13.vb:69-77: '+', CASE, nested RIGHT OUTER JOIN .. INNER JOIN .. ON .. ON.
                                 Dim Towary As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Flaga, Twr_Stawka, Twr_Nazwa, Twr_KodDostawcy, Twr_NumerKat" _
                                    & ", Twr_Kod, Twr_TwGGIDNumer, '[' + CDN.TwrGrupy.TwG_Kod + '] ' + CDN.TwrGrupy.TwG_Nazwa as nazwa, Twr_EAN" _
@@ -134,7 +103,7 @@ Public Class BazaTests
                                 Assert.Equal(1, Module_JK_Tabele.Tabela_Select("*", "sys.objects", "object_id = OBJECT_ID(N'[dbo].[JK_XML2OPT_PZ_Mapowania]') AND type in (N'U')", "", False, 0).Rows.Count)
                                 Dim Bazy As DataTable = Module_JK_Tabele.Tabela_Select("Baz_Nazwa, Baz_NazwaBazy", "CDN_KNF_Konfiguracja.CDN.Bazy", "Baz_Nieaktywna = 0", "Baz_Nazwa", False, 0)
                                 Assert.Equal({"CDN_Demo", "CDN_Demo2"}, Bazy.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Baz_NazwaBazy"))))
-                                Assert.Empty(k.Lista)
+                                Assert.Empty(k.Komunikaty)
                             End Using
                         End Sub)
     End Sub
@@ -150,7 +119,7 @@ Public Class BazaTests
                                                 ).Rows.Cast(Of DataRow).Where(Function(r) CStr(r("JK_XML2OPT_PZ_Mapowania_Wartosc1")) = Kod_Pliku).ToArray
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New Komunikaty
+                            Using k As New Okna
                                 Try
                                     ' Form1.9.vb:107
                                     Module_JK_Tabele.Tabela_Insert("JK_XML2OPT_PZ_Mapowania", "JK_XML2OPT_PZ_Mapowania_Format, JK_XML2OPT_PZ_Mapowania_Typ, JK_XML2OPT_PZ_Mapowania_Wartosc1, JK_XML2OPT_PZ_Mapowania_Wartosc2", Format & "," & 1 & ",N'" & Replace(Kod_Pliku, "'", "''") & "',N'" & Replace("KAWA-ARAB-1KG" & "", "'", "''") & "'", "JK_XML2OPT_PZ_Mapowania_ID", "JK_XML2OPT_PZ_Mapowania_ID", False, 0)
@@ -167,7 +136,7 @@ Public Class BazaTests
                                                                        " and JK_XML2OPT_PZ_Mapowania_Wartosc2 = '" & "KAWA-ARAB-1KG".Trim.Replace("'", "''") & "'" &
                                                                        " and JK_XML2OPT_PZ_Mapowania_Typ = " & 1, False, 0))
                                     Assert.Empty(Mapowania())
-                                    Assert.Empty(k.Lista)
+                                    Assert.Empty(k.Komunikaty)
                                 Finally
                                     Wykonaj_SQL("CDN_Demo", "DELETE FROM dbo.JK_XML2OPT_PZ_Mapowania WHERE JK_XML2OPT_PZ_Mapowania_Wartosc1 = @p0", Kod_Pliku)
                                 End Try
@@ -183,7 +152,7 @@ Public Class BazaTests
             Wykonaj_SQL("CDN_Demo", "INSERT INTO CDN.Towary (Twr_Kod, Twr_Nazwa, Twr_Opis, Twr_JM) VALUES (@p0, @p1, @p2, @p3)", Kod, "Nowa nazwa – zażółć", "Nowy opis", "SZT")
             Wykonaj_SQL("CDN_Demo2", "INSERT INTO CDN.Towary (Twr_Kod, Twr_Nazwa, Twr_Opis, Twr_JM) VALUES (@p0, @p1, @p2, @p3)", Kod, "Stara nazwa", Nothing, "SZT")
             Program.Wykonaj(Sub()
-                                Using k As New Komunikaty
+                                Using k As New Okna
                                     Dim Sql As String = Polecenia_Aktualizacji("CDN_Demo2", "Twr_Kod", Kod, {"Twr_Nazwa", "Twr_Opis"}, {"Detaliczna"})(0)
                                     Assert.Equal(1, Module_JK_Tabele.Tabela_WykonajPolecenie_Baza("CDN_Demo2", Sql, 0))
                                     Dim Wynik As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Nazwa, Twr_Opis", "CDN_Demo2.CDN.Towary", "Twr_Kod = N'" & Kod & "'")
@@ -191,7 +160,7 @@ Public Class BazaTests
                                     Assert.Equal("Nowy opis", Wynik.Rows(0)("Twr_Opis"))
                                     ' The sample's own product of the same database keeps its older name.
                                     Assert.Equal("Kawa Arabica 1kg ziarno", Module_JK_Tabele.Tabela_Select("Twr_Nazwa", "CDN_Demo2.CDN.Towary", "Twr_Kod = 'KAWA-ARAB-1KG'").Rows(0)(0))
-                                    Assert.Empty(k.Lista)
+                                    Assert.Empty(k.Komunikaty)
                                 End Using
                             End Sub)
         Finally
@@ -209,7 +178,7 @@ Public Class BazaTests
     Public Sub Bledne_polecenie_jest_zgloszone_a_nie_rzucone()
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New Komunikaty
+                            Using k As New Okna
                                 ' Form1.5.vb:85-91: the price statement as the program builds it ("set  , ...").
                                 Dim Sql_Ceny As String = Polecenia_Aktualizacji("CDN_Demo2", "Twr_Kod", "KAWA-ARAB-1KG", {"Twr_Nazwa"}, {"Detaliczna", "Zakupu"})(1)
                                 Assert.Contains("set  , ", Sql_Ceny)
@@ -218,13 +187,13 @@ Public Class BazaTests
                                 Dim Pusta As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Kod", "CDN.Towary", "Twr_Brak_Kolumny = 1")
                                 Assert.Equal(0, Pusta.Rows.Count)
 
-                                Assert.Equal(3, k.Lista.Count)
-                                Assert.Equal("Błąd wykonania polecenia w bazie CDN_Demo2", k.Lista(0).Item1)
-                                Assert.Equal("Błąd wykonania polecenia SQL", k.Lista(1).Item1)
-                                Assert.Equal("Błąd odczytu danych (CDN.Towary)", k.Lista(2).Item1)
-                                Assert.All(k.Lista, Sub(m) Assert.False(String.IsNullOrWhiteSpace(m.Item2)))
-                                Assert.Contains("JK_Brak_Tabeli", k.Lista(1).Item2, StringComparison.OrdinalIgnoreCase)
-                                Assert.Contains("Twr_Brak_Kolumny", k.Lista(2).Item2, StringComparison.OrdinalIgnoreCase)
+                                Assert.Equal(3, k.Komunikaty.Count)
+                                Assert.Equal("Błąd wykonania polecenia w bazie CDN_Demo2", k.Tytuly(0))
+                                Assert.Equal("Błąd wykonania polecenia SQL", k.Tytuly(1))
+                                Assert.Equal("Błąd odczytu danych (CDN.Towary)", k.Tytuly(2))
+                                Assert.All(k.Komunikaty, Sub(m) Assert.False(String.IsNullOrWhiteSpace(m)))
+                                Assert.Contains("JK_Brak_Tabeli", k.Komunikaty(1), StringComparison.OrdinalIgnoreCase)
+                                Assert.Contains("Twr_Brak_Kolumny", k.Komunikaty(2), StringComparison.OrdinalIgnoreCase)
                                 ' The connection stays usable after the errors.
                                 Assert.Equal(1, Module_JK_Tabele.Tabela_Select("Twr_Kod", "CDN.Towary", "Twr_Kod = 'CUKIER-1KG'").Rows.Count)
                             End Using
@@ -255,14 +224,14 @@ Public Class BazaTests
     Public Sub Funkcja_JK_EAN_x_po_Dodaj_Funkcje_SQL_JK_EANx()
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New Komunikaty
+                            Using k As New Okna
                                 ' Form1 has made it at the start (Sprawdz_Tabele); a second call finds it and does nothing.
                                 Module_JK_Tabele.Dodaj_Funkcje_SQL_JK_EANx("")
                                 Assert.Equal(1, Module_JK_Tabele.Tabela_Select("name", "sys.objects", "object_id = OBJECT_ID(N'[dbo].[JK_EAN_x]') AND type = N'FN'").Rows.Count)
                                 ' Form1.3.vb:51's column.
                                 Dim Eany As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Kod, replace(dbo.JK_EAN_x(CDN.Towary.Twr_TwrId),';','; ') AS Eany", "CDN.Towary", "Twr_Kod IN ('KAWA-ARAB-1KG', 'CUKIER-1KG', 'TRANSPORT')", "Twr_Kod")
                                 Assert.Equal({"5905550001017", "5901234123457; 5905550002014", ""}, Eany.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Eany"))))
-                                Assert.Empty(k.Lista)
+                                Assert.Empty(k.Komunikaty)
                             End Using
                         End Sub)
     End Sub

@@ -37,36 +37,16 @@ Public Class FormatyTests
     Private Shared Sub Na_Watku_Form(Czytaj As Func(Of Boolean))
         Program.Form1()
         Dim Wynik As Boolean
-        Dim Komunikaty As New List(Of String)
+        Dim Komunikaty As List(Of String) = Nothing
         Program.Wykonaj(Sub()
-                            Dim Zegar As New Windows.Forms.Timer With {.Interval = 200}
-                            AddHandler Zegar.Tick, Sub()
-                                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                           If f.GetType.Name = "Form_Komunikat" AndAlso f.Visible Then
-                                                               Komunikaty.Add(Teksty(f))
-                                                               f.Close()
-                                                           End If
-                                                       Next
-                                                   End Sub
-                            Zegar.Start()
-                            Try
+                            Using o As New Okna
                                 Wynik = Czytaj()
-                            Finally
-                                Zegar.Stop()
-                                Zegar.Dispose()
-                            End Try
+                                Komunikaty = o.Komunikaty
+                            End Using
                         End Sub)
         Assert.True(Komunikaty.Count = 0, "Komunikat parsera: " & String.Join(" / ", Komunikaty))
         Assert.True(Wynik)
     End Sub
-
-    Private Shared Function Teksty(c As Control) As String
-        Dim t As String = c.Text
-        For Each d As Control In c.Controls
-            t &= " " & Teksty(d)
-        Next
-        Return t.Trim
-    End Function
 
     ''' <summary>Reads a text format's sample as Wczytaj_PLIK does and returns the documents read.</summary>
     Private Shared Function Wczytaj(Format As String, Plik As String, Parser As Func(Of String, Boolean)) As List(Of _Dokument)
@@ -848,47 +828,30 @@ Public Class FormatyTests
         ' then shows the lines of the first document read.
         Dim Okno = Program.Form1()
         Dim Bledy As New List(Of String)
-        Program.Wykonaj(Sub()
-                            Dim Poprzedni As Integer = Okno.ComboBox_TypPliku.SelectedIndex
-                            Dim Plik As String = ""
-                            Dim Komunikaty As New List(Of String)
-                            Dim Zegar As New Windows.Forms.Timer With {.Interval = 100}
-                            AddHandler Zegar.Tick, Sub()
-                                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                                           If Not f.Visible OrElse f Is Okno Then Continue For
-                                                           Select Case f.GetType.Name
-                                                               Case "Form_Komunikat"
-                                                                   Komunikaty.Add(Teksty(f))
-                                                                   f.Close()
-                                                               Case "Form_Status", "JK_Progress"
-                                                               Case Else
-                                                                   ' The file dialog: the file is picked and the dialog closed.
-                                                                   Okno.OpenFileDialog1.FileName = Plik
-                                                                   f.Close()
-                                                           End Select
-                                                       Next
-                                                   End Sub
-                            Zegar.Start()
-                            Try
-                                For Each Nazwa In Probki.Keys
-                                    If Not Okno.ComboBox_TypPliku.Items.Contains(Nazwa) Then Continue For
-                                    Plik = Path.Combine(Folder, Probki(Nazwa))
-                                    Komunikaty.Clear()
+        Dim Poprzedni As Integer
+        Program.Wykonaj(Sub() Poprzedni = Okno.ComboBox_TypPliku.SelectedIndex)
+        Try
+            ' One format per action on the forms' thread: each file dialog is answered a second after it shows.
+            For Each Nazwa In Probki.Keys
+                Program.Wykonaj(Sub()
+                                    If Not Okno.ComboBox_TypPliku.Items.Contains(Nazwa) Then Exit Sub
                                     Okno.ComboBox_TypPliku.SelectedItem = Nazwa
-                                    Okno.Button_Wczytaj.PerformClick()
+                                    Dim Komunikaty As List(Of String)
+                                    Using o As New Okna(Path.Combine(Folder, Probki(Nazwa)))
+                                        Okno.Button_Wczytaj.PerformClick()
+                                        Komunikaty = o.Komunikaty
+                                    End Using
                                     Dim Inne = Komunikaty.Where(Function(k) Not k.Contains("Pamiętaj, że 2 x klik") AndAlso Not k.Contains("Ilość wczytanych dokumentów")).ToList
                                     Dim Pozycje = If(JK_Dokumenty.Count > 0, JK_Dokumenty(0).Pozycje, Nothing)
                                     If Inne.Count > 0 OrElse Pozycje Is Nothing OrElse Okno.DGV_Pozycje.Rows.Count <> Pozycje.Length Then
                                         Bledy.Add(Nazwa & ": " & Okno.DGV_Pozycje.Rows.Count & " w siatce " & String.Join(" / ", Inne))
                                     End If
-                                Next
-                            Finally
-                                Zegar.Stop()
-                                Zegar.Dispose()
-                                ' Choosing a format again drops the loaded documents.
-                                Okno.ComboBox_TypPliku.SelectedIndex = Poprzedni
-                            End Try
-                        End Sub)
+                                End Sub)
+            Next
+        Finally
+            ' Choosing a format again drops the loaded documents.
+            Program.Wykonaj(Sub() Okno.ComboBox_TypPliku.SelectedIndex = Poprzedni)
+        End Try
         Assert.True(Bledy.Count = 0, String.Join(" | ", Bledy))
     End Sub
 

@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports System.IO
-Imports System.Reflection
 Imports JK_Bibliotekax_4
 Imports JK_XML2OPT_PZ
 Imports Microsoft.Win32
@@ -62,82 +61,19 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>
-    ''' Answers the windows that open while a user action runs on the forms' thread: every library
-    ''' message (Form_Komunikat) is noted and closed with its first button; a window named in Gdy
-    ''' gets its action. The actions run after the timer tick (BeginInvoke), inside the window's
-    ''' modal loop; an exception in one is kept and the window is closed, so the test cannot hang.
+    ''' Runs a user's action on Form1 on the forms' thread with the windows answered (Program.Okna;
+    ''' Gdy names a window to answer), and returns what was answered. A failure inside a window's
+    ''' action fails the test.
     ''' </summary>
-    Private Class Okna_Dialogowe
-        Implements IDisposable
-
-        Public ReadOnly Komunikaty As New List(Of String)
-        Public ReadOnly Otwarte As New List(Of String)
-        Public Blad As Exception
-        Private ReadOnly Akcje As New Dictionary(Of String, Action(Of Form))
-        Private ReadOnly Obsluzone As New HashSet(Of Form)
-        Private ReadOnly Zegar As New System.Windows.Forms.Timer With {.Interval = 100}
-
-        Public Sub New()
-            AddHandler Zegar.Tick, AddressOf Tik
-            Zegar.Start()
-        End Sub
-
-        Public Sub Gdy(Nazwa As String, Akcja As Action(Of Form))
-            Akcje(Nazwa) = Akcja
-        End Sub
-
-        Private Sub Tik(sender As Object, e As EventArgs)
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                If Not f.Visible OrElse Obsluzone.Contains(f) Then Continue For
-                Dim Akcja As Action(Of Form) = Nothing
-                If f.Name = "Form_Komunikat" Then
-                    Akcja = Sub(o)
-                                Komunikaty.Add(o.Controls("Label_Tekst").Text)
-                                Kliknij(o, "Button_1")
-                            End Sub
-                ElseIf Not Akcje.TryGetValue(f.Name, Akcja) Then
-                    Continue For
-                End If
-                Obsluzone.Add(f)
-                Otwarte.Add(f.Name)
-                Dim Dialog As Form = f
-                f.BeginInvoke(New Action(Sub()
-                                             Try
-                                                 Akcja(Dialog)
-                                             Catch ex As Exception
-                                                 If IsNothing(Blad) Then Blad = ex
-                                                 If Dialog.Visible Then Dialog.DialogResult = DialogResult.Abort
-                                             End Try
-                                         End Sub))
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Zegar.Stop()
-            Zegar.Dispose()
-        End Sub
-    End Class
-
-    Private Shared Sub Kliknij(Dialog As Form, Nazwa As String)
-        CType(Dialog.Controls.Find(Nazwa, True)(0), Button).PerformClick()
-    End Sub
-
-    ''' <summary>
-    ''' Runs a user's action on Form1 on the forms' thread with the windows answered, and returns
-    ''' what was answered. A failure inside a window's action fails the test.
-    ''' </summary>
-    Private Function Jak_Uzytkownik(Akcja As Action(Of Okna_Dialogowe)) As Okna_Dialogowe
-        Dim Okna As Okna_Dialogowe = Nothing
+    Private Function Jak_Uzytkownik(Akcja As Action(Of Okna)) As Okna
+        Dim Wynik As Okna = Nothing
         Program.Wykonaj(Sub()
-                            Okna = New Okna_Dialogowe
-                            Try
-                                Akcja(Okna)
-                            Finally
-                                Okna.Dispose()
-                            End Try
+                            Using o As New Okna
+                                Wynik = o
+                                Akcja(o)
+                            End Using
                         End Sub)
-        If Not IsNothing(Okna.Blad) Then Throw New Exception("Okno: " & Okna.Blad.Message, Okna.Blad)
-        Return Okna
+        Return Wynik
     End Function
 
     ''' <summary>
@@ -149,31 +85,11 @@ Public Class ImportTests
         Okno.ComboBox_TypPliku.SelectedIndex = Okno.ComboBox_TypPliku.FindStringExact(Format)
         If Okno.ComboBox_TypPliku.SelectedIndex < 0 Then Throw New Exception("Brak formatu na liście: " & Format)
         Dim Sciezka As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "import", Plik)
-        Dim Dialog As FileDialog = Okno.OpenFileDialog1
-        Dim Zegar As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler Zegar.Tick, Sub()
-                                   Dim Formatka As Form = Pole(Dialog, "form")
-                                   If IsNothing(Formatka) OrElse Not Formatka.Visible Then Exit Sub
-                                   Zegar.Stop()
-                                   Zegar.Dispose()
-                                   CType(Pole(Dialog, "fileNameComboBox"), ComboBox).Text = Sciezka
-                                   CType(Pole(Dialog, "openSaveButton"), Button).PerformClick()
-                               End Sub
-        Zegar.Start()
-        Okno.Button_Wczytaj.PerformClick()
-        Zegar.Dispose()
+        Using New Okna(Sciezka)
+            Okno.Button_Wczytaj.PerformClick()
+        End Using
         If Okno.OpenFileDialog1.FileName <> Sciezka Then Throw New Exception("Nie wybrano pliku " & Sciezka)
     End Sub
-
-    Private Shared Function Pole(Obiekt As Object, Nazwa As String) As Object
-        Dim Typ As Type = Obiekt.GetType
-        While Not IsNothing(Typ)
-            Dim p As FieldInfo = Typ.GetField(Nazwa, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If Not IsNothing(p) Then Return p.GetValue(Obiekt)
-            Typ = Typ.BaseType
-        End While
-        Throw New MissingFieldException(Obiekt.GetType.Name, Nazwa)
-    End Function
 
     ''' <summary>The lines of the status window (the operation log) since the last file was opened.</summary>
     Private Shared Function Dziennik() As List(Of String)
@@ -283,15 +199,14 @@ Public Class ImportTests
         Dim Kody_ZD As New List(Of String)
         Jak_Uzytkownik(Sub(o)
                            Okno._Czy_Kontrola_z_ZD = True
-                           o.Gdy("Form6", Sub(f)
-                                              Dim f6 As Form6 = f
-                                              OK_Wlaczony = f6.Button_OK.Enabled
-                                              For Each w As DataGridViewRow In f6.DGV_Elem.Rows
-                                                  Kody_ZD.Add(CStr(w.Cells("DGV_Elem_TwrKod").Value))
-                                              Next
-                                              ' Deleting the order's missing lines and adding extra ones stay ticked.
-                                              If OK_Wlaczony Then f6.Button_OK.PerformClick() Else f6.Button_Przerwij_Import.PerformClick()
-                                          End Sub)
+                           o.Gdy(Of Form6)(Sub(f6)
+                                               OK_Wlaczony = f6.Button_OK.Enabled
+                                               For Each w As DataGridViewRow In f6.DGV_Elem.Rows
+                                                   Kody_ZD.Add(CStr(w.Cells("DGV_Elem_TwrKod").Value))
+                                               Next
+                                               ' Deleting the order's missing lines and adding extra ones stay ticked.
+                                               If OK_Wlaczony Then f6.Button_OK.PerformClick() Else f6.Button_Przerwij_Import.PerformClick()
+                                           End Sub)
                            Importuj("hurtpol_fv.xml", XML1)
                        End Sub)
 
@@ -316,13 +231,12 @@ Public Class ImportTests
         Dim Kontrahent As String = "", Procent As Decimal, Wierszy As Integer
         Jak_Uzytkownik(Sub(o)
                            JK_Module_XML2OPT_PZ.Wlacz_generowanie_dokumentu_sprzedazy = True
-                           o.Gdy("Form5", Sub(f)
-                                              Dim f5 As Form5 = f
-                                              Kontrahent = f5.ComboBox_KNT.Text
-                                              Procent = f5.NumericUpDown_Procent.Value
-                                              Wierszy = f5.DGV_Pozycje.Rows.Count
-                                              f5.Button_Zapisz.PerformClick()
-                                          End Sub)
+                           o.Gdy(Of Form5)(Sub(f5)
+                                               Kontrahent = f5.ComboBox_KNT.Text
+                                               Procent = f5.NumericUpDown_Procent.Value
+                                               Wierszy = f5.DGV_Pozycje.Rows.Count
+                                               f5.Button_Zapisz.PerformClick()
+                                           End Sub)
                            Importuj("elektromax_fv_2poz.xml", XML1)
                        End Sub)
 
@@ -349,12 +263,11 @@ Public Class ImportTests
         Jak_Uzytkownik(Sub(o)
                            Wczytaj("elektromax_fv.xml", XML1)
                            Okno.ComboBox_GenerujDokument.SelectedIndex = Okno.ComboBox_GenerujDokument.FindStringExact("WZ - Wydanie Zewnętrzne")
-                           o.Gdy("Form5", Sub(f)
-                                              Dim f5 As Form5 = f
-                                              Symbol = f5.Text
-                                              Kontrahent = f5.ComboBox_KNT.Text
-                                              f5.Button_Zapisz.PerformClick()
-                                          End Sub)
+                           o.Gdy(Of Form5)(Sub(f5)
+                                               Symbol = f5.Text
+                                               Kontrahent = f5.ComboBox_KNT.Text
+                                               f5.Button_Zapisz.PerformClick()
+                                           End Sub)
                            Okno.Button_ZapiszDokumeny.PerformClick()
                        End Sub)
 
@@ -404,16 +317,15 @@ Public Class ImportTests
         Dim Roznica_Herbaty As Object = Nothing
         Jak_Uzytkownik(Sub(o)
                            Wczytaj("hurtpol_fv.xml", XML1)
-                           o.Gdy("Form6", Sub(f)
-                                              Dim f6 As Form6 = f
-                                              OK_Wlaczony = f6.Button_OK.Enabled
-                                              Bez_ZD_Wlaczony = f6.Button_Zamknij.Enabled
-                                              For Each w As DataGridViewRow In f6.DGV_Elem.Rows
-                                                  Ilosci(CStr(w.Cells("DGV_Elem_TwrKod").Value)) = w.Cells("DGV_Elem_IloscJM").Value
-                                                  If CStr(w.Cells("DGV_Elem_TwrKod").Value) = "HERB-CZARNA-100" Then Roznica_Herbaty = w.Cells("DGV_Elem_Roznica_Cen").Value
-                                              Next
-                                              f6.Button_Przerwij_Import.PerformClick()
-                                          End Sub)
+                           o.Gdy(Of Form6)(Sub(f6)
+                                               OK_Wlaczony = f6.Button_OK.Enabled
+                                               Bez_ZD_Wlaczony = f6.Button_Zamknij.Enabled
+                                               For Each w As DataGridViewRow In f6.DGV_Elem.Rows
+                                                   Ilosci(CStr(w.Cells("DGV_Elem_TwrKod").Value)) = w.Cells("DGV_Elem_IloscJM").Value
+                                                   If CStr(w.Cells("DGV_Elem_TwrKod").Value) = "HERB-CZARNA-100" Then Roznica_Herbaty = w.Cells("DGV_Elem_Roznica_Cen").Value
+                                               Next
+                                               f6.Button_Przerwij_Import.PerformClick()
+                                           End Sub)
                            Okno.Button_Porownaj_z_ZD.PerformClick()
                        End Sub)
 

@@ -43,7 +43,7 @@ Public Class OptimaTests
         Dim TrNID As Integer = 0
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New BazaTests.Komunikaty
+                            Using k As New Okna
                                 Try
                                     Assert.True(Zaloguj())
                                     JK_OPT_Sesja = JK_OPT_Login.CreateSession()
@@ -92,7 +92,7 @@ Public Class OptimaTests
                                                  {CStr(P1("TrE_TwrKod")), CStr(P1("TrE_JM")), Liczba(P1("TrE_IloscJM")), Liczba(P1("TrE_Ilosc")), Liczba(P1("TrE_CenaT")), Liczba(P1("TrE_Stawka")), Liczba(P1("TrE_WartoscNetto"))})
                                     Assert.Equal({"HERB-CZARNA-100", "SZT", "10", "10", "9.8", "5", "98"},
                                                  {CStr(P2("TrE_TwrKod")), CStr(P2("TrE_JM")), Liczba(P2("TrE_IloscJM")), Liczba(P2("TrE_Ilosc")), Liczba(P2("TrE_CenaT")), Liczba(P2("TrE_Stawka")), Liczba(P2("TrE_WartoscNetto"))})
-                                    Assert.Empty(k.Lista)
+                                    Assert.Empty(k.Komunikaty)
                                 Finally
                                     If TrNID <> 0 Then Usun_Dokument(TrNID)
                                 End Try
@@ -108,7 +108,7 @@ Public Class OptimaTests
         Dim pom_TrnID As Integer = 0
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New BazaTests.Komunikaty
+                            Using k As New Okna
                                 Try
                                     pom_TrnID = CInt(Module_JK_Tabele.Tabela_Select("TrN_TrNID", "CDN.TraNag", "TrN_NumerPelny = 'ZD/1/2025' AND TrN_TypDokumentu = 309").Rows(0)(0))
                                     Assert.True(Zaloguj())
@@ -148,7 +148,7 @@ Public Class OptimaTests
                                     Assert.Equal(1, CInt(Module_JK_Tabele.Tabela_Select("TrN_ZwroconoCalaIlosc", "CDN.TraNag", "TrN_TrNID = " & pom_TrnID).Rows(0)(0)))
                                     ' The ZD itself is unchanged.
                                     Assert.Equal(3, Kody_Pozycji(pom_TrnID).Length)
-                                    Assert.Empty(k.Lista)
+                                    Assert.Empty(k.Komunikaty)
                                 Finally
                                     If JK_Dokument_PZ_TrnID <> 0 Then Usun_Dokument(JK_Dokument_PZ_TrnID)
                                     If pom_TrnID <> 0 Then BazaTests.Wykonaj_SQL("CDN_Demo", "UPDATE CDN.TraNag SET TrN_ZwroconoCalaIlosc = 0 WHERE TrN_TrNID = @p0", pom_TrnID)
@@ -164,7 +164,7 @@ Public Class OptimaTests
         Dim EAN As String = "590" & (DateTime.Now.Ticks Mod 10000000000L).ToString("0000000000")
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New BazaTests.Komunikaty
+                            Using k As New Okna
                                 Try
                                     Assert.True(Zaloguj())
                                     JK_OPT_Sesja = JK_OPT_Login.CreateSession
@@ -208,7 +208,7 @@ Public Class OptimaTests
                                     Assert.Equal(1, Eany.Rows.Count)
                                     Assert.Equal(EAN, Eany.Rows(0)("TwE_EAN"))
                                     Assert.Equal("OPAK", Eany.Rows(0)("TwE_JM"))
-                                    Assert.Empty(k.Lista)
+                                    Assert.Empty(k.Komunikaty)
                                 Finally
                                     BazaTests.Wykonaj_SQL("CDN_Demo", "DELETE FROM CDN.TwrEan WHERE TwE_TwrId IN (SELECT Twr_TwrId FROM CDN.Towary WHERE Twr_Kod = @p0)", Kod)
                                     BazaTests.Wykonaj_SQL("CDN_Demo", "DELETE FROM CDN.Towary WHERE Twr_Kod = @p0", Kod)
@@ -228,7 +228,7 @@ Public Class OptimaTests
         Dim Cyfry As String = (DateTime.Now.Ticks Mod 10000000000L).ToString("0000000000")
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New BazaTests.Komunikaty
+                            Using k As New Okna
                                 Try
                                     Assert.True(Zaloguj())
                                     JK_OPT_Sesja = JK_OPT_Login.CreateSession()
@@ -263,7 +263,7 @@ Public Class OptimaTests
                                                                                                     JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum.Stworz_Nowego, Nie_Tworz, True)
                                     Assert.Equal(Nowy.ID, Ponownie.ID)
                                     Assert.Equal(Przed + 1, Liczba_Kontrahentow())
-                                    Assert.Empty(k.Lista)
+                                    Assert.Empty(k.Komunikaty)
                                 Finally
                                     BazaTests.Wykonaj_SQL("CDN_Demo", "DELETE FROM CDN.Kontrahenci WHERE Knt_Kod IN (@p0, @p1)", Kod, Kod & "-X")
                                 End Try
@@ -281,15 +281,15 @@ Public Class OptimaTests
         Dim Kod As String = BazaTests.Nowy_Kod("BT-DUP-")
         Program.Form1()
         Program.Wykonaj(Sub()
-                            Using k As New BazaTests.Komunikaty
+                            Using k As New Okna
                                 Dim Combo As New ComboBox
                                 Combo.Items.Add(New JK_Wielofirmowosc_Module.Baza_Item With {.Akronim = "BRAK", .Value = "CDN_Brak_Takiej_Bazy"})
                                 Combo.SelectedIndex = 0
                                 Dim Login As Object = Nothing
                                 Assert.False(JK_CDN_Logowanie_OPT("KB;HA", Combo, New CDNBase.Application, Login, False, Nothing, False))
                                 Assert.Null(Login)
-                                Assert.Single(k.Lista)
-                                Assert.Equal("Błąd logowania do Optimy", k.Lista(0).Item1)
+                                Assert.Single(k.Komunikaty)
+                                Assert.Equal("Błąd logowania do Optimy", k.Tytuly(0))
 
                                 Assert.True(Zaloguj())
                                 JK_OPT_Sesja = JK_OPT_Login.CreateSession()
@@ -304,7 +304,7 @@ Public Class OptimaTests
                                 Dim Dok As CDNHlmn.DokumentHaMag = JK_OPT_Sesja.CreateObject("CDN.DokumentyHaMag").AddNew
                                 Dim Element As CDNHlmn.ElementHaMag = Dok.Elementy.AddNew
                                 Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() Element.TowarKod = Kod)
-                                Assert.Single(k.Lista)
+                                Assert.Single(k.Komunikaty)
                             End Using
                         End Sub)
     End Sub

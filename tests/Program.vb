@@ -84,4 +84,108 @@ Public Module Program
     End Function
     Private Uruchomiony As Boolean
 
+    ''' <summary>
+    ''' Answers the modal windows a job opens, as a user would; create and dispose it on the forms'
+    ''' thread. Each library message (a Form named Form_Komunikat; its type is not public) is noted
+    ''' and closed with the button Odpowiedz picks (Button_1..Button_3; the first when that button is
+    ''' not there). Mono's file dialog (System.Windows.Forms.CommonDialog+DialogForm) gets Plik in its
+    ''' file name box and is accepted, or is cancelled when Plik is Nothing, once it has been visible a
+    ''' second (it lists the folder on a thread of its own, which fails when the dialog is gone first).
+    ''' Form1 and other windows are left to the test (Gdy). Answers run after the timer tick, inside
+    ''' the window's modal loop; a failure closes the window and is thrown by Dispose. Of the Okna
+    ''' alive, the latest made answers.
+    ''' </summary>
+    Public NotInheritable Class Okna
+        Implements IDisposable
+
+        Private Shared ReadOnly Aktywne As New List(Of Okna)
+        Public ReadOnly Komunikaty As New List(Of String)
+        ''' <summary>The messages' titles, in the order of Komunikaty.</summary>
+        Public ReadOnly Tytuly As New List(Of String)
+        Public Odpowiedz As Func(Of String, Integer) = Function(Tekst) 1
+        Private ReadOnly Plik As String
+        Private Inne As Func(Of Form, Boolean)
+        Private ReadOnly Obsluzone As New HashSet(Of Form)
+        Private ReadOnly Widziane As New Dictionary(Of Form, Date)
+        Private ReadOnly Zegar As New System.Windows.Forms.Timer With {.Interval = 100}
+        Private Blad As Exception
+
+        Public Sub New(Optional Plik As String = Nothing)
+            Me.Plik = Plik
+            Aktywne.Add(Me)
+            AddHandler Zegar.Tick, AddressOf Tik
+            Zegar.Start()
+        End Sub
+
+        ''' <summary>A window of type T gets Akcja, once Gotowe (when given) finds it ready.</summary>
+        Public Sub Gdy(Of T As Form)(Akcja As Action(Of T), Optional Gotowe As Func(Of T, Boolean) = Nothing)
+            Inne = Function(f)
+                       Dim w As T = TryCast(f, T)
+                       If w Is Nothing OrElse (Gotowe IsNot Nothing AndAlso Not Gotowe(w)) Then Return False
+                       Akcja(w)
+                       Return True
+                   End Function
+        End Sub
+
+        Private Sub Tik(sender As Object, e As EventArgs)
+            If Aktywne.LastOrDefault IsNot Me Then Exit Sub
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                If Not f.Visible Then
+                    ' Mono shows the same file dialog form again for the next file.
+                    Obsluzone.Remove(f)
+                    Widziane.Remove(f)
+                    Continue For
+                End If
+                If TypeOf f Is JK_XML2OPT_PZ.Form1 OrElse Obsluzone.Contains(f) Then Continue For
+                Dim Akcja As Func(Of Form, Boolean) = Inne
+                If f.Name = "Form_Komunikat" Then
+                    Akcja = AddressOf Komunikat
+                ElseIf f.GetType.FullName = "System.Windows.Forms.CommonDialog+DialogForm" Then
+                    If Not Widziane.ContainsKey(f) Then Widziane(f) = Date.Now
+                    If Date.Now - Widziane(f) < TimeSpan.FromSeconds(1) Then Continue For
+                    Akcja = AddressOf Wybierz_Plik
+                End If
+                If Akcja Is Nothing Then Continue For
+                Obsluzone.Add(f)
+                f.BeginInvoke(New Action(Sub()
+                                             Try
+                                                 If f.Visible AndAlso Not Akcja(f) Then Obsluzone.Remove(f)
+                                             Catch ex As Exception
+                                                 If Blad Is Nothing Then Blad = ex
+                                                 If f.Modal Then f.DialogResult = DialogResult.Cancel Else f.Close()
+                                             End Try
+                                         End Sub))
+            Next
+        End Sub
+
+        Private Function Komunikat(f As Form) As Boolean
+            Dim Tekst As String = f.Controls("Label_Tekst").Text
+            Komunikaty.Add(Tekst)
+            Tytuly.Add(f.Text)
+            CType(If(f.Controls("Button_" & Odpowiedz(Tekst)), f.Controls("Button_1")), Button).PerformClick()
+            Return True
+        End Function
+
+        Private Function Wybierz_Plik(f As Form) As Boolean
+            If Plik Is Nothing Then
+                CType(f.CancelButton, IButtonControl).PerformClick()
+                Return True
+            End If
+            ' A file still selected in the list (the one opened before) would win over the typed name.
+            For Each Lista As ListView In f.Controls.OfType(Of ListView)
+                Lista.SelectedItems.Clear()
+            Next
+            f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = Plik
+            CType(If(f.AcceptButton, f.Controls.OfType(Of Button).First(Function(b) b.Text = "Open")), IButtonControl).PerformClick()
+            Return True
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Zegar.Dispose()
+            Aktywne.Remove(Me)
+            If Blad IsNot Nothing Then Throw New Exception("Answering a window failed: " & Blad.Message, Blad)
+        End Sub
+
+    End Class
+
 End Module

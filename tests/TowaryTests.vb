@@ -21,67 +21,6 @@ Public Class TowaryTests
         Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "towary", Nazwa)
     End Function
 
-    Private Shared Function Pole(Obiekt As Object, Typ As Type, Nazwa As String) As Object
-        Return Typ.GetField(Nazwa, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Obiekt)
-    End Function
-
-    Private Shared Sub Kliknij(Okno As Form, Nazwa As String)
-        CType(Okno.Controls.Find(Nazwa, True)(0), Button).PerformClick()
-    End Sub
-
-    ''' <summary>
-    ''' Answers every window that becomes visible while it lives (each window once), on the forms'
-    ''' thread. An exception of Odpowiedz closes that window and is rethrown by Dispose.
-    ''' </summary>
-    Private Class Odpowiadacz
-        Implements IDisposable
-        Private ReadOnly Zegar As New Timer With {.Interval = 100}
-        Private ReadOnly Obsluzone As New HashSet(Of Form)
-        Private ReadOnly Widziane As New Dictionary(Of Form, Date)
-        Private Blad As Exception
-
-        Public Sub New(Odpowiedz As Action(Of Form))
-            AddHandler Zegar.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If f.Visible AndAlso Not TypeOf f Is Form1 AndAlso Not Obsluzone.Contains(f) AndAlso Gotowe(f) AndAlso Obsluzone.Add(f) Then
-                                               Try
-                                                   Odpowiedz(f)
-                                               Catch ex As Exception
-                                                   If Blad Is Nothing Then Blad = ex
-                                                   ' A window left open would keep the test waiting.
-                                                   If f.Modal Then f.DialogResult = DialogResult.Cancel Else f.Close()
-                                               End Try
-                                           End If
-                                       Next
-                                   End Sub
-            Zegar.Start()
-        End Sub
-
-        ''' <summary>
-        ''' Form31 pumps messages while it loads and is visible by then; it is ready once its grid is
-        ''' set up, the last step of its Load. The file dialog is ready a second after it shows.
-        ''' </summary>
-        Private Function Gotowe(f As Form) As Boolean
-            If Not Widziane.ContainsKey(f) Then Widziane.Add(f, Date.Now)
-            If TypeOf f Is Form31 Then Return CType(f, Form31).GridController IsNot Nothing
-            ' Mono's file dialog lists the folder on a thread of its own, which fails when the
-            ' dialog is gone before the list is shown.
-            If f.GetType.FullName = "System.Windows.Forms.CommonDialog+DialogForm" Then Return Date.Now - Widziane(f) > TimeSpan.FromSeconds(1)
-            Return True
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Zegar.Stop()
-            Zegar.Dispose()
-            If Blad IsNot Nothing Then Throw New Exception("Odpowiedź na okno: " & Blad.Message, Blad)
-        End Sub
-    End Class
-
-    ''' <summary>Text of a library message window.</summary>
-    Private Shared Function Tekst_Komunikatu(Okno As Form) As String
-        Return Okno.Controls.Find("Label_Tekst", True)(0).Text
-    End Function
-
     ''' <summary>
     ''' On the forms' thread: chooses the format and opens the file through Form1's open-file
     ''' dialog, as a user does, and closes the reminder shown after loading.
@@ -89,20 +28,10 @@ Public Class TowaryTests
     Private Shared Sub Wczytaj_Plik(f As Form1, Format As String, Nazwa As String)
         f.ComboBox_TypPliku.SelectedItem = Format
         Assert.Equal(Format, f.ComboBox_TypPliku.Text)
-        Dim Dialog As OpenFileDialog = f.OpenFileDialog1
-        Dim Komunikaty As New List(Of String)
-        Using New Odpowiadacz(Sub(o)
-                                  If o Is Pole(Dialog, GetType(CommonDialog), "form") Then
-                                      ' A file still selected in the list (the one opened before) would win over the typed name.
-                                      CType(Pole(Dialog, GetType(FileDialog), "mwfFileView"), ListView).SelectedItems.Clear()
-                                      CType(Pole(Dialog, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = Plik(Nazwa)
-                                      CType(Pole(Dialog, GetType(FileDialog), "openSaveButton"), Button).PerformClick()
-                                  ElseIf o.Name = "Form_Komunikat" Then
-                                      Komunikaty.Add(Tekst_Komunikatu(o))
-                                      Kliknij(o, "Button_1")
-                                  End If
-                              End Sub)
+        Dim Komunikaty As List(Of String)
+        Using o As New Okna(Plik(Nazwa))
             f.Button_Wczytaj.PerformClick()
+            Komunikaty = o.Komunikaty
         End Using
         ' Only the reminder about double clicks follows a load (after the count of documents, when several).
         Assert.True(Komunikaty.Count > 0 AndAlso Komunikaty.Last.Contains("2 x klik") AndAlso
@@ -164,21 +93,15 @@ Public Class TowaryTests
     ''' <summary>
     ''' Runs Akcja (the click that opens a dialog) while answering the windows it opens: a window
     ''' of type T gets Ustaw; every library message is kept and closed with its first button.
-    ''' Returns the messages.
+    ''' Returns the messages. Form31 pumps messages while it loads and is visible by then; it is
+    ''' ready once its grid is set up, the last step of its Load.
     ''' </summary>
     Private Shared Function Z_Oknami(Of T As Form)(Akcja As Action, Ustaw As Action(Of T)) As List(Of String)
-        Dim Komunikaty As New List(Of String)
-        Using New Odpowiadacz(Sub(o)
-                                  If TypeOf o Is T Then
-                                      Ustaw(CType(o, T))
-                                  ElseIf o.Name = "Form_Komunikat" Then
-                                      Komunikaty.Add(Tekst_Komunikatu(o))
-                                      Kliknij(o, "Button_1")
-                                  End If
-                              End Sub)
+        Using o As New Okna()
+            o.Gdy(Ustaw, Function(w) Not TypeOf w Is Form31 OrElse CType(CObj(w), Form31).GridController IsNot Nothing)
             Akcja()
+            Return o.Komunikaty
         End Using
-        Return Komunikaty
     End Function
 
     ''' <summary>Presses OK of Form3, then Cancel when the dialog did not close (so that a failure shows in the asserts).</summary>
@@ -431,28 +354,24 @@ Public Class TowaryTests
                                 Wczytaj_Plik(f, Format_AR, "import_dwa.xml")
                                 Assert.Equal(2, JK_Module_XML2OPT_PZ.JK_Dokumenty.Count)
 
-                                Dim Komunikaty As New List(Of String)
+                                Dim Komunikaty As List(Of String)
                                 Dim Listy As New List(Of Integer)
-                                Using New Odpowiadacz(Sub(o)
-                                                          If TypeOf o Is Form31 Then
-                                                              Dim f31 As Form31 = CType(o, Form31)
-                                                              Listy.Add(f31.DGV_Towary.Rows.Count)
-                                                              If f31.DGV_Towary.Rows.Count = 0 Then
-                                                                  f31.Button_Zamknij.PerformClick()
-                                                              Else
-                                                                  Zaznacz_Wszystkie(f31.DGV_Towary)
-                                                                  f31.JK_CheckBox12.Checked = True
-                                                                  f31.ComboBox_JM.SelectedValue = "SZT"
-                                                                  f31.Button_Zapisz.PerformClick()
-                                                                  If f31.DialogResult = DialogResult.None Then f31.Button_Zamknij.PerformClick()
-                                                              End If
-                                                          ElseIf o.Name = "Form_Komunikat" Then
-                                                              ' "Wszystkie", "Tak, zakładaj towary", and OK for the demo notice.
-                                                              Komunikaty.Add(Tekst_Komunikatu(o))
-                                                              Kliknij(o, "Button_1")
-                                                          End If
-                                                      End Sub)
+                                Using o As New Okna()
+                                    ' "Wszystkie", "Tak, zakładaj towary", and OK for the demo notice: the first button.
+                                    o.Gdy(Of Form31)(Sub(f31)
+                                                         Listy.Add(f31.DGV_Towary.Rows.Count)
+                                                         If f31.DGV_Towary.Rows.Count = 0 Then
+                                                             f31.Button_Zamknij.PerformClick()
+                                                         Else
+                                                             Zaznacz_Wszystkie(f31.DGV_Towary)
+                                                             f31.JK_CheckBox12.Checked = True
+                                                             f31.ComboBox_JM.SelectedValue = "SZT"
+                                                             f31.Button_Zapisz.PerformClick()
+                                                             If f31.DialogResult = DialogResult.None Then f31.Button_Zamknij.PerformClick()
+                                                         End If
+                                                     End Sub, Function(f31) f31.GridController IsNot Nothing)
                                     f.Button_Zapisz.PerformClick()
+                                    Komunikaty = o.Komunikaty
                                 End Using
 
                                 Assert.Contains(Komunikaty, Function(k) k.Contains("Czy zakładać automatycznie brakujące towary?"))
