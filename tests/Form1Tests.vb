@@ -6,7 +6,7 @@ Imports JK_Bibliotekax_4
 Imports JK_XML2OPT_PZ
 
 ''' <summary>
-''' Issue 8: the main window's jobs 2-12, 21 and 22 (JOBS.md 1.2), each driven on the window the
+''' The main window's jobs, each driven on the window the
 ''' program starts (Program.Form1) as a user drives it, against the stand-in with the sample company
 ''' and the files of tests/data/form1; then the rules Dekodowanie_Dokumentu decodes a document by.
 ''' </summary>

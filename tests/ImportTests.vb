@@ -5,7 +5,7 @@ Imports JK_XML2OPT_PZ
 Imports Microsoft.Win32
 
 ''' <summary>
-''' Issue 9: the import into Optima (JOBS.md 1.2 jobs 18-20), run through Form1 as the program
+''' The import into Optima, run through Form1 as the program
 ''' starts it, against the stand-ins and the sample company CDN_Demo (supplier HURTPOL with the
 ''' approved order ZD/1/2025; ELEKTROMAX without orders). Files: tests/data/import. Each test reads
 ''' back what it saved from CDN.TraNag / CDN.TraElem; settings it changes are put back afterwards.
@@ -348,7 +348,7 @@ Public Class ImportTests
         Dim Okna = Jak_Uzytkownik(Sub(o)
                                       Wczytaj("elektromax_fv.xml", XML1)
                                       ' The rule reads Naglowek.NrDokumentu, which the XML parsers leave
-                                      ' empty (they fill NumerObcy, JOBS.md G8); the number is put there
+                                      ' empty (they fill NumerObcy); the number is put there
                                       ' as the one parser that fills it does.
                                       Dim d = JK_Module_XML2OPT_PZ.JK_Dokumenty(0)
                                       d.Naglowek.NrDokumentu = d.Naglowek.NumerObcy

@@ -3,7 +3,7 @@ Imports JK_Bibliotekax_4
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The library's settings, mapping rules, text helpers, Excel reader and company list (issue 5).
+''' The library's settings, mapping rules, text helpers, Excel reader and company list.
 ''' Settings written here use keys of their own and are removed again.
 ''' </summary>
 Public Class LibDaneTests

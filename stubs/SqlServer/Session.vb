@@ -1,6 +1,6 @@
 ' Stand-in for Microsoft SQL Server (the database under Comarch Optima), part 2 of 3:
 ' one client connection. Speaks the part of TDS 7.4 that Mono's System.Data.SqlClient uses
-' (/work/shared/TDS-FACTS.md) and runs every statement in PostgreSQL through Npgsql.
+' and runs every statement in PostgreSQL through Npgsql.
 Imports System.Collections.Concurrent
 Imports System.IO
 Imports System.Net.Sockets

@@ -1,6 +1,6 @@
 ' Stand-in for Microsoft SQL Server (the database under Comarch Optima), part 1 of 3:
 ' turns the T-SQL that the program, its library and the Optima stand-in send into PostgreSQL.
-' Only the constructs listed in /work/shared/HOSTS.md 3.3 (and the library's CREATE FUNCTION /
+' Only the constructs the project's SQL uses (and the library's CREATE FUNCTION /
 ' CREATE TABLE / SCOPE_IDENTITY) are handled; anything else is passed on and may fail in PostgreSQL.
 Imports System.Text
 Imports System.Text.RegularExpressions
