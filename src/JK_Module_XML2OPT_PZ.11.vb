@@ -37,7 +37,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     End If
 
                     ' An object without a FieldName is not read as a value. Only its children are
-                    ' searched.
+                    ' searched, by the call below.
                     If Not FieldName.Trim = "" Then
 
                         Dim ObjectName As String = ""
@@ -122,8 +122,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                         JK_Bibliotekax_4.Module_JK_Funkcje.oo()
 
-                    Else
-                        If pom1.HasChildNodes Then RAYAN_pom(pom1, FieldName)
                     End If
 
                 End If
@@ -251,11 +249,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 PZ.JM = JK_Bibliotekax_4.JK_Form_Mapowanie_Module.Oddaj_Mapowanie_JM(ln(8).Trim, DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
 
                 ' Header totals add to whatever JK_Dokument already holds, so they must start at
-                ' zero. VAT uses the fixed factor 0.23, e.g. 2 x 10,00 adds 20,00 net, 4,60 VAT
+                ' zero. VAT uses the line's rate, e.g. 2 x 10,00 at 23 adds 20,00 net, 4,60 VAT
                 ' and 24,60 gross.
                 JK_Dokument.Naglowek.RazemNetto += PZ.Ilosc * PZ.Cena
-                JK_Dokument.Naglowek.RazemVAT += PZ.Ilosc * PZ.Cena * 0.23
-                JK_Dokument.Naglowek.RazemBrutto += (PZ.Ilosc * PZ.Cena + PZ.Ilosc * PZ.Cena * 0.23)
+                JK_Dokument.Naglowek.RazemVAT += PZ.Ilosc * PZ.Cena * (CDbl(PZ.StawkaVAT) / 100)
+                JK_Dokument.Naglowek.RazemBrutto += (PZ.Ilosc * PZ.Cena + PZ.Ilosc * PZ.Cena * (CDbl(PZ.StawkaVAT) / 100))
 
                 JK_Dokument.DodajPozycje(PZ)
                 Pom = True

@@ -21,15 +21,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
             doc.LoadXml(dok)
 
             Try
-                ' Only element nodes are walked, so the XML declaration and comments at document
-                ' level are skipped.
+                ' Only element nodes are walked, so the XML declaration and comments are
+                ' skipped.
                 For Each zbior As Object In doc
                     If TypeOf zbior Is XmlElement Then
-                        For Each p1 As XmlElement In zbior
+                        For Each p1 As XmlElement In zbior.SelectNodes("*")
                             ' Section names are compared case-insensitively, and only direct
                             ' children of the root element are checked.
                             If p1.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each P1_1 As XmlElement In p1
+                                For Each P1_1 As XmlElement In p1.SelectNodes("*")
                                     Select Case P1_1.Name.ToUpper
                                         Case "TotalNetAmount".ToUpper
                                             ' Amounts are kept as text with a comma decimal
@@ -45,7 +45,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If p1.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each P1_1 As XmlElement In p1
+                                For Each P1_1 As XmlElement In p1.SelectNodes("*")
                                     Select Case P1_1.Name.ToUpper.ToString
                                         Case "InvoiceDate".ToUpper
                                             JK_Dokument.Naglowek.DataWystawienia = P1_1.InnerText.Trim
@@ -61,9 +61,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If p1.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each p1_1 As XmlElement In p1
+                                For Each p1_1 As XmlElement In p1.SelectNodes("*")
                                     If p1_1.Name.ToUpper = "Seller".ToUpper Then
-                                        For Each p1_1_1 As XmlElement In p1_1
+                                        For Each p1_1_1 As XmlElement In p1_1.SelectNodes("*")
                                             Select Case p1_1_1.Name.ToUpper
                                                 Case "Name".ToUpper
                                                     JK_Dokument.Naglowek.Podmiot.Nazwa = p1_1_1.InnerText.Trim
@@ -86,16 +86,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If p1.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each p1_1 As XmlElement In p1
+                                For Each p1_1 As XmlElement In p1.SelectNodes("*")
                                     If p1_1.Name.ToUpper = "Line".ToUpper Then
-                                        For Each p1_1_2 As XmlElement In p1_1
+                                        For Each p1_1_2 As XmlElement In p1_1.SelectNodes("*")
                                             If p1_1_2.Name.ToUpper = "Line-Item".ToUpper Then
                                                 ' Cleared for each Line-Item so fields missing from
                                                 ' this item are not carried over from the previous
                                                 ' one.
                                                 Pozycja_XML = Nothing
 
-                                                For Each P1_1_2_1 As XmlElement In p1_1_2
+                                                For Each P1_1_2_1 As XmlElement In p1_1_2.SelectNodes("*")
                                                     Select Case P1_1_2_1.Name.ToUpper
                                                         Case "SupplierItemCode".ToUpper
                                                             Pozycja_XML.KodTowaru = P1_1_2_1.InnerText.Trim

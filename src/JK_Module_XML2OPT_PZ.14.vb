@@ -30,16 +30,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
             Try
 
-                ' Only element nodes are processed, so the XML declaration and comments at
-                ' document level are skipped and only the root's children are read.
+                ' Only element nodes are processed, so the XML declaration and comments are
+                ' skipped and only the root's children are read.
                 For Each element As Object In doc
                     If TypeOf element Is XmlElement Then
 
-                        For Each el As XmlElement In element
+                        For Each el As XmlElement In element.SelectNodes("*")
 
                             ' Tag names are compared in upper case, so matching ignores case.
                             If el.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each item As XmlElement In el
+                                For Each item As XmlElement In el.SelectNodes("*")
                                     Select Case item.Name.ToUpper
                                         ' The dot is swapped for a comma because CDbl follows the
                                         ' current culture, which must use a decimal comma. For
@@ -51,7 +51,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If el.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each item As XmlElement In el
+                                For Each item As XmlElement In el.SelectNodes("*")
                                     Select Case item.Name.ToUpper
                                         ' CDate also follows the current culture, so the date text
                                         ' must be in a format that culture accepts.
@@ -68,12 +68,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             If el.Name.ToUpper = "Invoice-Parties".ToUpper Then
 
-                                For Each el2 As XmlElement In el
+                                For Each el2 As XmlElement In el.SelectNodes("*")
 
                                     If el2.Name.ToUpper = "Seller".ToUpper Then
 
 
-                                        For Each item As XmlElement In el2
+                                        For Each item As XmlElement In el2.SelectNodes("*")
                                             Select Case item.Name.ToUpper
                                                 Case "Name".ToUpper : JK_Dokument.Naglowek.Podmiot.Nazwa = item.InnerText.Trim
                                                 Case "StreetAndNumber".ToUpper : JK_Dokument.Naglowek.Podmiot.Adres = item.InnerText.Trim
@@ -91,11 +91,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             If el.Name.ToUpper = "Invoice-Lines".ToUpper Then
 
-                                For Each el2 As XmlElement In el
+                                For Each el2 As XmlElement In el.SelectNodes("*")
                                     If el2.Name.ToUpper = "Line".ToUpper Then
 
 
-                                        For Each el3 As XmlElement In el2
+                                        For Each el3 As XmlElement In el2.SelectNodes("*")
                                             ''Ilość składników pozycji
                                             ''InnerText - zwraca wartość - najczęściej "tekst"
                                             If el3.Name.ToUpper = "Line-Item".ToUpper Then
@@ -103,7 +103,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                 ' any tag that is missing leaves its field at the
                                                 ' default value.
                                                 Dim poz As New InvoiceLine
-                                                For Each item As XmlElement In el3
+                                                For Each item As XmlElement In el3.SelectNodes("*")
                                                     Select Case True
                                                         Case item.Name.ToUpper = "SupplierItemCode".ToUpper : poz.KodTowaru = item.InnerText.Trim
                                                         Case item.Name.ToUpper = "ItemDescription".ToUpper : poz.Nazwa = item.InnerText.Trim

@@ -92,7 +92,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                             ElseIf l.Name = "Notices" Then
                                                 For Each Abc As XmlElement In l
                                                     If Abc.Name = "Notice" Then
-                                                        wiersz.Opis = l.InnerText.Trim()
+                                                        wiersz.Opis = Abc.InnerText.Trim()
                                                     Else : oo()
                                                     End If
                                                 Next

@@ -32,14 +32,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
          XMLDoc1.LoadXml(dok) 'Wczytanie XML 
          Try
             For Each xn0 As Object In XMLDoc1
-               ' Only the root element is walked, so the XML declaration and top-level comments
-               ' are skipped.
+               ' Only elements are walked, here and in every section (SelectNodes("*")), so the
+               ' XML declaration and comments are skipped.
                If TypeOf (xn0) Is Xml.XmlElement Then
-                  For Each x0 As Xml.XmlElement In xn0
+                  For Each x0 As Xml.XmlElement In xn0.SelectNodes("*")
                      ' Element names are compared in upper case, so their letter case in the file
                      ' does not matter.
                      If (x0.Name.ToUpper = "Invoice-Summary".ToUpper) Then
-                        For Each x21 As Xml.XmlElement In x0
+                        For Each x21 As Xml.XmlElement In x0.SelectNodes("*")
                            Select Case x21.Name.ToUpper
                               Case "TotalNetAmount".ToUpper
                                  ' The decimal point becomes a comma, so "1234.56" is stored as
@@ -53,7 +53,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         Next
                      End If
                      If (x0.Name.ToUpper = "Invoice-Header".ToUpper) Then
-                        For Each x21 As Xml.XmlElement In x0
+                        For Each x21 As Xml.XmlElement In x0.SelectNodes("*")
                            Select Case x21.Name.ToUpper
                               Case "InvoiceDate".ToUpper
                                  JK_Dokument.Naglowek.DataWystawienia = x21.InnerText.Trim
@@ -70,9 +70,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         Next
                      End If
                      If (x0.Name.ToUpper = "Invoice-Parties".ToUpper) Then
-                        For Each x11 As Xml.XmlElement In x0
+                        For Each x11 As Xml.XmlElement In x0.SelectNodes("*")
                            If (x11.Name.ToUpper = "Seller".ToUpper) Then
-                              For Each x21 As Xml.XmlElement In x11
+                              For Each x21 As Xml.XmlElement In x11.SelectNodes("*")
                                  Select Case x21.Name.ToUpper
                                     Case "SellerName_1".ToUpper
                                        JK_Dokument.Naglowek.Podmiot.Nazwa = x21.InnerText.Trim
@@ -96,14 +96,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
                      End If
 
                      If (x0.Name.ToUpper = "Invoice-Lines".ToUpper) Then
-                        For Each x11 As Xml.XmlElement In x0
+                        For Each x11 As Xml.XmlElement In x0.SelectNodes("*")
                            If (x11.Name.ToUpper = "Line".ToUpper) Then
-                              For Each x21 As Xml.XmlElement In x11
+                              For Each x21 As Xml.XmlElement In x11.SelectNodes("*")
                                  If (x21.Name.ToUpper = "Line-Item".ToUpper) Then
                                     ' A new line object is made for each Line-Item. Elements
                                     ' absent from the file keep the object's defaults.
                                     Dim Poz As New InvoiceLine
-                                    For Each x31 As Xml.XmlElement In x21
+                                    For Each x31 As Xml.XmlElement In x21.SelectNodes("*")
                                        Select Case x31.Name.ToUpper
                                           Case "BuyerPartNumber".ToUpper
                                              Poz.KodTowaru = x31.InnerText.Trim

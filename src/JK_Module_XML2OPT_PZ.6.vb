@@ -22,15 +22,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 ' JK_Dokumenty once.
                 For Each Dokument As Object In m_xmld
                     If TypeOf Dokument Is XmlElement Then
-                        ' The loop variable is typed XmlElement, so every child node must be an
-                        ' element. A text or comment node here throws, and the inner handler
-                        ' reports it as a data decoding error.
-                        For Each e As XmlElement In CType(Dokument, IEnumerable)
+                        ' Only the element children are taken, here and in every section, so a
+                        ' text or comment node among them is skipped.
+                        For Each e As XmlElement In CType(Dokument, XmlElement).SelectNodes("*")
                             ' Element names are compared case-insensitively by upper-casing both
                             ' sides. Sections can appear in any order because each one writes
                             ' different fields.
                             If e.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each ee As XmlElement In e
+                                For Each ee As XmlElement In e.SelectNodes("*")
                                     Select Case ee.Name.ToUpper
                                         Case "TotalNetAmount".ToUpper
                                             ' CDbl parses with the current culture, so the dot is
@@ -48,7 +47,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If e.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each ee As XmlElement In e
+                                For Each ee As XmlElement In e.SelectNodes("*")
                                     Select Case ee.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             ' CDate also parses with the current culture, so the
@@ -67,9 +66,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If e.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each ee As XmlElement In e
+                                For Each ee As XmlElement In e.SelectNodes("*")
                                     If ee.Name.ToUpper = "Seller".ToUpper Then
-                                        For Each eee As XmlElement In ee
+                                        For Each eee As XmlElement In ee.SelectNodes("*")
                                             Select Case eee.Name.ToUpper
                                                 Case "Name".ToUpper
                                                     JK_Dokument.Naglowek.Podmiot.Nazwa = eee.InnerText.Trim()
@@ -93,15 +92,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If e.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each ee As XmlElement In e
+                                For Each ee As XmlElement In e.SelectNodes("*")
                                     If ee.Name.ToUpper = "Line".ToUpper Then
-                                        For Each eee As XmlElement In ee
+                                        For Each eee As XmlElement In ee.SelectNodes("*")
                                             If eee.Name.ToUpper = "Line-Item".ToUpper Then
                                                 ' A new line object is created for each Line-Item.
                                                 ' Fields whose elements are absent keep the
                                                 ' InvoiceLine defaults.
                                                 Dim Pozycja_ = New InvoiceLine
-                                                For Each eeee As XmlElement In eee
+                                                For Each eeee As XmlElement In eee.SelectNodes("*")
                                                     Select Case eeee.Name.ToUpper
                                                         Case "SupplierItemCode".ToUpper
                                                             Pozycja_.KodTowaru = eeee.InnerText.Trim()
@@ -253,7 +252,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                                     Case "price_netto".ToUpper
                                                                         Pozycja_.Cena = CDbl(eeeee.InnerText.Trim().Replace(".", ","))
                                                                     Case "vat".ToUpper
-                                                                        Pozycja_.StawkaVAT = CStr(CDbl(eeeee.InnerText.Trim()))
+                                                                        Pozycja_.StawkaVAT = CStr(CDbl(eeeee.InnerText.Trim().Replace(".", ",")))
                                                                         Pozycja_.FlagaVAT = Sprawdz_Flage_VAT(Pozycja_.StawkaVAT)
                                                                     Case "ean".ToUpper
                                                                         Pozycja_.EAN = eeeee.InnerText.Trim()

@@ -175,7 +175,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                     For Each xmlGreatGreatGrandChild As XmlElement In xmlGreatGrandChild
                                                         Select Case xmlGreatGreatGrandChild.Name
                                                             Case "Notice"
-                                                                pozycja.Opis = xmlGreatGrandChild.InnerText.Trim
+                                                                pozycja.Opis = xmlGreatGreatGrandChild.InnerText.Trim
                                                             Case Else
                                                                 Module_JK_Funkcje.oo()
                                                         End Select

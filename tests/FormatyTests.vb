@@ -133,6 +133,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "RK-NIT-09", "5905456002101", "Rękawice robocze nitrylowe rozm. 9", 24, 4.15, "23")
         Pozycja(d.Pozycje(1), "OK-OCH-01", "5900123000459", "Okulary ochronne bezbarwne", 10, 7.8, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("LIS-POL Ewa Nowicka (np. D_FA_17_0811.xml)", "lis_pol.xml", Function(t) DAN_MARK_Joanna_Danys(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -142,6 +145,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "SSD-1TB-NV2", "5904441033779", "Dysk SSD 1 TB M.2 NVMe", 3, 239, "23")
         Pozycja(d.Pozycje(1), "USB-64-DT", "5903678112240", "Pamięć USB 64 GB USB 3.2", 10, 18.49, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("Incom Group S.A. (np. IGSP_166400.xml)", "incom_group.xml", Function(t) Incom_Group_S_A(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -308,6 +314,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "AB-90NX0401", "5901234001540", "Monitor 24 cale IPS Full HD", 2, 449, "23")
         Pozycja(d.Pozycje(1), "AB-KB-PL105", "5901234001618", "Klawiatura przewodowa USB układ PL", 10, 38.9, "23")
+        ' A rate written with a decimal point, as the other numbers.
+        d = Jeden(Wczytaj("AB SPÓŁKA AKCYJNA (np. I1720841.xml)", "ab.xml", Function(t) AB_SPOLKA_AKCYJNA(t.Replace("<vat>23<", "<vat>23.00<"), False)))
+        Assert.Equal("23", d.Pozycje(0).StawkaVAT)
     End Sub
 
     <Fact>
@@ -342,6 +351,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "RX-2210", Nothing, "RX-2210 Przedłużacz 5 m 3 gniazda", 10, 24.6, "23")
         Pozycja(d.Pozycje(1), "RX-3105", Nothing, "RX-3105 Listwa zasilająca z wyłącznikiem 1,5 m", 6, 31.2, "23")
+        ' Each list wrapped in an object without a FieldName: its items are read once.
+        d = Jeden(Wczytaj("RAYAN (np. FS_671_03_2019.xml)", "rayan.xml", Function(t) RAYAN(t.Replace("<FormattedReportObjects>", "<FormattedReportObject><FormattedReportObjects>").Replace("</FormattedReportObjects>", "</FormattedReportObjects></FormattedReportObject>"), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -538,6 +550,10 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "SW-PIA-750", "5901234004206", "Pianka montażowa 750 ml", 12, 18.2, "23")
         Pozycja(d.Pozycje(1), "SW-SIL-280", "5901234004374", "Silikon sanitarny biały 280 ml", 24, 9.65, "23")
+        ' VAT follows the lines' rate, here 8 %.
+        d = Jeden(Wczytaj("SEWERA (np. SEWERA 071819130709.csv)", "sewera.csv", Function(t) SEWERA(t.Replace(";23" & vbCr, ";8" & vbCr), False)))
+        Assert.Equal(36, d.Naglowek.RazemVAT, 2)
+        Assert.Equal(486, d.Naglowek.RazemBrutto, 2)
     End Sub
 
     <Fact>
