@@ -10,6 +10,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
 		Dim Jest_Pozycja As Boolean = False
 		local_Towary = New Towary_Class
+		JK_Kontrahenci = New _Kontrahenci
+		' Each invoice starts from the document as the caller seeded it (symbol, kind, type).
+		Dim Dokument_Wzor As _Dokument = JK_Dokument
 
 		Try
 			Dim xmlDoc As New Xml.XmlDocument
@@ -38,7 +41,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 														Case "kod-cn".Trim.ToUpper
 															Continue For
 														Case "stawka-vat".Trim.ToUpper
-															towar.StawkaVAT = CDbl(element5.InnerText.Trim)
+															towar.StawkaVAT = CDbl(element5.InnerText.Trim.Replace(".", ","))
 															towar.StawkaVAT_FLAGA = Sprawdz_Flage_VAT(towar.StawkaVAT)
 														Case "nazwa".Trim.ToUpper
 															towar.Nazwa = element5.InnerText.Trim
@@ -87,6 +90,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 										If element3.Name.ToUpper = "faktury".ToUpper Then
 											For Each element4 As Xml.XmlElement In element3
 												If element4.Name.ToUpper = "faktura".ToUpper Then
+													JK_Dokument = Dokument_Wzor
 													For Each element5 As Xml.XmlElement In element4
 														If element5.Name.ToUpper = "naglowek".ToUpper Then
 															For Each element6 As Xml.XmlElement In element5
@@ -209,6 +213,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Public Function Kamsoft_KT0(ByVal dok As String, Optional Czy_Test As Boolean = False) As Boolean
 		Dim Jest_Pozycja As Boolean = False
 
+		Try
 		Dim nowy As String = dok
 		' Position 1 of the trimmed header is the first character after the first line break. The
 		' fixed offsets used below (67, 91, 107, 123) are counted from there, not from the start
@@ -225,7 +230,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 		Dim txtTable() As String = txt.Split(vbCrLf)
 
 
-		Try
 			With JK_Dokument.Naglowek
 				' The supplier name column is as wide as its header label.
 				.Podmiot.Nazwa = Mid(nowy, 1, "IdentDostawcy--------------------------------------".Length).Trim

@@ -123,9 +123,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                     If TypeOf _Element Is Xml.XmlElement Then
                         ' Pobranie specyfikacji XML z pliku
-                        For Each _Linia As System.Xml.XmlElement In _Element
+                        For Each _Linia As System.Xml.XmlElement In DirectCast(_Element, System.Xml.XmlElement).SelectNodes("*")
                             If DirectCast(_Linia, System.Xml.XmlElement).Name.ToUpper = "Summary".ToUpper Then
-                                For Each Header As System.Xml.XmlElement In _Linia
+                                For Each Header As System.Xml.XmlElement In _Linia.SelectNodes("*")
                                     Select Case Header.Name.ToUpper
                                         Case "TotalNetValue".ToUpper
                                             ' Totals are taken from the Summary section as
@@ -140,7 +140,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If DirectCast(_Linia, System.Xml.XmlElement).Name.ToUpper = "Header".ToUpper Then
-                                For Each Header As System.Xml.XmlElement In _Linia
+                                For Each Header As System.Xml.XmlElement In _Linia.SelectNodes("*")
                                     Select Case Header.Name.ToUpper
                                         Case "InvoiceDate".ToUpper : JK_Dokument.Naglowek.DataWystawienia = Header.InnerText.Trim
                                         ' Both tag spellings are accepted for the sale date, and
@@ -150,7 +150,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                         Case "DueDate".ToUpper, "InvoicePaymentDueDate".ToUpper : JK_Dokument.Naglowek.Termin = Header.InnerText.Trim
                                         Case "Currency".ToUpper : JK_Dokument.Naglowek.Waluta = Header.InnerText.Trim
                                         Case "Seller".ToUpper
-                                            For Each xxx As System.Xml.XmlElement In DirectCast(Header, System.Xml.XmlElement)
+                                            For Each xxx As System.Xml.XmlElement In DirectCast(Header, System.Xml.XmlElement).SelectNodes("*")
                                                 Select Case xxx.Name.ToUpper
                                                     Case "Name".ToUpper : JK_Dokument.Naglowek.Podmiot.Nazwa = xxx.InnerText.Trim
                                                     Case "Address".ToUpper : JK_Dokument.Naglowek.Podmiot.Adres = xxx.InnerText.Trim
@@ -167,12 +167,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If DirectCast(_Linia, System.Xml.XmlElement).Name.ToUpper = "Lines".ToUpper Then
-                                For Each z As System.Xml.XmlElement In DirectCast(_Linia, System.Xml.XmlElement)
+                                For Each z As System.Xml.XmlElement In DirectCast(_Linia, System.Xml.XmlElement).SelectNodes("*")
                                     If DirectCast(z, System.Xml.XmlElement).Name.ToUpper = "Line".ToUpper() Then
                                         ' Each Line starts a new position. Tags that are missing
                                         ' leave that field unset, and the position is still added.
                                         Dim Pozycja_Body As New InvoiceLine
-                                        For Each Body As System.Xml.XmlElement In z
+                                        For Each Body As System.Xml.XmlElement In z.SelectNodes("*")
                                             Select Case Body.Name.ToUpper()
                                                 Case "PartNumber".ToUpper : Pozycja_Body.KodTowaru = Body.InnerText.Trim()
 

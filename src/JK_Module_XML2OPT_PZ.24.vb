@@ -16,6 +16,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' </summary>
     Public Function Subiekt_EPP(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
         Dim Jest_Dok As Boolean = False
+        ' Each document starts from the document as the caller seeded it (symbol, kind, type).
+        Dim Dokument_Wzor As _Dokument = JK_Dokument
 
         JK_Progres.Label.Text = "Wczytywanie danych..."
         Application.DoEvents()
@@ -27,9 +29,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Dim Dokumenty_HA As Dokumenty_HA_Class = EPP_Dokumenty_Rozpoznaj(dok, JK_Kontrahenci, JK_Towary)
 
             If IsNothing(Dokumenty_HA.Dokumenty_HA) = False Then
-                ' Every document in the file is written into the same JK_Dokument, and the totals
-                ' below use +=, so they assume JK_Dokument starts with zero totals.
+                ' Every document in the file gets a fresh JK_Dokument, so the totals below, which
+                ' use +=, start from zero.
                 For Each Dokument_HA As Dokument_HA_Class In Dokumenty_HA.Dokumenty_HA
+                    JK_Dokument = Dokument_Wzor
 
                     ' Nagłówki
                     JK_Dokument.Naglowek.Podmiot.Nazwa = Dokument_HA.Platnik.Nazwa
@@ -133,10 +136,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Dim Pozycja As New InvoiceLine
             Dim Numer_Pozycji As Integer = 1
 
-            ' Starts at 1 to skip the header row and stops one short of the last element, which is
-            ' empty when the file ends with LF. A row with fewer than 7 fields throws, and the
-            ' whole import fails.
-            For i As Integer = 1 To spl_buf.Length() - 2
+            ' Starts at 1 to skip the header row and skips blank rows, such as the empty element
+            ' after a closing LF. A row with fewer than 7 fields throws, and the whole import fails.
+            For i As Integer = 1 To spl_buf.Length() - 1
+                If spl_buf(i).Trim = "" Then Continue For
                 Dim spl_line As String() = spl_buf(i).Split(";")
                 Pozycja = New InvoiceLine
                 Pozycja.KodTowaru = ""

@@ -387,6 +387,30 @@ Public Class FormatyTests
     End Sub
 
     <Fact>
+    Public Sub Kamsoft_XML_daje_kazdej_fakturze_osobny_dokument()
+        ' The invoice repeated under another number: each one keeps its own two lines and the seeded symbol.
+        Dim Dokumenty = Wczytaj("Kamsoft_XML", "kamsoft.xml", Function(t) Kamsoft_XML(t.Replace("</faktury>", t.Substring(t.IndexOf("<faktura>"), t.IndexOf("</faktury>") - t.IndexOf("<faktura>")).Replace("1187", "1190") & "</faktury>"), False))
+        Assert.Equal(2, Dokumenty.Count)
+        Assert.Equal("FV/HF/24/03/1190", Dokumenty(1).Naglowek.NumerObcy)
+        Assert.Equal(2, Dokumenty(1).Pozycje.Length)
+        Assert.Equal(Dokumenty(0).Naglowek.DDf_Symbol, Dokumenty(1).Naglowek.DDf_Symbol)
+    End Sub
+
+    <Fact>
+    Public Sub Kamsoft_XML_czyta_stawke_VAT_z_kropka()
+        Dim d = Jeden(Wczytaj("Kamsoft_XML", "kamsoft.xml", Function(t) Kamsoft_XML(t.Replace("<stawka-vat>8<", "<stawka-vat>8.00<"), False)))
+        Assert.Equal("8", d.Pozycje(0).StawkaVAT)
+    End Sub
+
+    <Fact>
+    Public Sub Kamsoft_XML_bierze_dostawce_z_biezacego_pliku()
+        ' A later file whose supplier has the same id as in an earlier one.
+        Wczytaj("Kamsoft_XML", "kamsoft.xml", Function(t) Kamsoft_XML(t, False))
+        Dim d = Jeden(Wczytaj("Kamsoft_XML", "kamsoft.xml", Function(t) Kamsoft_XML(t.Replace("Medicus", "Galen"), False)))
+        Assert.Equal("Hurtownia Farmaceutyczna Galen Sp. z o.o.", d.Naglowek.Podmiot.Nazwa)
+    End Sub
+
+    <Fact>
     Public Sub Polcan_czyta_probke()
         Dim d = Jeden(Wczytaj("Polcan (xml)", "polcan.xml", Function(t) Polcan(t, False)))
         Naglowek(d, "Polcan Sp. z o.o.", "6340127754", "PC/FV/2024/00871", New Date(2024, 3, 4), New Date(2024, 3, 4), 460.6, 105.94, 566.54)
@@ -547,6 +571,8 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "", "5901234004442", "Słuchawki douszne przewodowe USB-C", 10, 14.9, "23")
         Pozycja(d.Pozycje(1), "", "5901234004510", "Uchwyt samochodowy magnetyczny", 6, 21.3, "23")
+        ' Without the closing line break the last line is still read.
+        Assert.Equal(2, Jeden(Wczytaj("TOPTEL", "toptel.csv", Function(t) TOPTEL(t.TrimEnd, False))).Pozycje.Length)
     End Sub
 
     <Fact>
@@ -624,6 +650,15 @@ Public Class FormatyTests
     End Sub
 
     <Fact>
+    Public Sub Kamsoft_KT0_odrzuca_plik_bez_tabeli_pozycji()
+        ' Another layout lacks the "-KSBLOZ" table: the file test answers False instead of throwing.
+        Dim Wynik As Boolean = True
+        Program.Form1()
+        Program.Wykonaj(Sub() Wynik = Kamsoft_KT0(File.ReadAllText(Path.Combine(Folder, "lis_pol.xml")), True))
+        Assert.False(Wynik)
+    End Sub
+
+    <Fact>
     Public Sub Subiekt_EPP_bierze_towary_z_sekcji_TOWARY()
         ' The lines take name, EAN and rate from the TOWARY section; the totals come from the lines.
         Dim d = Jeden(Wczytaj("Subiekt EPP", "subiekt.epp", Function(t) Subiekt_EPP(t, False)))
@@ -634,6 +669,19 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(0), "HX-PLYN-1L", "5901234005296", "Płyn do naczyń cytrynowy 1 l", 24, 4.35, "23")
         Pozycja(d.Pozycje(1), "HX-PROSZ-3", "5901234005364", "Proszek do prania kolor 3 kg", 8, 21.9, "23")
         Pozycja(d.Pozycje(2), "HX-WOR-60", "5901234005432", "Worki na śmieci 60 l op. 50 szt.", 30, 3.1, "23")
+    End Sub
+
+    <Fact>
+    Public Sub Subiekt_EPP_daje_kazdemu_dokumentowi_osobny()
+        ' The document section repeated: the second document has its own three lines and totals.
+        Dim Dokumenty = Wczytaj("Subiekt EPP", "subiekt.epp", Function(t)
+                                                                 Dim Od = t.IndexOf("[NAGLOWEK]" & vbCrLf & """FS""")
+                                                                 Dim Koniec = t.IndexOf("[NAGLOWEK]" & vbCrLf & """KONTRAHENCI""")
+                                                                 Return Subiekt_EPP(t.Insert(Koniec, t.Substring(Od, Koniec - Od)), False)
+                                                             End Function)
+        Assert.Equal(2, Dokumenty.Count)
+        Assert.Equal(3, Dokumenty(1).Pozycje.Length)
+        Assert.Equal(372.6, Dokumenty(1).Naglowek.RazemNetto, 2)
     End Sub
 
 #End Region
