@@ -11,9 +11,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
 #Region "FUNKCJE EPP"
     Private Function EPP_Dokumenty_Rozpoznaj(dok As String, _Podmioty As JK_Bibliotekax_4.JK_Struktury.Podmioty_Class, _Towary As Towary_Class) As JK_Bibliotekax_4.JK_Struktury.Dokumenty_HA_Class
         Dim wynik As JK_Bibliotekax_4.JK_Struktury.Dokumenty_HA_Class 'Zwracane wartości 
-        Dim jajo As Integer = 0
+        Dim jajo As Integer = Len(dok)
         ' The first name in this list that occurs anywhere wins, not the one that comes earliest
-        ' in the file. Document sections after the chosen header are never read.
+        ' in the file. Document sections after the chosen header are never read. With none of
+        ' them the documents run to the end of the text.
         If InStr(dok, "[NAGLOWEK]" & vbCrLf & """KONTRAHENCI""") > 0 Then
             jajo = InStr(dok, "[NAGLOWEK]" & vbCrLf & """KONTRAHENCI""") - 1
         ElseIf InStr(dok, "[NAGLOWEK]" & vbCrLf & """GRUPYKONTRAHENTOW""") > 0 Then
@@ -79,9 +80,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
         '-------------------------
         Dim naglowek As String = Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & """") - 1)
         naglowek = naglowek.Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
-        ' This split uses raw commas without the quote handling used for documents. Indexes 6 to
-        ' 11 hold only while no earlier field contains a comma.
-        Dim podziel() As String = naglowek.Split(",")
+        ' Splits only at commas outside quotes, so a comma inside a name or address keeps
+        ' indexes 6 to 11 in place.
+        Dim podziel() As String = Text.RegularExpressions.Regex.Split(naglowek, ",(?=(?:[^""]*""[^""]*"")*[^""]*$)")
         '-----------------------
         Dim dopuszczone_nazwy As New ArrayList
         dopuszczone_nazwy.AddRange({"""FZ""", """FS""", """RS""", """PA""", """KFS"""})
@@ -264,9 +265,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             ' the break when either field is empty, and both empty gives "".
                             pozycja_dokumentu_struktura.Opis = (pozycja_dokumentu_podzial(21).Trim & vbCrLf & pozycja_dokumentu_podzial(20).Trim).Trim
                         ElseIf ((podziel(0) = "[INFO]" & """1.05""") Or (podziel(0) = "[INFO]" & """1.05.1""")) And podziel(1) = "3" Then
-                            ' This branch has no catalog lookup; a new instance is checked instead
-                            ' of a catalog entry.
-                            Dim towar_xyz As New JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_Class 'Towar
+                            ' As in 1.11, a product found in the catalog gives the name, unit, VAT
+                            ' rate and catalog number.
+                            Dim towar_xyz As Towary_Class.Towar_Class = _Towary.OddajTowar_KOD(pozycja_dokumentu_podzial(2).Trim)
                             pozycja_dokumentu_struktura.CenaWWD = Math.Round(CDbl(pozycja_dokumentu_podzial(16).Trim.Replace(".", ",")) / CDbl(pozycja_dokumentu_podzial(10).Trim.Replace(".", ",")), 4, MidpointRounding.AwayFromZero)
                             pozycja_dokumentu_struktura.EAN = towar_xyz.EAN
                             pozycja_dokumentu_struktura.Ilosc = CDbl(pozycja_dokumentu_podzial(10).Trim.Replace(".", ","))

@@ -12,7 +12,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         ' field.
         Dim zm_Naglowek As String = Mid(dok, 1, (InStr(dok, "[NAGLOWEK]" & vbNewLine & """", vbBinaryCompare) - 1)).Replace(vbNewLine, "").Replace(vbCr, "").Replace(vbLf, "")
         Dim zm_Naglowek_Czesci() As String = zm_Naglowek.Split(","c)
-        Dim zm_start As Integer = 0
+        Dim zm_start As Integer = Len(dok)
         Dim zm_end As Integer
         Dim zm_normalised As String
         Dim zm_Tekst As String
@@ -21,6 +21,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Dim zm_Podmiot As JK_Bibliotekax_4.JK_Struktury.Podmiot
 
         ' znajdź sekcję KONTRAHENCI
+        ' Without it zm_start stays Len(dok), so the cut below leaves no text.
         If InStr(dok, "[NAGLOWEK]" & vbNewLine & """KONTRAHENCI""", vbBinaryCompare) > 0 Then
             ' This is the zero-based offset of the marker, so the cut below starts near its end.
             ' All later searches run on this remainder.
@@ -32,10 +33,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
         zm_end = 0
         ' grupy kontrahentów
         If InStr(dok, "[NAGLOWEK]" & vbNewLine & """GRUPYKONTRAHENTOW""", vbBinaryCompare) > 0 Then
-            ' The first name in this list that occurs anywhere in the remainder wins, even if
-            ' another section comes earlier in the text. The order of the checks must therefore
-            ' follow the file's section order. If none is found, zm_end stays 0 and the section
-            ' text becomes empty.
+            ' This list alone takes the first listed name found anywhere in the remainder, even
+            ' past a nearer section, so the nearest header found after it sets the end.
             zm_end = InStr(dok, "[NAGLOWEK]" & vbNewLine & """GRUPYKONTRAHENTOW""", vbBinaryCompare) - 1
 
         ElseIf InStr(dok, "[NAGLOWEK]" & vbNewLine & """CECHYKONTRAHENTOW""", vbBinaryCompare) > 0 Then
@@ -120,6 +119,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
             zm_end = InStr(dok, "[NAGLOWEK]" & vbNewLine & """DATYUJECIAKOREKT""", vbBinaryCompare) - 1
 
         End If
+        ' The section ends at the nearest following header of any name, or at the end of the text.
+        zm_end = InStr(dok, "[NAGLOWEK]" & vbNewLine & """", vbBinaryCompare) - 1
+        If zm_end < 0 Then zm_end = Len(dok)
 
         ' pobierz tylko zawartość sekcji
         zm_Tekst = Mid(dok, 1, zm_end).Trim
@@ -252,7 +254,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
             Try
                 ' The highest column either layout uses is 28. Shorter rows, such as a blank last
-                ' line, still produce a record with no fields set.
+                ' line, add no record.
                 If przetwarzaj_Kolumny.Length >= 30 Then
                     Dim _Adres As New JK_Bibliotekax_4.JK_Struktury.Adresy_Class.Adres
 
@@ -307,7 +309,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             End Try
 
             ' wstaw rekord
-            zm_Podmioty.AddNew(zm_Podmiot)
+            If przetwarzaj_Kolumny.Length >= 30 Then zm_Podmioty.AddNew(zm_Podmiot)
         Next
 
         EPP_Kontrahenci_Rozpoznaj = zm_Podmioty

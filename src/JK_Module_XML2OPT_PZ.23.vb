@@ -17,15 +17,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Dim NAG As String = (Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1)).Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), "")
         Dim nagl() As String = NAG.Split(",")
 
-        Dim aaa As Integer = 0
+        Dim aaa As Integer = Len(dok)
         If InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) > 0 Then aaa = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) - 1
 
         ' aaa is the marker's 1-based position minus 1, so the kept text begins with the marker's
-        ' closing quote. The content itself is found later by [ZAWARTOSC].
+        ' closing quote. The content itself is found later by [ZAWARTOSC]. Without the section
+        ' aaa stays Len(dok) and no text is kept.
         dok = Mid(dok, aaa + Len("[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34))).Trim()
         Dim bbb As Integer = 0
-        ' The section ends at the first name in this list that occurs anywhere in the rest of the
-        ' text, not at the nearest header. If none is found, bbb stays 0.
+        ' This list alone takes the first listed name found anywhere in the rest of the text, even
+        ' past a nearer section, so the nearest header found after it sets the end.
         If InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "KONTRAHENCI" & Chr(34), CompareMethod.Binary) > 0 Then
             bbb = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "KONTRAHENCI" & Chr(34), CompareMethod.Binary) - 1
         ElseIf InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "GRUPYKONTRAHENTOW" & Chr(34), CompareMethod.Binary) > 0 Then
@@ -85,8 +86,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
         ElseIf InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "DATYUJECIAKOREKT" & Chr(34), CompareMethod.Binary) > 0 Then
             bbb = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "DATYUJECIAKOREKT" & Chr(34), CompareMethod.Binary) - 1
         End If
+        ' The section ends at the nearest following header of any name, or at the end of the text.
+        bbb = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1
+        If bbb < 0 Then bbb = Len(dok)
         ' bbb is zero-based, so this keeps everything up to but not including the next header.
-        ' With bbb = 0 the text is empty.
         Dim towary As String = Mid(dok, 1, bbb).Trim()
         towary = Mid(towary, InStr(towary, "[ZAWARTOSC]", CompareMethod.Binary) + Len("[ZAWARTOSC]")).Trim()
 
@@ -99,7 +102,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
         ' Positions are zero-based columns of the row after the comma handling below. nagl(1) and
         ' nagl(3) are the second and fourth info values, quotes included. With no matching layout
-        ' the map stays empty and every field reads column 0.
+        ' no product is read.
         If nagl(0) = "[INFO]" & Chr(34) & "1.05.1" & Chr(34) And nagl(1) = "3" And nagl(3) = "" & Chr(34) & "IdoSell Shop" & Chr(34) Then
 
             mapowania__indexes.Add("EAN", 3)
@@ -121,7 +124,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
             mapowania__indexes.Add("PKWIU", 8)
             mapowania__indexes.Add("StawkaVAT", 10)
         Else
-            Oo()
+            ' No known layout: no column can be told, so no product is read.
+            Return ToWiersz
         End If
 
         For Each Wiersz_glowny As String In wiers

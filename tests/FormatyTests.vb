@@ -636,6 +636,51 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(2), "HX-WOR-60", "5901234005432", "Worki na śmieci 60 l op. 50 szt.", 30, 3.1, "23")
     End Sub
 
+    <Fact>
+    Public Sub Subiekt_EPP_czyta_odmiany_probki()
+        ' Only documents, no dictionary section: the lines keep the file's values.
+        Dim d = Jeden(Wczytaj("Subiekt EPP", "subiekt.epp", Function(t) Subiekt_EPP(t.Remove(t.IndexOf(EPP_Sekcja("KONTRAHENCI"))), False)))
+        Pozycja(d.Pozycje(0), "HX-PLYN-1L", "", "HX-PLYN-1L", 24, 4.35, "23")
+        ' A comma inside the issuer's address in [INFO] moves no later field.
+        d = Jeden(Wczytaj("Subiekt EPP", "subiekt.epp", Function(t) Subiekt_EPP(t.Replace("Piotrkowska 120", "Piotrkowska 120, lok. 5"), False)))
+        Assert.Equal("ul. Piotrkowska 120, lok. 5", d.Naglowek.Podmiot.Adres)
+        Assert.Equal("7251902330", d.Naglowek.Podmiot.Nip)
+        ' TOWARY as the last section still names the lines.
+        d = Jeden(Wczytaj("Subiekt EPP", "subiekt.epp", Function(t) Subiekt_EPP(t.Remove(t.IndexOf(EPP_Sekcja("CENNIK"))), False)))
+        Assert.Equal("Płyn do naczyń cytrynowy 1 l", d.Pozycje(0).Nazwa)
+        ' Version 1.05.1 names the lines from TOWARY too.
+        d = Jeden(Wczytaj("Subiekt EPP", "subiekt.epp", Function(t) Subiekt_EPP(t.Replace("""1.11"",3,1250,""Subiekt GT""", """1.05.1"",3,1250,""IdoSell Shop"""), False)))
+        Assert.Equal("Płyn do naczyń cytrynowy 1 l", d.Pozycje(0).Nazwa)
+    End Sub
+
+    <Fact>
+    Public Sub Subiekt_EPP_sekcja_konczy_sie_na_najblizszym_naglowku()
+        Dim Probka = File.ReadAllText(Path.Combine(Folder, "subiekt.epp"), Kodowanie("Subiekt EPP"))
+        Dim Grupy = Probka & EPP_Sekcja("GRUPYKONTRAHENTOW") & vbCrLf
+        ' KONTRAHENCI as the last section; a section listed earlier placed after TOWARY.
+        For Each t In {Probka.Remove(Probka.IndexOf(EPP_Sekcja("TOWARY"))), Grupy}
+            Assert.Equal({"ZIELDOL"}, Czytaj_EPP(Of Podmioty_Class)("EPP_Kontrahenci_Rozpoznaj", t).Podmioty.Select(Function(p) p.Kod))
+        Next
+        ' The CENNIK rows after TOWARY are no products.
+        Assert.Equal(3, Czytaj_EPP(Of Towary_Class)("EPP_Towary_Rozpoznaj", Grupy).Towary.Count)
+        ' Without TOWARY, or from an exporter of unknown layout, no product is read.
+        Dim i = Probka.IndexOf(EPP_Sekcja("TOWARY"))
+        Assert.DoesNotContain(Czytaj_EPP(Of Towary_Class)("EPP_Towary_Rozpoznaj", Probka.Remove(i, Probka.IndexOf(EPP_Sekcja("CENNIK")) - i)).Towary, Function(x) x.KodTowaru IsNot Nothing)
+        Assert.Empty(Czytaj_EPP(Of Towary_Class)("EPP_Towary_Rozpoznaj", Probka.Replace("Subiekt GT", "Inny program")).Towary)
+    End Sub
+
+    ''' <summary>The header of an EPP dictionary section.</summary>
+    Private Shared Function EPP_Sekcja(Nazwa As String) As String
+        Return "[NAGLOWEK]" & vbCrLf & """" & Nazwa & """"
+    End Function
+
+    ''' <summary>Runs the module's private EPP section reader on the text, on the forms' thread.</summary>
+    Private Shared Function Czytaj_EPP(Of T)(Funkcja As String, Tekst As String) As T
+        Dim Wynik As T = Nothing
+        Program.Wykonaj(Sub() Wynik = GetType(JK_Module_XML2OPT_PZ).GetMethod(Funkcja, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {Tekst}))
+        Return Wynik
+    End Function
+
 #End Region
 
 #Region "Excel"
