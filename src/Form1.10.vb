@@ -101,6 +101,7 @@ Partial Class Form1
 
         ' The grid is refreshed after the dialog closes, however it was closed.
         Forma3.ShowDialog()
+        Forma3.Dispose()
 
         Button_Odswiez.PerformClick()
 

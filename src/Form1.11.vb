@@ -164,12 +164,13 @@ Partial Public Class Form1
         ComboBox_Magazyn.DisplayMember = "nazwa"
         ComboBox_Magazyn.ValueMember = "Mag_MagId"
         ' The registry key includes the database name, so each company keeps its own choice. The
-        ' list position is stored, not Mag_MagId, and it defaults to the first entry.
-        ComboBox_Magazyn.SelectedIndex = Rejestr_Odczytaj_DopiszJakNieMa("Wybrany magazyn " & CType(Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value, "0")
+        ' list position is stored, not Mag_MagId, and it defaults to the first entry. A position
+        ' beyond the list selects the last warehouse, or none when there is none.
+        ComboBox_Magazyn.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany magazyn " & CType(Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value, "0")), ComboBox_Magazyn.Items.Count - 1)
 
         ' Setting SelectedIndex on an empty list would throw, so the stored file type is restored
-        ' only when types exist.
-        If ComboBox_TypPliku.Items.Count > 0 Then ComboBox_TypPliku.SelectedIndex = Rejestr_Odczytaj_DopiszJakNieMa("Wybrany typ pliku " & CType(Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value, "0")
+        ' only when types exist; a stored type beyond the list selects the last one.
+        If ComboBox_TypPliku.Items.Count > 0 Then ComboBox_TypPliku.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany typ pliku " & CType(Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value, "0")), ComboBox_TypPliku.Items.Count - 1)
 
         oo()
         Czy_Zmiana_Firmy = False

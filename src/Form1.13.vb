@@ -140,39 +140,39 @@ Partial Public Class Form1
                         ' The trailing "and 1=0" makes a rule whose file value is empty never
                         ' match, so an empty KodTowaru cannot pick up items with an empty Twr_Kod.
                         ' Empty gives "(Twr_Kod = '' and 1=0)".
-                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).KodTowaru & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).KodTowaru & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).KodTowaru & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).KodTowaru & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_Kod = KodTowaru (" & (_Dokument.Pozycje(Idg).KodTowaru & "").Trim & ")"
                     Case "Twr_Kod=NrKatalogowy".ToUpper
-                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_Kod = NrKatalogowy (" & (_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim & ")"
 
                     Case "Twr_NumerKat=NrKatalogowy".ToUpper
-                        filtr = filtr & " or (Twr_NumerKat = '" & (_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_NumerKat = '" & (_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_NumerKat = NrKatalogowy (" & (_Dokument.Pozycje(Idg).NrKatalogowy & "").Trim & ")"
 
                     Case "Twr_Ean=EAN".ToUpper
-                        filtr = filtr & " or (Twr_Ean = '" & (_Dokument.Pozycje(Idg).EAN & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).EAN & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_Ean = '" & (_Dokument.Pozycje(Idg).EAN & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).EAN & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_Ean = EAN (" & (_Dokument.Pozycje(Idg).EAN & "").Trim & ")"
 
                     Case "Twe_Ean=EAN".ToUpper
-                        filtr = filtr & " or (Twe_Ean = '" & (_Dokument.Pozycje(Idg).EAN & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).EAN & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twe_Ean = '" & (_Dokument.Pozycje(Idg).EAN & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).EAN & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twe_Ean = EAN (" & (_Dokument.Pozycje(Idg).EAN & "").Trim & ")"
                     Case "Twr_Kod=EAN".ToUpper
-                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).EAN & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).EAN & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).EAN & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).EAN & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_Kod = EAN (" & (_Dokument.Pozycje(Idg).EAN & "").Trim & ")"
 
                     Case "Twr_KodDostawcy=Kod_u_Dostawcy".ToUpper
-                        filtr = filtr & " or (Twr_KodDostawcy = '" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_KodDostawcy = '" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_KodDostawcy = Kod_u_Dostawcy (" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim & ")"
                     Case "Twr_Kod=Kod_u_Dostawcy".ToUpper
-                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_Kod = '" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_Kod = Kod_u_Dostawcy (" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim & ")"
                     Case "Twr_NumerKat=Kod_u_Dostawcy".ToUpper
-                        filtr = filtr & " or (Twr_NumerKat = '" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_NumerKat = '" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_NumerKat = Kod_u_Dostawcy (" & (_Dokument.Pozycje(Idg).Kod_u_Dostawcy & "").Trim & ")"
 
                     Case "Twr_KodDostawcy=KodTowaru".ToUpper
-                        filtr = filtr & " or (Twr_KodDostawcy = '" & (_Dokument.Pozycje(Idg).KodTowaru & "").Trim & "' and " & IIf((_Dokument.Pozycje(Idg).KodTowaru & "").Trim <> "", "1=1", "1=0") & ") "
+                        filtr = filtr & " or (Twr_KodDostawcy = '" & (_Dokument.Pozycje(Idg).KodTowaru & "").Trim.Replace("'", "''") & "' and " & IIf((_Dokument.Pozycje(Idg).KodTowaru & "").Trim <> "", "1=1", "1=0") & ") "
                         Title_Temp = Title_Temp & vbCrLf & "Twr_KodDostawcy = KodTowaru (" & (_Dokument.Pozycje(Idg).KodTowaru & "").Trim & ")"
 
                     Case "Twr_Nazwa=Nazwa".ToUpper
@@ -238,19 +238,19 @@ Partial Public Class Form1
                 ' stay in this order.
                 EAN_Temp = DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCr)
                 ' An empty file EAN, or one equal to the item's main EAN, means the base unit at
-                ' 1/1. Otherwise the EAN is looked up among extra EANs of all loaded items.
+                ' 1/1. Otherwise the EAN is looked up among the EANs of the matched item.
                 If EAN_Temp(1).Trim = "" Or EAN_Temp(1).Trim = DV_Temp(0)("Twr_EAN") & "" Then
                     DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Value = DV_Temp(0)("Twr_JM") & " (1/1)"
                     _Dokument.Pozycje(Idg).JM = DV_Temp(0)("Twr_JM") & ""
                     DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Style.BackColor = Color.LightGreen
                     DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Style.SelectionBackColor = Color.LightGreen
                 Else
-                    Dim rowstemp As DataRow() = Tbl1.Select("TwE_EAN ='" & EAN_Temp(1).Trim & "'")
-                    ' If the EAN is not found anywhere, the JM cell keeps the file's unit and
+                    Dim rowstemp As DataRow() = Tbl1.Select("TwE_EAN ='" & EAN_Temp(1).Trim.Replace("'", "''") & "' AND Twr_Kod ='" & (DV_Temp(0)("Twr_Kod") & "").Replace("'", "''") & "'")
+                    ' If the matched item has no such EAN, the JM cell keeps the file's unit and
                     ' stays uncoloured.
                     If rowstemp.Length > 0 Then
-                        DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Value = DV_Temp(0)("TwE_JM") & " (" & DV_Temp(0)("TwJZ_JMPrzelicznikL") & "/" & DV_Temp(0)("TwJZ_JMPrzelicznikM") & ")"
-                        _Dokument.Pozycje(Idg).JM = DV_Temp(0)("TwE_JM") & ""
+                        DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Value = rowstemp(0)("TwE_JM") & " (" & rowstemp(0)("TwJZ_JMPrzelicznikL") & "/" & rowstemp(0)("TwJZ_JMPrzelicznikM") & ")"
+                        _Dokument.Pozycje(Idg).JM = rowstemp(0)("TwE_JM") & ""
                         DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Style.BackColor = Color.LawnGreen
                         DGV_Pozycje.Rows(DGV_Pozycje_ID).Cells("DGV_Pozycje_JM").Style.SelectionBackColor = Color.LawnGreen
                     End If
@@ -307,7 +307,7 @@ Partial Public Class Form1
                     EAN_Temp = DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCr)
                     ' A mapping's Wartosc1 is compared with the file's item code (index 0), the
                     ' same value saved as Mapowania_Wartosc_Plik above.
-                    Tbl2_RowFilter.RowFilter = "(JK_XML2OPT_PZ_Mapowania_Wartosc1 = '" & EAN_Temp(0) & "')"
+                    Tbl2_RowFilter.RowFilter = "(JK_XML2OPT_PZ_Mapowania_Wartosc1 = '" & EAN_Temp(0).Replace("'", "''") & "')"
                     If Tbl2_RowFilter.Count > 0 Then
 
                         _Dokument.Pozycje(Idg).STATUS = CStr(Tbl2_RowFilter(0)("JK_XML2OPT_PZ_Mapowania_Wartosc2"))
@@ -342,16 +342,16 @@ Partial Public Class Form1
 
                         Dim EAN_Temp2 As String()
                         EAN_Temp2 = DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCr)
-                        If EAN_Temp2(1).Trim = "" Or EAN_Temp2(1).Trim = Tbl2_RowFilter(0)("Twr_EAN") Then
+                        If EAN_Temp2(1).Trim = "" Or EAN_Temp2(1).Trim = Tbl2_RowFilter(0)("Twr_EAN") & "" Then
                             DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Value = Tbl2_RowFilter(0)("Twr_JM") & " (1/1)"
                             _Dokument.Pozycje(Idg).JM = CStr(Tbl2_RowFilter(0)("Twr_JM"))
                             DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Style.BackColor = Color.LightBlue
                             DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Style.SelectionBackColor = Color.LightBlue
                         Else
-                            Dim rowstemp2 As DataRow() = Tbl2.Select("TwE_EAN ='" & EAN_Temp2(1).Trim & "'")
+                            Dim rowstemp2 As DataRow() = Tbl2.Select("TwE_EAN ='" & EAN_Temp2(1).Trim.Replace("'", "''") & "' AND JK_XML2OPT_PZ_Mapowania_Wartosc2 ='" & CStr(Tbl2_RowFilter(0)("JK_XML2OPT_PZ_Mapowania_Wartosc2")).Replace("'", "''") & "'")
                             If rowstemp2.Length > 0 Then
-                                DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Value = Tbl2_RowFilter(0)("TwE_JM") & " (" & Tbl2_RowFilter(0)("TwJZ_JMPrzelicznikL") & "/" & Tbl2_RowFilter(0)("TwJZ_JMPrzelicznikM") & ")"
-                                _Dokument.Pozycje(Idg).JM = CStr(Tbl2_RowFilter(0)("TwE_JM"))
+                                DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Value = rowstemp2(0)("TwE_JM") & " (" & rowstemp2(0)("TwJZ_JMPrzelicznikL") & "/" & rowstemp2(0)("TwJZ_JMPrzelicznikM") & ")"
+                                _Dokument.Pozycje(Idg).JM = CStr(rowstemp2(0)("TwE_JM"))
                                 DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Style.BackColor = Color.DarkSlateBlue
                                 DGV_Pozycje.Rows(Idg).Cells("DGV_Pozycje_JM").Style.SelectionBackColor = Color.DarkSlateBlue
                             End If

@@ -121,6 +121,7 @@ Partial Public Class Form1
             _numer_aktualnego_dokumentu = 0
             JK_Progres_Ukryj(JK_Progres)
         End If
+        _towary_do_nowosci.Dispose()
         ' Reached on both OK and cancel, so the form is usable again either way.
         DGV_Pozycje.Visible = True
         Me.Enabled = True

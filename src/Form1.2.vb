@@ -55,7 +55,7 @@ Partial Public Class Form1
         MyApp_Par_Dodatkowe.AddNew("Rodzaje dokumentów dodatkowych", "302000,306000,308000", "Refaktoring")
         MyApp_Par_Dodatkowe.AddNew("Typy dokumentów dodatkowych", "302,306,308", "Refaktoring")
         MyApp_Par_Dodatkowe.AddNew("Symbole dokumentów dodatkowych <FA,WZ,RO>", "FA,WZ,RO", "Refaktoring")
-        MyApp_Par_Dodatkowe.AddNew("Nazwy dokumentów dodatkowych <FA - Faktura sprzedaży,WZ - Wydanie Zewnętrzne,RO - Rezerwacja Odbiorcy>", "FA - Faktura sprzedaży,WZ - Wydanie Zewnętrzne,RO - Rezerwacja Odbiorcy", "Refaktoring", JK_Bibliotekax_4.JK_Struktury.MyApp_Par_Dodatkowe_Class.Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.Przelacznik, {"FA - Faktura sprzedaży", "WZ - Wydanie Zewnętrzne", "RO - Rezerwacja Odbiorcy"})
+        MyApp_Par_Dodatkowe.AddNew("Nazwy dokumentów dodatkowych <FA - Faktura sprzedaży,WZ - Wydanie Zewnętrzne,RO - Rezerwacja Odbiorcy>", "FA - Faktura sprzedaży,WZ - Wydanie Zewnętrzne,RO - Rezerwacja Odbiorcy", "Refaktoring")
 
         'GTU
         MyApp_Par_Dodatkowe.AddNew("Domyślne GTU", "GTU_01", "Przyjęcie")

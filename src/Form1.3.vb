@@ -39,10 +39,10 @@ Partial Public Class Form1
 
         '
         Dim kolumny As New JKDGV_Class.Kolumny_Class
-        ' In SQL Server, + with a NULL operand yields NULL under default settings, so a product
-        ' lacking an EAN or catalogue number shows an empty cell here. The CHAR(13) separators put
-        ' code, EAN and number on separate lines of the wrapped cell.
-        kolumny.AddNew(New JKDGV_Class.Kolumny_Class.Kolumna_Class With {.DGV_DomyslnieWidoczna = True, .DGV_WrapMode = True, .SQL_DataColumn_Select = "twr_kod + CHAR(13) + twr_ean + CHAR(13) + twr_numerkat", .SQL_DataColumn_Alias = "Towar", .DGV_ColumnHeaderText = "Kod towaru / EAN / Nr Kat"})
+        ' In SQL Server, + with a NULL operand yields NULL under default settings, so a missing EAN
+        ' or catalogue number is taken as empty text. The CHAR(13) separators put code, EAN and
+        ' number on separate lines of the wrapped cell.
+        kolumny.AddNew(New JKDGV_Class.Kolumny_Class.Kolumna_Class With {.DGV_DomyslnieWidoczna = True, .DGV_WrapMode = True, .SQL_DataColumn_Select = "twr_kod + CHAR(13) + ISNULL(twr_ean, '') + CHAR(13) + ISNULL(twr_numerkat, '')", .SQL_DataColumn_Alias = "Towar", .DGV_ColumnHeaderText = "Kod towaru / EAN / Nr Kat"})
         kolumny.AddNew(New JKDGV_Class.Kolumny_Class.Kolumna_Class With {.DGV_DomyslnieWidoczna = True, .SQL_DataColumn_Select = "Twr_KodDostawcy", .SQL_DataColumn_Alias = "Twr_KodDostawcy", .DGV_ColumnHeaderText = "Kod u dostawcy"})
         kolumny.AddNew(New JKDGV_Class.Kolumny_Class.Kolumna_Class With {.DGV_DomyslnieWidoczna = True, .DGV_CellAlignment = DataGridViewContentAlignment.BottomRight, .DGV_WrapMode = True, .SQL_DataColumn_Select = "twr_nazwa", .SQL_DataColumn_Alias = "twr_nazwa", .DGV_ColumnHeaderText = "Nazwa towaru"})
         kolumny.AddNew(New JKDGV_Class.Kolumny_Class.Kolumna_Class With {.DGV_DomyslnieWidoczna = False, .SQL_DataColumn_Select = "Twr_twrID", .SQL_DataColumn_Alias = "Twr_TwrID", .DGV_ColumnHeaderText = "Twr_twrID"})
@@ -215,10 +215,10 @@ Partial Public Class Form1
             End If
         Next
         ' The key includes the value of the item selected in ComboBox_Bazy_Wielofirmowosc, so each
-        ' database keeps its own choice; with no item selected this line fails. Setting
-        ' SelectedIndex throws when the stored value is at or beyond the number of enabled
-        ' formats, e.g. after formats are switched off.
-        ComboBox_TypPliku.SelectedIndex = CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany typ pliku " & ComboBox_Bazy_Wielofirmowosc.SelectedItem.value, "0"))
+        ' database keeps its own choice; with no item selected this line fails. A stored value at
+        ' or beyond the number of enabled formats, e.g. after formats are switched off, selects
+        ' the last one.
+        ComboBox_TypPliku.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany typ pliku " & ComboBox_Bazy_Wielofirmowosc.SelectedItem.value, "0")), ComboBox_TypPliku.Items.Count - 1)
         _Czy_Kontrola_z_ZD = (Rejestr_Odczytaj("Czy generować PZ z dokumentu ZD <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
         _Uzyj_Obcy_NumerPelny = (Rejestr_Odczytaj("Czy użyć numeru obcego dla zakładanego dokumentu (przydatne gdy generujemy np. Faktury)", False).ToString.Trim.ToUpper = "TAK")
         _load = False

@@ -94,6 +94,8 @@ Partial Public Class Form1
                 Zawartość = ""
                 Try
 
+                    JK_Dokumenty = New System.Collections.Generic.List(Of _Dokument)
+                    JK_Dokument = New _Dokument
                     Strumien_Wejsciowy = New StreamReader(OpenFileDialog1.FileName, kodowanie)
                     Zawartość = Strumien_Wejsciowy.ReadToEnd
                     ' Every escaped ampersand becomes a single space before any parser sees the
@@ -102,8 +104,6 @@ Partial Public Class Form1
                     Zawartość = Zawartość.Replace("&amp;", " ")
                     Strumien_Wejsciowy.Close()
                     '---
-                    JK_Dokumenty = New System.Collections.Generic.List(Of _Dokument)
-                    JK_Dokument = New _Dokument
                     JK_Dokument.Naglowek.DDf_Symbol = JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString
                     JK_Dokument.Naglowek.RodzajDokumentu = CInt(JK_Rejestry.Rejestr_Odczytaj("Rodzaj dokumentu", False).ToString)
                     JK_Dokument.Naglowek.TypDokumentu = CInt(JK_Rejestry.Rejestr_Odczytaj("Typ dokumentu", False).ToString)

@@ -197,6 +197,7 @@ Partial Public Class Form1
             Dim sr1 As New IO.StreamReader(JK_Bibliotekax_4.Module_JK_Funkcje.JK_LastChar(My.Application.Info.DirectoryPath, "\") & "sql.txt")
             Dim sql1 As String = ""
             sql1 = sr1.ReadToEnd
+            sr1.Close()
             JK_Bibliotekax_4.Module_JK_Tabele.Tabela_WykonajPolecenie(sql1, False, 0)
         End If
         JK_Bibliotekax_4.Module_JK_Tabele.Dodaj_Funkcje_SQL_JK_EANx("")

@@ -295,6 +295,7 @@ Partial Public Class Form1
             JK_Bibliotekax_4.Module_JK_Funkcje.oo()
 
         End If
+        f3.Dispose()
 
 
 

@@ -180,12 +180,36 @@ Public Class Form1Tests
                             Dim kody = okno.DGV_Towary.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Towar").Value & "").Split(ChrW(13))(0)).ToList
                             Assert.Contains("KAWA-ARAB-1KG", kody)
                             Assert.Contains("PAPIER-A4-80", kody)
+                            ' a product without a catalogue number keeps its code
+                            Assert.Contains("CUKIER-1KG", kody)
                             Assert.Equal(New String() {"FA - Faktura sprzedaży", "WZ - Wydanie Zewnętrzne", "RO - Rezerwacja Odbiorcy"}, okno.ComboBox_GenerujDokument.Items.Cast(Of String).ToArray)
                             Assert.StartsWith("Rozpocznij import dokumentu PZ", okno.Button_Zapisz.Text)
                             Assert.True(JK_Module_XML2OPT_PZ.Czy_umozliwic_mapowania_towarow)
                             ' every unit of the company is in the unit mapping
                             Assert.Contains("#OPAK^OPAK", JK_Rejestry.Rejestr_Odczytaj("Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", False))
                         End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Zadanie02_Start_po_wylaczeniu_formatu_gdy_zapamietany_byl_ostatni()
+        Dim okno = Program.Form1()
+        Dim flagi = Rejestry_Odczytaj("Ustawienia formatów"), wybrany = Rejestry_Odczytaj("Wybrany typ pliku CDN_Demo")
+        Dim ostatni = Na_Oknie(Function() okno.ComboBox_TypPliku.Items.Count - 1)
+        Assert.StartsWith("1,", flagi)
+        Try
+            JK_Rejestry.Rejestr_Zapisz("Wybrany typ pliku CDN_Demo", CStr(ostatni), False)
+            JK_Rejestry.Rejestr_Zapisz("Ustawienia formatów", "0" & flagi.Substring(1), False)
+            Program.Wykonaj(Sub()
+                                Using f As New Form1
+                                    f.Show()
+                                    Assert.False(f._load)
+                                    Assert.Equal(ostatni - 1, f.ComboBox_TypPliku.SelectedIndex)
+                                End Using
+                            End Sub)
+        Finally
+            JK_Rejestry.Rejestr_Zapisz("Ustawienia formatów", flagi, False)
+            JK_Rejestry.Rejestr_Zapisz("Wybrany typ pliku CDN_Demo", wybrany, False)
+        End Try
     End Sub
 
     <Fact>
@@ -216,6 +240,26 @@ Public Class Form1Tests
                                 okno.ComboBox_Bazy_Wielofirmowosc.SelectedIndex = demo
                             End Try
                             Assert.Equal(format_demo, okno.ComboBox_TypPliku.SelectedIndex)
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Zadanie03_Zmiana_firmy_gdy_zapamietane_pozycje_sa_poza_lista()
+        Dim okno = Program.Form1()
+        Program.Wykonaj(Sub()
+                            Dim typy = okno.ComboBox_TypPliku.Items.Count
+                            ' stored while the lists were longer: a warehouse since deactivated, formats since switched off
+                            JK_Rejestry.Rejestr_Zapisz("Wybrany magazyn CDN_Demo2", "2", False)
+                            JK_Rejestry.Rejestr_Zapisz("Wybrany typ pliku CDN_Demo2", CStr(typy), False)
+                            Try
+                                okno.ComboBox_Bazy_Wielofirmowosc.SelectedIndex = Indeks_Bazy(okno, "CDN_Demo2")
+                                Assert.Equal(1, okno.ComboBox_Magazyn.SelectedIndex)
+                                Assert.Equal(typy - 1, okno.ComboBox_TypPliku.SelectedIndex)
+                            Finally
+                                okno.ComboBox_Bazy_Wielofirmowosc.SelectedIndex = Indeks_Bazy(okno, "CDN_Demo")
+                                JK_Rejestry.Rejestr_Zapisz("Wybrany magazyn CDN_Demo2", "0", False)
+                                JK_Rejestry.Rejestr_Zapisz("Wybrany typ pliku CDN_Demo2", "0", False)
+                            End Try
                         End Sub)
     End Sub
 
@@ -565,6 +609,26 @@ Public Class Form1Tests
                         End Function)
     End Function
 
+    Private Shared Sub Dodaj_Mapowanie(Kod_Z_Pliku As String, Kod_OPT As String)
+        Program.Wykonaj(Sub()
+                            Using k = Polecenie("INSERT INTO JK_XML2OPT_PZ_Mapowania (JK_XML2OPT_PZ_Mapowania_Format, JK_XML2OPT_PZ_Mapowania_Typ, JK_XML2OPT_PZ_Mapowania_Wartosc1, JK_XML2OPT_PZ_Mapowania_Wartosc2) VALUES (4, 1, @p0, @p1)", Kod_Z_Pliku, Kod_OPT)
+                                k.ExecuteNonQuery()
+                            End Using
+                        End Sub)
+    End Sub
+
+    ''' <summary>Runs Akcja with products looked up by code alone (the setting restored after).</summary>
+    Private Shared Sub Tylko_po_kodzie(Akcja As Action)
+        Const Klucz As String = "Pola do oszukania towaru w Optimie"
+        Dim bylo = Rejestry_Odczytaj(Klucz)
+        JK_Rejestry.Rejestr_Zapisz(Klucz, "Twr_Kod=KodTowaru", False)
+        Try
+            Akcja()
+        Finally
+            JK_Rejestry.Rejestr_Zapisz(Klucz, bylo, False)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Kontrahent_po_NIP()
         Dim okno = Program.Form1()
@@ -662,6 +726,68 @@ Public Class Form1Tests
             Assert.Equal(New String() {Brak}, Statusy(okno))
         Finally
             Usun_Mapowania("F1-MAP-01")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Kod_z_apostrofem_znajduje_zapisane_mapowanie()
+        Dim okno = Program.Form1()
+        Try
+            Dodaj_Mapowanie("F1-O'MAP", "HERB-CZARNA-100")
+            Dekoduj(okno, Dokument("5272712349", "", Linia("F1-O'MAP")))
+            Assert.Equal(New String() {"HERB-CZARNA-100"}, Statusy(okno))
+        Finally
+            Usun_Mapowania("F1-O'MAP")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EAN_z_apostrofem_przy_towarze_znalezionym_po_kodzie()
+        Dim okno = Program.Form1()
+        ' a spreadsheet's text mark left before the EAN
+        Dekoduj(okno, Dokument("5272712349", "", Linia("HERB-CZARNA-100", "'5901234123464")))
+        Assert.Equal(New String() {"HERB-CZARNA-100"}, Statusy(okno))
+    End Sub
+
+    <Fact>
+    Public Sub EAN_innego_towaru_nie_daje_jednostki_towaru_znalezionego_po_kodzie()
+        Dim okno = Program.Form1()
+        ' 5905550002014 is the OPAK unit of KAWA-ARAB-1KG
+        Tylko_po_kodzie(Sub() Dekoduj(okno, Dokument("5272712349", "", Linia("HERB-CZARNA-100", "5905550002014", "OPAK"))))
+        Assert.Equal(New String() {"HERB-CZARNA-100"}, Statusy(okno))
+        Program.Wykonaj(Sub()
+                            Assert.Equal("OPAK", Komorka(okno, 0, "DGV_Pozycje_JM"))
+                            Assert.Equal(Color.Empty, okno.DGV_Pozycje.Rows(0).Cells("DGV_Pozycje_JM").Style.BackColor)
+                        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EAN_innego_mapowanego_towaru_nie_daje_jednostki_towaru_z_mapowania()
+        Dim okno = Program.Form1()
+        Try
+            Dodaj_Mapowanie("F1-MAP-02", "PAPIER-A4-80")
+            Dodaj_Mapowanie("F1-MAP-03", "KAWA-ARAB-1KG")
+            Tylko_po_kodzie(Sub() Dekoduj(okno, Dokument("5272712349", "", Linia("F1-MAP-02", "5905550002014", "OPAK"))))
+            Assert.Equal(New String() {"PAPIER-A4-80"}, Statusy(okno))
+            Program.Wykonaj(Sub()
+                                Assert.Equal("OPAK", Komorka(okno, 0, "DGV_Pozycje_JM"))
+                                Assert.Equal(Color.Empty, okno.DGV_Pozycje.Rows(0).Cells("DGV_Pozycje_JM").Style.BackColor)
+                            End Sub)
+        Finally
+            Usun_Mapowania("F1-MAP-02")
+            Usun_Mapowania("F1-MAP-03")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Mapowanie_na_towar_bez_EAN()
+        Dim okno = Program.Form1()
+        Try
+            Dodaj_Mapowanie("F1-MAP-04", "TRANSPORT")
+            Dekoduj(okno, Dokument("5272712349", "", Linia("F1-MAP-04")))
+            Assert.Equal(New String() {"TRANSPORT"}, Statusy(okno))
+        Finally
+            Usun_Mapowania("F1-MAP-04")
         End Try
     End Sub
 
