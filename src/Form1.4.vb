@@ -231,7 +231,7 @@ Partial Public Class Form1
                                         If Not JK_Element.JM = pom_Jm Then JK_Element.JM = Oddaj_Mapowanie_JM(Pozycja.JM.Split(" ")(0), DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
                                     End If
                                 End If
-                                If (Pozycja.Waluta & "").Trim <> "" Or ((Pozycja.Waluta & "").Trim.ToUpper <> "PLN") OrElse ((JK_Dokument.Naglowek.Waluta & "").Trim.ToUpper <> "PLN") Then
+                                If (Pozycja.Waluta & "").Trim <> "" AndAlso ((Pozycja.Waluta & "").Trim.ToUpper <> "PLN") OrElse ((JK_Dokument.Naglowek.Waluta & "").Trim.ToUpper <> "PLN") Then
                                     JK_Element.CenaW = Pozycja.Cena
                                 Else
                                     JK_Element.CenaT = Pozycja.Cena
@@ -558,7 +558,7 @@ Partial Public Class Form1
                         End If
                         ' The line's own currency is used only when the setting is not "Nagłówka",
                         ' the line has a currency and it differs from the header's.
-                        If Not Od_Naglowka AndAlso Not IsNothing(Pozycja.Waluta) AndAlso JK_Dokument.Naglowek.Waluta <> Pozycja.Waluta Then
+                        If Not Od_Naglowka AndAlso (Pozycja.Waluta & "").Trim <> "" AndAlso JK_Dokument.Naglowek.Waluta <> Pozycja.Waluta Then
                             Form_Status_Dodaj_Opis_Debug("    ustawiam SymbolWaluty: " & Pozycja.Waluta, False, "", False)
                             JK_Element.SymbolWaluty = Pozycja.Waluta
                             Form_Status_Dodaj_Opis_Debug("    ustawiam UstawCenewWalucie: " & Pozycja.Cena, False, "", False)
@@ -613,7 +613,7 @@ Partial Public Class Form1
                 'Weryfikacja zgodności zapisu/sumy
                 If Od_Naglowka Then
                     If JK_Dok.RazemNetto <> JK_Dokument.Naglowek.RazemNetto Then
-                        Form_Status_Dodaj_Opis("#PWykryto różnice w podsumowaniu wartości NETTO dokumentu: wartość z Optimy: " & Format(JK_Dok.RazemNettoWal, "# ### ##0.00") & " z pliku: " & Format(JK_Dokument.Naglowek.RazemNetto, "# ### ##0.00"), False, "", False, False)
+                        Form_Status_Dodaj_Opis("#PWykryto różnice w podsumowaniu wartości NETTO dokumentu: wartość z Optimy: " & Format(JK_Dok.RazemNetto, "# ### ##0.00") & " z pliku: " & Format(JK_Dokument.Naglowek.RazemNetto, "# ### ##0.00"), False, "", False, False)
 
                     End If
                     If JK_Dok.RazemVAT <> JK_Dokument.Naglowek.RazemVAT Then
@@ -621,7 +621,7 @@ Partial Public Class Form1
 
                     End If
                     If JK_Dok.RazemBrutto <> JK_Dokument.Naglowek.RazemBrutto Then
-                        Form_Status_Dodaj_Opis("#PWykryto różnice w podsumowaniu wartości BRUTTO dokumentu: wartość z Optimy: " & Format(JK_Dok.RazemBruttoWal, "# ### ##0.00") & " z pliku: " & Format(JK_Dokument.Naglowek.RazemBrutto, "# ### ##0.00"), False, "", False, False)
+                        Form_Status_Dodaj_Opis("#PWykryto różnice w podsumowaniu wartości BRUTTO dokumentu: wartość z Optimy: " & Format(JK_Dok.RazemBrutto, "# ### ##0.00") & " z pliku: " & Format(JK_Dokument.Naglowek.RazemBrutto, "# ### ##0.00"), False, "", False, False)
 
                     End If
                 Else

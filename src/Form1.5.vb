@@ -83,12 +83,11 @@ Partial Public Class Form1
                     Form_Status_Dodaj_Opis($"#S      zaktualizowano {Liczba_Zaktualizowanych_Pozycji} towarów.", False, "", False, False)
 
                     Sql = ""
-                    Sql = $"Update {Baza_SQL}.CDN.TwrCeny set {Sql}"
                     For Each Cena_Sql As String In Cena_Aktualizuj
                         If Sql.Trim <> "" Then Sql += " , "
-                        Sql += $" TwC_Wartosc =  TwrCeny_1.{Cena_Sql.Trim}"
+                        Sql += $"'{Replace(Cena_Sql.Trim, "'", "''")}'"
                     Next
-                    Sql += $" FROM {Baza_SQL}.CDN.TwrCeny INNER JOIN CDN.Towary AS Towary_1 ON {Baza_SQL}.CDN.Towary.{Pole_Odszukaj} = Towary_1.{Pole_Odszukaj}  where {Baza_SQL}.cdn.Towary.{Pole_Odszukaj} = '{Replace(Wartosc_Odnalezienia, "'", "''")}' "
+                    Sql = $"Update {Baza_SQL}.CDN.TwrCeny set TwC_Wartosc =  TwrCeny_1.TwC_Wartosc FROM {Baza_SQL}.CDN.TwrCeny INNER JOIN {Baza_SQL}.CDN.Towary ON {Baza_SQL}.CDN.TwrCeny.TwC_TwrID = {Baza_SQL}.CDN.Towary.Twr_TwrID INNER JOIN CDN.Towary AS Towary_1 ON {Baza_SQL}.CDN.Towary.{Pole_Odszukaj} = Towary_1.{Pole_Odszukaj} INNER JOIN CDN.TwrCeny AS TwrCeny_1 ON TwrCeny_1.TwC_TwrID = Towary_1.Twr_TwrID AND TwrCeny_1.TwC_TwCNumer = {Baza_SQL}.CDN.TwrCeny.TwC_TwCNumer INNER JOIN CDN.DefCeny ON DfC_DfCID = TwrCeny_1.TwC_TwCNumer  where {Baza_SQL}.cdn.Towary.{Pole_Odszukaj} = '{Replace(Wartosc_Odnalezienia, "'", "''")}' and DfC_Nazwa in ({Sql}) "
                     Liczba_Zaktualizowanych_Pozycji = Tabela_WykonajPolecenie_Baza(Baza_SQL, Sql, 0)
                     Form_Status_Dodaj_Opis($"#S      zaktualizowano {Liczba_Zaktualizowanych_Pozycji} cen towarów.", False, "", False, False)
 

@@ -50,7 +50,7 @@ Public Class Form31
         Dim pom() As TreeNode = TreeView_Grupy.Nodes.Find(GrupaID, True)
         If pom.Length > 0 Then
 
-            If TypeOf TreeView_Grupy.SelectedNode Is TreeNode Then
+            If TypeOf pom(0) Is TreeNode Then
                 TreeView_Grupy.SelectedNode = pom(0)
                 If Not TreeView_Grupy.Enabled = True Then
                     TreeView_Grupy.HideSelection = True

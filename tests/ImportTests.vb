@@ -285,13 +285,15 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub Aktualizacja_towarow_w_innej_bazie_przepisuje_pola_a_blad_polecenia_cen_jest_zgloszony()
+    Public Sub Aktualizacja_towarow_w_innej_bazie_przepisuje_pola_i_wybrane_ceny()
         Ustaw("Czy aktualizować towary w innych bazach <Tak/Nie>", "Tak")
         Ustaw("Nazwy SQL baz do aktualizacji rozdzielone średnikiem", "CDN_Demo2")
         Ustaw("Nazwa pola do odszukania towaru w innych bazach", "Twr_Kod")
         Ustaw("Nazwy pól do aktualizacji w innych bazach rozdzielone średnikiem", "Twr_Nazwa;Twr_Opis")
-        Dim Ceny_Przed As DataTable = Tabela_Bazy("CDN_Demo2", "SELECT TwC_TwrID, TwC_TwCNumer, TwC_Wartosc FROM CDN.TwrCeny ORDER BY TwC_TwrID, TwC_TwCNumer")
-        Dim Okna = Jak_Uzytkownik(Sub(o) Importuj("elektromax_fv.xml", XML1))
+        Ustaw("Nazwy cen do aktualizacji w innych bazach rozdzielone średnikiem", "Detaliczna")
+        ' Every price there differs from CDN_Demo's before the import.
+        Tabela_Bazy("CDN_Demo2", "UPDATE CDN.TwrCeny SET TwC_Wartosc = 1")
+        Jak_Uzytkownik(Sub(o) Importuj("elektromax_fv.xml", XML1))
 
         ' The saved PZ holds the paper and the cable: both take name and description from CDN_Demo.
         Dim Papier As DataRow = Tabela_Bazy("CDN_Demo2", "SELECT Twr_Nazwa, Twr_Opis FROM CDN.Towary WHERE Twr_Kod = @p0", "PAPIER-A4-80").Rows(0)
@@ -299,13 +301,12 @@ Public Class ImportTests
         Assert.True(IsDBNull(Papier("Twr_Opis")))
         ' A product not on the document keeps its old name there.
         Assert.Equal("Kawa Arabica 1kg ziarno", CStr(Tabela_Bazy("CDN_Demo2", "SELECT Twr_Nazwa FROM CDN.Towary WHERE Twr_Kod = @p0", "KAWA-ARAB-1KG").Rows(0)(0)))
-        ' The price statement (Form1.5.vb:85-91) stays as written: it fails, the failure is
-        ' reported for each line, and no price changes.
-        Assert.Equal(2, Dziennik().Where(Function(w) w.Contains("Błąd wykonania polecenia w bazie CDN_Demo2")).Count)
-        Assert.Contains(Okna.Komunikaty, Function(k) k <> "" AndAlso Not k.Contains("Wersja DEMO") AndAlso Not k.Contains("Pamiętaj"))
-        Dim Ceny_Po As DataTable = Tabela_Bazy("CDN_Demo2", "SELECT TwC_TwrID, TwC_TwCNumer, TwC_Wartosc FROM CDN.TwrCeny ORDER BY TwC_TwrID, TwC_TwCNumer")
-        Assert.Equal(Ceny_Przed.Rows.Cast(Of DataRow).Select(Function(w) Kwota(w("TwC_Wartosc"))).ToArray,
-                     Ceny_Po.Rows.Cast(Of DataRow).Select(Function(w) Kwota(w("TwC_Wartosc"))).ToArray)
+        Assert.DoesNotContain(Dziennik(), Function(w) w.Contains("Błąd wykonania polecenia"))
+        ' Only the retail price (number 2) of the two products takes CDN_Demo's value.
+        Dim Zmienione = Tabela_Bazy("CDN_Demo2", "SELECT TwC_TwrID, TwC_TwCNumer, TwC_Wartosc FROM CDN.TwrCeny WHERE TwC_Wartosc <> 1 ORDER BY TwC_TwrID").Rows.Cast(Of DataRow).ToList
+        Assert.Equal({5, 6}, Zmienione.Select(Function(w) CInt(w("TwC_TwrID"))))
+        Assert.All(Zmienione, Sub(w) Assert.Equal(2, CInt(w("TwC_TwCNumer"))))
+        Assert.Equal({24.99D, 6.5D}, Zmienione.Select(Function(w) Kwota(w("TwC_Wartosc"))))
     End Sub
 
     <Fact>

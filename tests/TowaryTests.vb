@@ -173,6 +173,8 @@ Public Class TowaryTests
                             Dim Na_Liscie As New List(Of String)
                             Assert.Empty(Z_Oknami(Of Form31)(Sub() f.Button_DodajTowar_Wiele.PerformClick(),
                                                              Sub(f31)
+                                                                 ' The file's group (here the main group 0) is chosen on opening.
+                                                                 Assert.Equal("0", f31.TreeView_Grupy.SelectedNode?.Name)
                                                                  For Each r As DataGridViewRow In f31.DGV_Towary.Rows
                                                                      Na_Liscie.Add(CStr(r.Cells("KodTowaru").Value))
                                                                  Next
