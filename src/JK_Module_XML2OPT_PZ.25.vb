@@ -131,7 +131,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                                             Next
                                         Case "CenaPLN".ToUpper
-                                            Pozycja.Cena = xmlElement1.InnerText.Trim.Replace(".", "")
+                                            Pozycja.Cena = xmlElement1.InnerText.Trim.Replace(".", ",")
                                     End Select
                                 Next
                                 JK_Dokument.DodajPozycje(Pozycja)
@@ -263,7 +263,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                         Pozycja.StawkaVAT = CStr(CDbl(_INVOICE_LINE_ATR.InnerText.Trim.Replace(".", ",").Replace("%", "")))
                                                         Pozycja.FlagaVAT = Sprawdz_Flage_VAT(Pozycja.StawkaVAT)
                                                     Case "NET_AMOUNT".ToUpper
-                                                        Pozycja.Cena = _INVOICE_LINE_ATR.InnerText.Trim.Replace(".", "")
+                                                        Pozycja.Cena = _INVOICE_LINE_ATR.InnerText.Trim.Replace(".", ",")
                                                 End Select
                                             Next
 

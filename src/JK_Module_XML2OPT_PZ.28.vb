@@ -102,8 +102,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
 											Case "cbc:LineExtensionAmount".ToUpper
 												' This is the line's LineExtensionAmount, which in
 												' this format is the line's net total, not a unit
-												' price.
-												poz.Cena = CDbl(element3.InnerText.Trim.Replace(".", ","))
+												' price, so it is divided by the quantity read just
+												' before it.
+												poz.Cena = CDbl(element3.InnerText.Trim.Replace(".", ",")) / poz.Ilosc
 											Case "cac:Item".ToUpper
 												For Each element4 As System.Xml.XmlElement In element3
 													Select Case element4.Name.ToUpper

@@ -35,12 +35,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                                         Dim ile As Integer = 0
                                         For Each node4 As XmlElement In node3
-                                            ' The counter stops reading summary lines once three
-                                            ' amounts have been counted. A first Tax-Summary-Line
-                                            ' holding all three sets the totals, and later lines
-                                            ' are skipped. Lines holding fewer fields overwrite
-                                            ' earlier values rather than adding to them.
-                                            If ile < 3 AndAlso node4.Name.ToUpper = "Tax-Summary-Line".ToUpper Then
+                                            ' There is one Tax-Summary-Line per VAT rate, so the
+                                            ' amounts of every line are added up into the totals.
+                                            If node4.Name.ToUpper = "Tax-Summary-Line".ToUpper Then
                                                 For Each node5 As XmlElement In node4
 
                                                     Select Case node5.Name.ToUpper
@@ -50,13 +47,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                             ' parses with the current culture. So "123.45" reads
                                                             ' as 123.45 only where the comma is the decimal
                                                             ' separator.
-                                                            JK_Dokument.Naglowek.RazemNetto = CDbl(node5.InnerText.Trim.Replace(".", ","))
+                                                            JK_Dokument.Naglowek.RazemNetto += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                         Case "TaxAmount".ToUpper
                                                             ile += 1
-                                                            JK_Dokument.Naglowek.RazemVAT = CDbl(node5.InnerText.Trim.Replace(".", ","))
+                                                            JK_Dokument.Naglowek.RazemVAT += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                         Case "GrossAmount".ToUpper
                                                             ile += 1
-                                                            JK_Dokument.Naglowek.RazemBrutto = CDbl(node5.InnerText.Trim.Replace(".", ","))
+                                                            JK_Dokument.Naglowek.RazemBrutto += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                     End Select
                                                 Next
                                             End If

@@ -226,11 +226,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                         End If
                                     Next
                                     Dim pozycja_do_poprawy = JK_Dokument.Pozycje(index)
-                                    ' The difference is spread over the quantity and rounded to 2
-                                    ' places before it is added. Example: 0.03 over a quantity of
-                                    ' 2 is 0.015, which rounds to 0.02 per unit.
-                                    pozycja_do_poprawy.Cena = pozycja_do_poprawy.Cena + Math.Round(Math.Abs(sumaNETTO_pozycji_po_indeksacji - JK_Dokument.Naglowek.RazemNetto) / pozycja_do_poprawy.Ilosc, 2, MidpointRounding.AwayFromZero)
-                                    Module_Form_Status.Form_Status_Dodaj_Opis_Debug("     pozycja: " + pozycja_do_poprawy.KodTowaru + " cena podnisiona o groszy: " + Format$(Math.Round(Math.Abs(sumaNETTO_pozycji_po_indeksacji - JK_Dokument.Naglowek.RazemNetto) / pozycja_do_poprawy.Ilosc, 2, MidpointRounding.AwayFromZero), "### ### ##0.00"), False, "", False)
+                                    ' The signed difference is spread over the quantity and rounded
+                                    ' to 2 places before it is added, so a sum above RazemNetto lowers
+                                    ' the price. Example: 0.03 over a quantity of 2 is 0.015, which
+                                    ' rounds to 0.02 per unit.
+                                    pozycja_do_poprawy.Cena = pozycja_do_poprawy.Cena + Math.Round((JK_Dokument.Naglowek.RazemNetto - sumaNETTO_pozycji_po_indeksacji) / pozycja_do_poprawy.Ilosc, 2, MidpointRounding.AwayFromZero)
+                                    Module_Form_Status.Form_Status_Dodaj_Opis_Debug("     pozycja: " + pozycja_do_poprawy.KodTowaru + " cena podnisiona o groszy: " + Format$(Math.Round((JK_Dokument.Naglowek.RazemNetto - sumaNETTO_pozycji_po_indeksacji) / pozycja_do_poprawy.Ilosc, 2, MidpointRounding.AwayFromZero), "### ### ##0.00"), False, "", False)
                                     JK_Dokument.Pozycje(index) = pozycja_do_poprawy
                                 End If
                                 Module_Form_Status.Form_Status_Dodaj_Opis_Debug("Koniec korekty cen o Indeksację.", False, "", False)

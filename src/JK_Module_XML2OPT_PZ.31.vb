@@ -87,6 +87,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                             Select Case _XmlElement_5.Name.ToUpper
                                                                 Case "Quantity".ToUpper
                                                                     _Pozycja.Ilosc = CDbl(_XmlElement_5.InnerText.Trim.Replace(".", ","))
+                                                                Case "UnitOfMeasure".ToUpper
                                                                     _Pozycja.JM = JK_Form_Mapowanie_Module.Oddaj_Mapowanie_JM(_XmlElement_5.InnerText.Trim, DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
                                                                 Case "OriginalCurrency".ToUpper
                                                                     _Pozycja.Waluta = _XmlElement_5.InnerText.Trim

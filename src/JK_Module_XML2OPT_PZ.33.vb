@@ -18,7 +18,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             _Dane = New DataTable
 
             _Dane = JK_Funkcje_Plikow.JK_Plik_XLS_to_DataTable(_FileName, "Verkaufsauftragszeilen", JK_CRC32_Module._Encoding_Enum.Domyslne, True, 3, False, IIf(Module_JK_Licencja._Czy_Wersja_Demo, 5, -1), "", "")
-            If _Dane.Rows.Count > 2 Then
+            If _Dane.Rows.Count > 1 Then
                 Try
                     Dim _Belegnr As String = ""
                     Dim Czy_jest_naglowek As Boolean = False
@@ -64,12 +64,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         End If
 
 
-                        ' AndAlso binds tighter than Or, so this reads as (non-blank Nr that
-                        ' differs from the previous one) Or (row's Belegnr differs from the
-                        ' current document). A row repeating the previous Nr within the same
-                        ' document starts no new line and adds nothing, so only the first row of
-                        ' such a run supplies quantity and price.
-                        If _Wiersz.Item("Nr#").ToString.Trim <> "" AndAlso _Nr.Trim <> _Wiersz.Item("Nr#") Or _Belegnr.Trim <> _Wiersz.Item("Belegnr#") Then
+                        ' A row with a non-blank Nr starts a new line when its Nr differs from the
+                        ' previous one or its Belegnr differs from the current document; a row
+                        ' with a blank Nr never does. A row repeating the previous Nr within the
+                        ' same document starts no new line and adds nothing, so only the first row
+                        ' of such a run supplies quantity and price.
+                        If _Wiersz.Item("Nr#").ToString.Trim <> "" AndAlso (_Nr.Trim <> _Wiersz.Item("Nr#") Or _Belegnr.Trim <> _Wiersz.Item("Belegnr#")) Then
                             If Czy_jest_pozycja_doc = True Then
                                 _pozycja.Opis = _Opis
                                 JK_Dokument.DodajPozycje(_pozycja)

@@ -51,7 +51,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
         Public Sub SetValue(newFieldValue As Object, fieldName As String)
             Dim field As System.Reflection.FieldInfo = Me.GetType().GetField(fieldName, System.Reflection.BindingFlags.Public + System.Reflection.BindingFlags.Instance)
-            field.SetValue(Me, newFieldValue)
+            ' The field is set on a copy of Me boxed as a ValueType, as in Pozycja_Ustaw_wartosc_pola,
+            ' and the fields are then copied back from it.
+            Dim Kopia As System.ValueType = Me
+            field.SetValue(Kopia, newFieldValue)
+            Dim Nowy As _Dokument = CType(Kopia, _Dokument)
+            Byl_juz_importowany = Nowy.Byl_juz_importowany : Naglowek = Nowy.Naglowek : Pozycje = Nowy.Pozycje
         End Sub
 
     End Structure
@@ -221,10 +226,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
             Dim Dokument_Wiersze_filtred As New DataTable
 
-            ' Header row 0 is skipped by the loop, so at least three rows are needed. With 3 rows,
-            ' documents are built from rows 1 and 2. Fewer rows fall through to the generic
-            ' decoding error below.
-            If Dokument_Naglowek.Rows.Count > 2 Then
+            ' Header row 0 is skipped by the loop, so at least two rows are needed. With 2 rows,
+            ' one document is built from row 1. Fewer rows fall through to the generic decoding
+            ' error below.
+            If Dokument_Naglowek.Rows.Count > 1 Then
                 Try
                     Dim DodawanieAuto_Kontrahenta As Boolean = False
                     Dim Dokument_Pozycja_pusta As New InvoiceLine

@@ -217,10 +217,10 @@ Partial Module JK_Module_XML2OPT_PZ
             Dim Pozycja As InvoiceLine
             Pozycja = Nothing
             Dim IlePoz As Integer = 1
-            ' Skips the column header at index 0 and the last element. For "hdr\nA\nB\n" the parts
-            ' are hdr, A, B and an empty one, so A and B are read. A file without a final newline
-            ' loses its last row.
-            For i = 1 To Linie.Length - 2
+            ' Skips the column header at index 0 and a blank last element. For "hdr\nA\nB\n" the
+            ' parts are hdr, A, B and an empty one, so A and B are read; without the final newline
+            ' B is the last element and is read as well.
+            For i = 1 To Linie.Length - If(Linie(Linie.Length - 1).Trim = "", 2, 1)
                 ' Uses fields 1 name, 2 EAN, 3 quantity and 5 price. A row with fewer than six
                 ' fields throws, and the whole import fails.
                 Dim Linia() As String = Linie(i).Split(";")
@@ -338,8 +338,9 @@ Partial Module JK_Module_XML2OPT_PZ
 
 
             Dim IlePoz As Integer = 1
-            ' The first line supplies header data and is not imported as an item.
-            For i = 1 To Linie.Length - 2
+            ' The first line supplies header data and is not imported as an item. A blank last
+            ' element, left by a final newline, is not read.
+            For i = 1 To Linie.Length - If(Linie(Linie.Length - 1).Trim = "", 2, 1)
 
                 Linia = Linie(i).Split(";")
                 ' Rows with an empty product code in column 2 are skipped. Rows used need at least

@@ -227,6 +227,13 @@ Public Class FormatyTests
     End Sub
 
     <Fact>
+    Public Sub SBS_Sp_z_oo_sumuje_linie_podsumowania_VAT()
+        ' A second Tax-Summary-Line (8 %) adds to the totals.
+        Dim d = Jeden(Wczytaj("SBS Sp. z o.o.", "sbs.xml", Function(t) SBS_Sp_z_oo(t.Replace("</Tax-Summary>", "<Tax-Summary-Line><TaxAmount>8.00</TaxAmount><TaxableAmount>100.00</TaxableAmount><GrossAmount>108.00</GrossAmount></Tax-Summary-Line></Tax-Summary>"), False)))
+        Naglowek(d, "SBS Sp. z o.o.", "6340127754", "FVS/2024/03/1172", New Date(2024, 3, 8), New Date(2024, 3, 7), 887.2, 189.06, 1076.26)
+    End Sub
+
+    <Fact>
     Public Sub BERTUS_czyta_probke_w_Windows_1250()
         Dim d = Jeden(Wczytaj("BERTUS", "bertus.xml", Function(t) BERTUS(t, False)))
         Naglowek(d, "BERTUS Sp. z o.o.", "5842138753", "BRT/FV/0345/24", New Date(2024, 3, 11), New Date(2024, 3, 11), 485, 111.55, 596.55)
@@ -417,7 +424,7 @@ Public Class FormatyTests
 
     <Fact>
     Public Sub Press_Glass_czyta_probke_w_Windows_1250()
-        ' The name joins Opis and Opis1 and the code is its CRC32; prices are written as 1.245,00.
+        ' The name joins Opis and Opis1 and the code is its CRC32; a price may have a decimal point.
         Dim d = Jeden(Wczytaj("Press Glass sp. z o.o.", "press_glass.xml", Function(t) Press_Glass(t, False)))
         Naglowek(d, "PRESS GLASS SA", "7792374517", "FS/PG/24/017734", New Date(2024, 3, 28), New Date(2024, 3, 27), 6953, 1599.19, 8552.19)
         Assert.Equal("ul. Kościuszki 10", d.Naglowek.Podmiot.Adres)
@@ -429,7 +436,7 @@ Public Class FormatyTests
 
     <Fact>
     Public Sub Yawal_czyta_probke()
-        ' A line is an order: its number is the name and its net amount (written 4.380,00) the price.
+        ' A line is an order: its number is the name and its net amount (written 4380.00) the price.
         Dim d = Jeden(Wczytaj("Yawal S.A.", "yawal.xml", Function(t) Yawal(t, False)))
         Naglowek(d, "YAWAL S.A.", "8942953112", "FVS/24/04518", New Date(2024, 3, 15), New Date(2024, 3, 15), 5506.4, 1266.47, 6772.87)
         Assert.Equal("21-500", d.Naglowek.Podmiot.KodPocztowy)
@@ -440,13 +447,13 @@ Public Class FormatyTests
 
     <Fact>
     Public Sub Peppol_eu_czyta_probke()
-        ' The seller's item identification is taken as the EAN; the price is the line's net amount.
+        ' The seller's item identification is taken as the EAN; the price is the line's net amount over its quantity.
         Dim d = Jeden(Wczytaj("Peppol_eu", "peppol.xml", Function(t) Peppol_eu(t, False)))
         Naglowek(d, "Nordic Tools AB Sp. z o.o.", "7251902330", "INV-2024-000731", New Date(2024, 3, 18), New Date(2024, 3, 18), 328.9, 75.65, 404.55)
         Assert.Equal("ul. Portowa 14", d.Naglowek.Podmiot.Adres)
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), Nothing, "5901234003148", "Szlifierka kątowa 125 mm 900 W", 1, 289, "23")
-        Pozycja(d.Pozycje(1), Nothing, "5901234003216", "Tarcza do cięcia stali 125x1,0 mm op. 10", 1, 39.9, "23")
+        Pozycja(d.Pozycje(1), Nothing, "5901234003216", "Tarcza do cięcia stali 125x1,0 mm op. 10", 3, 13.3, "23")
     End Sub
 
     <Fact>
@@ -461,12 +468,31 @@ Public Class FormatyTests
     End Sub
 
     <Fact>
+    Public Sub Decco_S_A__indeksacja_konczy_na_netto_faktury()
+        ' The rounded shares (16.7 + 16.7 + 66.7 %) of the surcharge IDX overshoot the net by 0.10.
+        Dim Klucze = {"Czy indeksować ceny", "Kody towarów którymi indeksujemy ceny"}
+        Dim Poprzednie = Klucze.Select(Function(k) JK_Rejestry.Rejestr_Odczytaj(k, False)).ToArray
+        JK_Rejestry.Rejestr_Zapisz(Klucze(0), "TAK", False)
+        JK_Rejestry.Rejestr_Zapisz(Klucze(1), "IDX", False)
+        Try
+            Dim Xml = "<FAKTURA><POZYCJE>" & String.Concat({"A", "B", "C", "IDX"}.Zip({10, 10, 40, 100}, Function(k, n) "<POZYCJA><Kod>" & k & "</Kod><ILOSC>1</ILOSC><Netto>" & n & "</Netto></POZYCJA>")) & "</POZYCJE></FAKTURA>"
+            Dim d = Jeden(Wczytaj("Decco S.A.", "decco.xml", Function(t) Decco_S_A_(Xml, False)))
+            Assert.Equal(160, d.Pozycje.Sum(Function(p) p.Cena * p.Ilosc), 4)
+        Finally
+            JK_Rejestry.Rejestr_Zapisz(Klucze(0), Poprzednie(0), False)
+            JK_Rejestry.Rejestr_Zapisz(Klucze(1), Poprzednie(1), False)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Faktura_XML_AR_czyta_probke()
         Dim d = Jeden(Wczytaj("Faktura_XML_AR (np. ARInvoices1000.xml)", "ar_invoices.xml", Function(t) Faktura_XML_AR(t, False)))
         Naglowek(d, "Kuehne Logistics Polska Sp. z o.o.", "9512034484", "ARI-1000/2024", New Date(2024, 3, 31), New Date(2024, 3, 29), 1916, 440.68, 2356.68)
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "FRT", Nothing, "Fracht drogowy Stryków - Poznań", 1, 1850, "23")
         Pozycja(d.Pozycje(1), "PAL", Nothing, "Wymiana palet EUR", 12, 5.5, "23")
+        ' No unit element: the quantity gives no unit, so the product keeps its own.
+        Assert.Null(d.Pozycje(1).JM)
         Assert.Equal(2, d.Pozycje(0).FlagaVAT)
     End Sub
 
@@ -556,6 +582,19 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), Nothing, "5901234004688", "Kubek termiczny 450 ml stalowy", 8, 29, "23")
         Pozycja(d.Pozycje(1), Nothing, "5901234004756", "Butelka filtrująca 600 ml", 5, 34.5, "23")
+    End Sub
+
+    <Fact>
+    Public Sub wFirma_csv_czyta_ostatni_wiersz_bez_konca_linii()
+        Dim d = Jeden(Wczytaj("wFirma (np. zamowienie30271-2024.csv)", "wfirma.csv", Function(t) wFirma_csv(t.TrimEnd(), False)))
+        Assert.Equal(2, d.Pozycje.Length)
+    End Sub
+
+    <Fact>
+    Public Sub DIFOX_csv_czyta_ostatni_wiersz_bez_konca_linii()
+        Dim d = Jeden(Wczytaj("DIFOX (np. 74994405.csv)", "difox.csv", Function(t) DIFOX_csv(t.TrimEnd(), False)))
+        Assert.Equal(3, d.Pozycje.Length)
+        Assert.Equal(920, d.Naglowek.RazemNetto, 2)
     End Sub
 
     <Fact>
@@ -662,6 +701,21 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(0), "47105", Nothing, "Revisionsdeckel RK 300", 4, 15.25, "0")
     End Sub
 
+    <Fact>
+    Public Sub Beck_Heun_xls_wiersz_bez_Belegnr_i_Nr_dopisuje_opis()
+        ' The continuation row has a blank Belegnr. as well as a blank Nr.
+        Dim d = Jeden(Wczytaj_XLS("Beck+Heun", "beck_heun_ciag.xlsx", Function(p) Beck_Heun_xls(p, False)))
+        Assert.Single(d.Pozycje)
+        Assert.Equal("KPos.:10000" & vbNewLine & "Farbe: anthrazit RAL 7016" & vbNewLine, d.Pozycje(0).Opis)
+    End Sub
+
+    <Fact>
+    Public Sub Beck_Heun_xls_czyta_zamowienie_z_jednym_wierszem()
+        ' Under the column names: the field-number row and a single order row.
+        Dim d = Jeden(Wczytaj_XLS("Beck+Heun", "jeden_wiersz.xlsx", Function(p) Beck_Heun_xls(p, False)))
+        Pozycja(d.Pozycje(0), "46812", Nothing, "Rollladenkasten RG 20 1200 mm", 6, 48.5, "0")
+    End Sub
+
     <Theory>
     <InlineData("teknomet_sprzedaz.xlsx")>
     <InlineData("teknomet_sprzedaz.xls")>
@@ -702,6 +756,21 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "Towar", Nothing, "BL-2-1250", 10, 251, "23")
         Pozycja(d.Pozycje(1), "Towar", Nothing, "RU-21-3", 60, 11.4, "23")
+    End Sub
+
+    <Fact>
+    Public Sub TEKNOMET_Zakup_xls_czyta_jedna_fakture()
+        ' The header sheet holds the field-number row and a single invoice.
+        Dim d = Jeden(Wczytaj_XLS("TEKNOMET_Zakup_xls", "jeden_wiersz.xlsx", Function(p) TEKNOMET_Zakup_xls(p, False)))
+        Assert.Equal("FV/2024/03/771", d.Naglowek.NumerObcy)
+        Pozycja(Assert.Single(d.Pozycje), "Towar", Nothing, "PR-40X40X3", 240, 14.2, "23")
+    End Sub
+
+    <Fact>
+    Public Sub Dokument_SetValue_zmienia_pole_dokumentu()
+        Dim d As New _Dokument
+        d.SetValue(True, "Byl_juz_importowany")
+        Assert.True(d.Byl_juz_importowany)
     End Sub
 
 #End Region
