@@ -32,8 +32,8 @@ Public Class BazaTests
         End Using
     End Function
 
-    ''' <summary>The statements of Form1.5.vb (Aktualizacja_Towarow_W_Innych_Bazach) for one product and database: the products' fields, then the prices.</summary>
-    Private Shared Function Polecenia_Aktualizacji(Baza_SQL As String, Pole_Odszukaj As String, Wartosc_Odnalezienia As String, Pole_Aktualizuj() As String, Cena_Aktualizuj() As String) As String()
+    ''' <summary>The products' statement of Form1.5.vb (Aktualizacja_Towarow_W_Innych_Bazach) for one product and database.</summary>
+    Private Shared Function Polecenie_Aktualizacji(Baza_SQL As String, Pole_Odszukaj As String, Wartosc_Odnalezienia As String, Pole_Aktualizuj() As String) As String
         Dim Sql As String = ""
         For Each Pole_Sql As String In Pole_Aktualizuj
             If Sql.Trim <> "" Then Sql += " , "
@@ -41,14 +41,7 @@ Public Class BazaTests
         Next
         Sql = $"Update {Baza_SQL}.CDN.Towary set {Sql}"
         Sql += $" FROM {Baza_SQL}.CDN.Towary INNER JOIN CDN.Towary AS Towary_1 ON {Baza_SQL}.CDN.Towary.{Pole_Odszukaj} = Towary_1.{Pole_Odszukaj}  where {Baza_SQL}.cdn.Towary.{Pole_Odszukaj} = '{Replace(Wartosc_Odnalezienia, "'", "''")}' "
-        Dim Sql_Ceny As String = ""
-        Sql_Ceny = $"Update {Baza_SQL}.CDN.TwrCeny set {Sql_Ceny}"
-        For Each Cena_Sql As String In Cena_Aktualizuj
-            If Sql_Ceny.Trim <> "" Then Sql_Ceny += " , "
-            Sql_Ceny += $" TwC_Wartosc =  TwrCeny_1.{Cena_Sql.Trim}"
-        Next
-        Sql_Ceny += $" FROM {Baza_SQL}.CDN.TwrCeny INNER JOIN CDN.Towary AS Towary_1 ON {Baza_SQL}.CDN.Towary.{Pole_Odszukaj} = Towary_1.{Pole_Odszukaj}  where {Baza_SQL}.cdn.Towary.{Pole_Odszukaj} = '{Replace(Wartosc_Odnalezienia, "'", "''")}' "
-        Return {Sql, Sql_Ceny}
+        Return Sql
     End Function
 
 #End Region
@@ -153,7 +146,7 @@ Public Class BazaTests
             Wykonaj_SQL("CDN_Demo2", "INSERT INTO CDN.Towary (Twr_Kod, Twr_Nazwa, Twr_Opis, Twr_JM) VALUES (@p0, @p1, @p2, @p3)", Kod, "Stara nazwa", Nothing, "SZT")
             Program.Wykonaj(Sub()
                                 Using k As New Okna
-                                    Dim Sql As String = Polecenia_Aktualizacji("CDN_Demo2", "Twr_Kod", Kod, {"Twr_Nazwa", "Twr_Opis"}, {"Detaliczna"})(0)
+                                    Dim Sql As String = Polecenie_Aktualizacji("CDN_Demo2", "Twr_Kod", Kod, {"Twr_Nazwa", "Twr_Opis"})
                                     Assert.Equal(1, Module_JK_Tabele.Tabela_WykonajPolecenie_Baza("CDN_Demo2", Sql, 0))
                                     Dim Wynik As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Nazwa, Twr_Opis", "CDN_Demo2.CDN.Towary", "Twr_Kod = N'" & Kod & "'")
                                     Assert.Equal("Nowa nazwa – zażółć", Wynik.Rows(0)("Twr_Nazwa"))
@@ -179,9 +172,8 @@ Public Class BazaTests
         Program.Form1()
         Program.Wykonaj(Sub()
                             Using k As New Okna
-                                ' Form1.5.vb:85-91: the price statement as the program builds it ("set  , ...").
-                                Dim Sql_Ceny As String = Polecenia_Aktualizacji("CDN_Demo2", "Twr_Kod", "KAWA-ARAB-1KG", {"Twr_Nazwa"}, {"Detaliczna", "Zakupu"})(1)
-                                Assert.Contains("set  , ", Sql_Ceny)
+                                ' A statement with a syntax error.
+                                Dim Sql_Ceny As String = "Update CDN_Demo2.CDN.TwrCeny set  , TwC_Wartosc = 1"
                                 Assert.Equal(0, Module_JK_Tabele.Tabela_WykonajPolecenie_Baza("CDN_Demo2", Sql_Ceny, 0))
                                 Assert.Equal(-1, Module_JK_Tabele.Tabela_WykonajPolecenie("delete from JK_Brak_Tabeli where 1 = 1", False, 0))
                                 Dim Pusta As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Kod", "CDN.Towary", "Twr_Brak_Kolumny = 1")
