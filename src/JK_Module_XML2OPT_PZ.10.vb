@@ -219,11 +219,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 For Each kategoria As Object In DOCXML
                     If TypeOf (kategoria) Is System.Xml.XmlElement Then
 
-                        For Each element As XmlElement In kategoria
+                        For Each element As XmlElement In kategoria.SelectNodes("*")
 
                             If element.Name.ToUpper = "Invoice-Summary".ToUpper Then
 
-                                For Each pojecienaglowka As XmlElement In element
+                                For Each pojecienaglowka As XmlElement In element.SelectNodes("*")
 
                                     Select Case pojecienaglowka.Name.ToUpper
 
@@ -242,7 +242,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             If element.Name.ToUpper = "Invoice-Header".ToUpper Then
 
-                                For Each pojecienaglowka As XmlElement In element
+                                For Each pojecienaglowka As XmlElement In element.SelectNodes("*")
 
                                     Select Case pojecienaglowka.Name.ToUpper
 
@@ -269,11 +269,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             If element.Name.ToUpper = "Invoice-Parties".ToUpper Then
 
-                                For Each dostawcaodbiorca As XmlElement In element
+                                For Each dostawcaodbiorca As XmlElement In element.SelectNodes("*")
                                     ' Only the Seller party is read. Any other party element under
                                     ' Invoice-Parties is skipped.
                                     If dostawcaodbiorca.Name.ToUpper = "Seller".ToUpper Then
-                                        For Each pojeciedostawcy As XmlElement In dostawcaodbiorca
+                                        For Each pojeciedostawcy As XmlElement In dostawcaodbiorca.SelectNodes("*")
                                             Select Case pojeciedostawcy.Name.ToUpper
                                                 Case Is = "Name".ToUpper
                                                     JK_Dokument.Naglowek.Podmiot.Nazwa = pojeciedostawcy.InnerText.Trim
@@ -308,15 +308,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 ' Positions sit three levels deep: Invoice-Lines, then Line, then
                                 ' Line-Item. Each Line-Item inside a Line produces its own
                                 ' position.
-                                For Each liniajpozycji901 As XmlElement In element
+                                For Each liniajpozycji901 As XmlElement In element.SelectNodes("*")
                                     If liniajpozycji901.Name.ToUpper = "Line".ToUpper Then
 
-                                        For Each liniajpozycji902 As XmlElement In liniajpozycji901
+                                        For Each liniajpozycji902 As XmlElement In liniajpozycji901.SelectNodes("*")
                                             If liniajpozycji902.Name.ToUpper = "Line-Item".ToUpper Then
 
                                                 Dim Pozycja As New InvoiceLine
 
-                                                For Each pojeciepozycji As XmlElement In liniajpozycji902
+                                                For Each pojeciepozycji As XmlElement In liniajpozycji902.SelectNodes("*")
                                                     Select Case pojeciepozycji.Name.ToUpper
 
                                                         Case Is = "SupplierItemCode".ToUpper

@@ -137,11 +137,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Try
                 For Each dok2 In xml
                     If TypeOf dok2 Is System.Xml.XmlElement Then
-                        For Each elem1 As XmlElement In dok2
+                        For Each elem1 As XmlElement In dok2.SelectNodes("*")
                             ' All sibling sections are scanned, so Summary, Header, Parties
                             ' and Lines may come in any order.
                             If elem1.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each i As XmlElement In elem1
+                                For Each i As XmlElement In elem1.SelectNodes("*")
                                     Select Case i.Name.ToUpper
                                         Case "TotalNetAmount".ToUpper() : JK_Dokument.Naglowek.RazemNetto = i.InnerText.Trim.Replace(".", ",")
                                         Case "TotalTaxAmount".ToUpper() : JK_Dokument.Naglowek.RazemVAT = i.InnerText.Trim.Replace(".", ",")
@@ -151,7 +151,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If elem1.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each i As XmlElement In elem1
+                                For Each i As XmlElement In elem1.SelectNodes("*")
                                     Select Case i.Name.ToUpper
                                         Case "InvoiceDate".ToUpper()
                                             ' Dates are stored as the trimmed text, with no
@@ -169,9 +169,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If elem1.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each i As XmlElement In elem1
+                                For Each i As XmlElement In elem1.SelectNodes("*")
                                     If i.Name.ToUpper = "Seller".ToUpper Then
-                                        For Each j As XmlElement In i
+                                        For Each j As XmlElement In i.SelectNodes("*")
                                             Select Case j.Name.ToUpper
                                                 Case "Name".ToUpper : JK_Dokument.Naglowek.Podmiot.Nazwa = j.InnerText.Trim
                                                 Case "StreetAndNumber".ToUpper : JK_Dokument.Naglowek.Podmiot.Adres = j.InnerText.Trim
@@ -188,14 +188,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If elem1.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each i As XmlElement In elem1
+                                For Each i As XmlElement In elem1.SelectNodes("*")
                                     If i.Name.ToUpper = "Line".ToUpper Then
-                                        For Each j As XmlElement In i
+                                        For Each j As XmlElement In i.SelectNodes("*")
                                             ' One Line may hold several Line-Item elements, and
                                             ' each one becomes a separate position.
                                             If j.Name.ToUpper = "Line-Item".ToUpper Then
                                                 Pozycja = New InvoiceLine
-                                                For Each k As XmlElement In j
+                                                For Each k As XmlElement In j.SelectNodes("*")
                                                     Select Case k.Name.ToUpper
                                                         Case "SupplierItemCode".ToUpper : Pozycja.KodTowaru = k.InnerText.Trim
                                                         Case "ItemDescription".ToUpper : Pozycja.Nazwa = k.InnerText.Trim

@@ -24,17 +24,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 ' element is read.
                 For Each dokument As Object In doc
                     If TypeOf dokument Is Xml.XmlElement Then
-                        ' Each child is cast to XmlElement. A comment or text node under the root
-                        ' or under any section fails the cast and rejects the whole document as a
-                        ' decoding error.
-                        For Each element As Xml.XmlElement In dokument
+                        ' Only the element children are taken, here and in every section, so a
+                        ' comment or text node among them is skipped.
+                        For Each element As Xml.XmlElement In dokument.SelectNodes("*")
 
                             ' Names are compared in upper case, so letter case in the file does
                             ' not matter. Sections are matched independently, so their order does
                             ' not matter. A repeated section overwrites the header values again
                             ' and adds its lines again.
                             If element.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
 
                                     Select Case item.Name.ToUpper
 
@@ -56,7 +55,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If element.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
 
                                     Select Case item.Name.ToUpper
 
@@ -78,10 +77,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If element.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
                                     If item.Name.ToUpper = "Seller".ToUpper Then
 
-                                        For Each dane As Xml.XmlElement In item
+                                        For Each dane As Xml.XmlElement In item.SelectNodes("*")
 
                                             Select Case dane.Name.ToUpper
 
@@ -115,10 +114,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             End If
                             If element.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
                                     If item.Name.ToUpper = "Line".ToUpper Then
 
-                                        For Each dane As Xml.XmlElement In item
+                                        For Each dane As Xml.XmlElement In item.SelectNodes("*")
 
                                             If dane.Name.ToUpper = "Line-Item".ToUpper Then
 
@@ -127,7 +126,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                 ' whatever InvoiceLine starts with.
                                                 Dim NowaPozycja As New InvoiceLine
 
-                                                For Each dd As Xml.XmlElement In dane
+                                                For Each dd As Xml.XmlElement In dane.SelectNodes("*")
 
                                                     Select Case dd.Name.ToUpper
 
@@ -234,10 +233,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Try
                 For Each dokument As Object In doc
                     If TypeOf dokument Is Xml.XmlElement Then
-                        For Each element As Xml.XmlElement In dokument
+                        For Each element As Xml.XmlElement In dokument.SelectNodes("*")
 
                             If element.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
 
                                     Select Case item.Name.ToUpper
 
@@ -256,7 +255,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If element.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
 
                                     Select Case item.Name.ToUpper
 
@@ -276,10 +275,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If element.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
                                     If item.Name.ToUpper = "Seller".ToUpper Then
 
-                                        For Each dane As Xml.XmlElement In item
+                                        For Each dane As Xml.XmlElement In item.SelectNodes("*")
 
                                             Select Case dane.Name.ToUpper
 
@@ -311,16 +310,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             End If
                             If element.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each item As Xml.XmlElement In element
+                                For Each item As Xml.XmlElement In element.SelectNodes("*")
                                     If item.Name.ToUpper = "Line".ToUpper Then
 
-                                        For Each dane As Xml.XmlElement In item
+                                        For Each dane As Xml.XmlElement In item.SelectNodes("*")
 
                                             If dane.Name.ToUpper = "Line-Item".ToUpper Then
 
                                                 Dim NowaPozycja As New InvoiceLine
 
-                                                For Each dd As Xml.XmlElement In dane
+                                                For Each dd As Xml.XmlElement In dane.SelectNodes("*")
 
                                                     Select Case dd.Name.ToUpper
 

@@ -33,10 +33,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
           ' skipped. Tag names are compared upper-cased on both sides, so case does not matter.
           For Each wpis_xml As Object In ff
             If TypeOf wpis_xml Is XmlElement Then
-              For Each wpis_el As XmlElement In wpis_xml
+              For Each wpis_el As XmlElement In wpis_xml.SelectNodes("*")
                 Select Case wpis_el.Name.ToUpper
                   Case "Invoice-Header".ToUpper
-                    For Each e As XmlElement In wpis_el
+                    For Each e As XmlElement In wpis_el.SelectNodes("*")
                       Select Case e.Name.ToUpper
                         Case "InvoiceDate".ToUpper
                           JK_Dokument.Naglowek.DataWystawienia = e.InnerText.Trim
@@ -49,9 +49,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                       End Select
                     Next
                   Case "Invoice-Parties".ToUpper
-                    For Each e As XmlElement In wpis_el
+                    For Each e As XmlElement In wpis_el.SelectNodes("*")
                       If e.Name.ToUpper = "Seller".ToUpper Then
-                        For Each e1 As XmlElement In e
+                        For Each e1 As XmlElement In e.SelectNodes("*")
                           Select Case e1.Name.ToUpper
                             Case "Name".ToUpper
                               JK_Dokument.Naglowek.Podmiot.Nazwa = e1.InnerText.Trim
@@ -70,7 +70,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                       End If
                     Next
                   Case "Invoice-Summary".ToUpper
-                    For Each e As XmlElement In wpis_el
+                    For Each e As XmlElement In wpis_el.SelectNodes("*")
                       Select Case e.Name.ToUpper
                         Case "TotalNetAmount".ToUpper
                           ' Amounts stay text with the decimal point turned into a comma, e.g.
@@ -83,13 +83,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
                       End Select
                     Next
                   Case "Invoice-Lines".ToUpper
-                    For Each e As XmlElement In wpis_el
+                    For Each e As XmlElement In wpis_el.SelectNodes("*")
                       If e.Name.ToUpper = "Line".ToUpper Then
                         ' A line is added even if it has no Line-Item or some fields are missing.
                         Dim P As New InvoiceLine
-                        For Each e1 As XmlElement In e
+                        For Each e1 As XmlElement In e.SelectNodes("*")
                           If e1.Name.ToUpper = "Line-Item".ToUpper Then
-                            For Each e2 As XmlElement In e1
+                            For Each e2 As XmlElement In e1.SelectNodes("*")
                               Select Case e2.Name.ToUpper
                                 Case "EAN".ToUpper
                                   P.EAN = e2.InnerText.Trim

@@ -23,13 +23,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Try
                 For Each wezeldok As Object In Naglowek
                     If TypeOf wezeldok Is XmlElement Then
-                        ' Every child of the root must be an element. A comment or text node
-                        ' fails this cast and is reported by the inner Catch.
-                        For Each Podmiot As XmlElement In wezeldok
+                        ' Only the element children are taken, here and in every section, so a
+                        ' comment or text node among them is skipped.
+                        For Each Podmiot As XmlElement In wezeldok.SelectNodes("*")
                             ' Element names are compared in upper case, so the tag spelling
                             ' may differ in letter case.
                             If Podmiot.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot
+                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Tax-Summary".ToUpper Then
                                         ' Only the first summary lines count. Each amount read
                                         ' adds one to i, so once a line has given all three
@@ -37,9 +37,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                         ' line with fewer amounts lets the next line overwrite
                                         ' them.
                                         Dim i As Integer = 0
-                                        For Each w4 As XmlElement In wezel
+                                        For Each w4 As XmlElement In wezel.SelectNodes("*")
                                             If i < 3 AndAlso w4.Name.ToUpper = "Tax-Summary-Line".ToUpper Then
-                                                For Each w5 As XmlElement In w4
+                                                For Each w5 As XmlElement In w4.SelectNodes("*")
                                                     Select Case w5.Name.ToUpper
 
                                                         Case "TaxableAmount".ToUpper
@@ -63,9 +63,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If Podmiot.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot
+                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Seller".ToUpper Then
-                                        For Each w4 As XmlElement In wezel
+                                        For Each w4 As XmlElement In wezel.SelectNodes("*")
                                             Select Case w4.Name.ToUpper
                                                 Case "Name".ToUpper
                                                     JK_Dokument.Naglowek.Podmiot.Nazwa = w4.InnerText.Trim
@@ -85,7 +85,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If Podmiot.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot
+                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
                                     Select Case wezel.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             JK_Dokument.Naglowek.DataWystawienia = wezel.InnerText.Trim
@@ -101,16 +101,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If Podmiot.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot
+                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Line".ToUpper Then
-                                        For Each wyrob As XmlElement In wezel
+                                        For Each wyrob As XmlElement In wezel.SelectNodes("*")
                                             If wyrob.Name.ToUpper = "Line-Item".ToUpper Then
                                                 ' A new object per Line-Item means tags missing from
                                                 ' the XML leave that line's fields at their
                                                 ' defaults. Values never carry over from the
                                                 ' previous line.
                                                 Dim pozycja As New InvoiceLine
-                                                For Each wyrob1 As XmlElement In wyrob
+                                                For Each wyrob1 As XmlElement In wyrob.SelectNodes("*")
                                                     Select Case wyrob1.Name.ToUpper
                                                         Case "SupplierItemCode".ToUpper
                                                             pozycja.KodTowaru = wyrob1.InnerText.Trim

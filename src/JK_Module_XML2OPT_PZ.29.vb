@@ -24,21 +24,21 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 ' and the root. Only element nodes are processed.
                 For Each node1 In XX
                     If TypeOf node1 Is XmlElement Then
-                        ' Each child is cast to XmlElement, so a comment or text node at this
-                        ' level throws InvalidCastException and ends up in the inner Catch.
-                        For Each node2 As XmlElement In CType(node1, XmlElement)
+                        ' Only the element children are taken, here and in every section, so a
+                        ' comment or text node among them is skipped.
+                        For Each node2 As XmlElement In CType(node1, XmlElement).SelectNodes("*")
                             ' Element names are compared case-insensitively by upper-casing both
                             ' sides.
                             If node2.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each node3 As XmlElement In node2
+                                For Each node3 As XmlElement In node2.SelectNodes("*")
                                     If node3.Name.ToUpper = "Tax-Summary".ToUpper Then
 
                                         Dim ile As Integer = 0
-                                        For Each node4 As XmlElement In node3
+                                        For Each node4 As XmlElement In node3.SelectNodes("*")
                                             ' There is one Tax-Summary-Line per VAT rate, so the
                                             ' amounts of every line are added up into the totals.
                                             If node4.Name.ToUpper = "Tax-Summary-Line".ToUpper Then
-                                                For Each node5 As XmlElement In node4
+                                                For Each node5 As XmlElement In node4.SelectNodes("*")
 
                                                     Select Case node5.Name.ToUpper
                                                         Case "TaxableAmount".ToUpper
@@ -64,9 +64,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If node2.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each node3 As XmlElement In node2
+                                For Each node3 As XmlElement In node2.SelectNodes("*")
                                     If node3.Name.ToUpper = "Seller".ToUpper Then
-                                        For Each node4 As XmlElement In node3
+                                        For Each node4 As XmlElement In node3.SelectNodes("*")
                                             Select Case node4.Name.ToUpper
                                                 Case "Name".ToUpper
                                                     JK_Dokument.Naglowek.Podmiot.Nazwa = node4.InnerText.Trim
@@ -88,7 +88,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If node2.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each node3 As XmlElement In node2
+                                For Each node3 As XmlElement In node2.SelectNodes("*")
                                     Select Case node3.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             ' CDate parses with the current culture's date rules.
@@ -108,12 +108,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If node2.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each node3 As XmlElement In node2
+                                For Each node3 As XmlElement In node2.SelectNodes("*")
                                     If node3.Name.ToUpper = "Line".ToUpper Then
-                                        For Each node4 As XmlElement In node3
+                                        For Each node4 As XmlElement In node3.SelectNodes("*")
                                             If node4.Name.ToUpper = "Line-Item".ToUpper Then
                                                 Dim _NP As New InvoiceLine
-                                                For Each node5 As XmlElement In node4
+                                                For Each node5 As XmlElement In node4.SelectNodes("*")
                                                     Select Case node5.Name.ToUpper
                                                         Case "LineNumber".ToUpper
                                                             _NP.LP = CInt(node5.InnerText.Trim)

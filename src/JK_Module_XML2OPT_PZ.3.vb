@@ -30,13 +30,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     ' Only the root element is read, so the XML declaration and any top-level
                     ' comments are skipped.
                     If TypeOf childNode Is System.Xml.XmlElement Then
-                        ' Each child of the root is typed as XmlElement, so a comment or text node
-                        ' at that level throws and is reported as a decoding error.
-                        For Each itemcd As System.Xml.XmlElement In childNode
+                        ' Only the element children are taken, here and in every section, so a
+                        ' comment or text node among them is skipped.
+                        For Each itemcd As System.Xml.XmlElement In childNode.SelectNodes("*")
                             ' Names are compared upper-cased, so element names match whatever
                             ' their case.
                             If itemcd.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each itemcd2 As System.Xml.XmlElement In itemcd
+                                For Each itemcd2 As System.Xml.XmlElement In itemcd.SelectNodes("*")
                                     Select Case itemcd2.Name.ToUpper
                                         Case "TotalNetAmount".ToUpper
                                             ' The dot is swapped for a comma because CType parses
@@ -54,7 +54,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
 
                             If itemcd.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each itemcd2 As System.Xml.XmlElement In itemcd
+                                For Each itemcd2 As System.Xml.XmlElement In itemcd.SelectNodes("*")
                                     Select Case itemcd2.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             JK_Dokument.Naglowek.DataWystawienia = CType(itemcd2.InnerText.Trim, Date)
@@ -68,9 +68,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                             JK_Dokument.Naglowek.Waluta = itemcd2.InnerText.Trim
                                     End Select
 
-                                    For Each itemcd3 As System.Xml.XmlElement In itemcd
+                                    For Each itemcd3 As System.Xml.XmlElement In itemcd.SelectNodes("*")
                                         If itemcd3.Name.ToUpper = "Delivery".ToUpper Then
-                                            For Each itemcd4 As System.Xml.XmlElement In itemcd3
+                                            For Each itemcd4 As System.Xml.XmlElement In itemcd3.SelectNodes("*")
                                                 Select Case itemcd4.Name.ToUpper
                                                     Case "Name".ToUpper
                                                         JK_Dokument.Naglowek.Podmiot.Nazwa = itemcd4.InnerText.Trim
@@ -98,13 +98,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
 
                             If itemcd.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each itemcd2 As System.Xml.XmlElement In itemcd
+                                For Each itemcd2 As System.Xml.XmlElement In itemcd.SelectNodes("*")
                                     If itemcd2.Name.ToUpper = "Line".ToUpper Then
-                                        For Each itemcd3 As System.Xml.XmlElement In itemcd2
+                                        For Each itemcd3 As System.Xml.XmlElement In itemcd2.SelectNodes("*")
                                             If itemcd3.Name.ToUpper = "Line-Item".ToUpper Then
 
                                                 Dim Poz As InvoiceLine = Nothing
-                                                For Each itemcd4 As System.Xml.XmlElement In itemcd3
+                                                For Each itemcd4 As System.Xml.XmlElement In itemcd3.SelectNodes("*")
                                                     Select Case itemcd4.Name.ToUpper
                                                         Case "SupplierItemCode".ToUpper
                                                             Poz.KodTowaru = itemcd4.InnerText.Trim

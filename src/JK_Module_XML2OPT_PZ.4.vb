@@ -20,16 +20,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
             xmlDoc.LoadXml(dok)
             Try
                 ' Iterating the document yields its top-level nodes, and only the root element
-                ' passes the check. Every child of the root must be an element, or the cast fails
-                ' and the decoding error below is raised.
+                ' passes the check. Only the element children are taken, here and in every section,
+                ' so a comment or text node among them is skipped.
                 For Each element As Object In xmlDoc
                     If TypeOf element Is XmlElement Then
-                        For Each subelement As XmlElement In CType(element, IEnumerable)
+                        For Each subelement As XmlElement In CType(element, XmlElement).SelectNodes("*")
                             ' Names are compared in upper case, so tag case does not matter. The
                             ' sections may come in any order; a repeated section overwrites header
                             ' fields, while item lines accumulate.
                             If subelement.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each child As XmlElement In subelement
+                                For Each child As XmlElement In subelement.SelectNodes("*")
                                     Select Case child.Name.ToUpper
                                         Case "TotalNetAmount".ToUpper
                                             ' CDbl follows the current culture, and the XML uses a
@@ -47,7 +47,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If subelement.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each child As XmlElement In subelement
+                                For Each child As XmlElement In subelement.SelectNodes("*")
                                     'InvoiceDate
                                     'SalesDate
                                     'InvoiceNumber
@@ -70,14 +70,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If subelement.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each child As XmlElement In subelement
+                                For Each child As XmlElement In subelement.SelectNodes("*")
                                     ' Only the Seller party is read; the buyer and any other
                                     ' parties are ignored.
                                     If child.Name.ToUpper = "Seller".ToUpper Then
                                         'NIP
                                         'nazwa
                                         'adres
-                                        For Each detail As XmlElement In child
+                                        For Each detail As XmlElement In child.SelectNodes("*")
                                             Select Case detail.Name.ToUpper
                                                 'Name 
                                                 'StreetAndNumber 
@@ -105,15 +105,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
                             If subelement.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each child As XmlElement In subelement
+                                For Each child As XmlElement In subelement.SelectNodes("*")
                                     If child.Name.ToUpper = "Line".ToUpper Then
-                                        For Each item_line As XmlElement In child
+                                        For Each item_line As XmlElement In child.SelectNodes("*")
                                             If item_line.Name.ToUpper = "Line-Item".ToUpper Then
                                                 ' A fresh line is made for each Line-Item, so any
                                                 ' detail missing from the XML keeps its default
                                                 ' value.
                                                 Dim pozycja As New InvoiceLine
-                                                For Each detail As XmlElement In item_line
+                                                For Each detail As XmlElement In item_line.SelectNodes("*")
                                                     Select Case detail.Name.ToUpper
                                                         Case "SupplierItemCode".ToUpper
                                                             pozycja.KodTowaru = detail.InnerText.Trim

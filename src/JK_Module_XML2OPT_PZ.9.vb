@@ -282,15 +282,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                     If TypeOf x Is System.Xml.XmlElement Then
 
-                        ' As in ImportXmlFormat1, a non-element node directly under the root fails
-                        ' this cast.
-                        For Each e1 As System.Xml.XmlElement In x
+                        ' Only the element children are taken, here and in every section, so a
+                        ' comment or text node among them is skipped.
+                        For Each e1 As System.Xml.XmlElement In x.SelectNodes("*")
 
                             ' Independent If blocks, so the order of the sections in the file does
                             ' not matter.
                             If e1.Name.ToUpper = "Invoice-Summary".ToUpper Then
 
-                                For Each e2 As System.Xml.XmlElement In e1
+                                For Each e2 As System.Xml.XmlElement In e1.SelectNodes("*")
 
                                     Select Case e2.Name.ToUpper
 
@@ -314,7 +314,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             If e1.Name.ToUpper = "Invoice-Header".ToUpper Then
 
-                                For Each e2 As System.Xml.XmlElement In e1
+                                For Each e2 As System.Xml.XmlElement In e1.SelectNodes("*")
 
                                     Select Case e2.Name.ToUpper
 
@@ -346,13 +346,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                             If e1.Name.ToUpper = "Invoice-Lines".ToUpper Then
 
-                                For Each e2 As System.Xml.XmlElement In e1
+                                For Each e2 As System.Xml.XmlElement In e1.SelectNodes("*")
 
                                     Dim p As New InvoiceLine
 
                                     If e2.Name.ToUpper = "Line".ToUpper Then
 
-                                        For Each e3 As System.Xml.XmlElement In e2
+                                        For Each e3 As System.Xml.XmlElement In e2.SelectNodes("*")
 
                                             Select Case e3.Name.ToUpper
 

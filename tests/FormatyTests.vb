@@ -121,6 +121,9 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(1), "KRZ-SKL-GRF", "5900883012341", "Krzesło składane ogrodowe grafitowe", 6, 54.5, "23")
         Pozycja(d.Pozycje(2), "POD-KRZ-04", "5902770001001", "Poduszka na krzesło 40x40 zielona", 6, 12.9, "23")
         Assert.Equal("PAR-300-BEZ", d.Pozycje(0).Kod_u_Dostawcy)
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("PATIO DYSTRYBUCJA SP. Z O.O. (np. FA_5975_L_17.xml)", "patio_dystrybucja.xml", Function(t) PATIO_DYSTRYBUCJA_SP_ZOO(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(3, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -159,6 +162,9 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(1), "NAS-TRW-5", "5908705004819", "Nasiona trawy sportowej 5 kg", 4, 79, "23")
         ' This parser copies the unit as written.
         Assert.Equal("PCE", d.Pozycje(0).JM)
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("CENTRUM OGRODNICZE OSTASZEWO SP.Z.O.O (np. GJT_F.000876.18_20180122_1.xml)", "centrum_ostaszewo.xml", Function(t) CENTRUM_OGRODNICZE_OSTASZEWO_SP_ZOO(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -171,6 +177,9 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(2), "VG-MAR-NA", "5907622003141", "Marchew Nantejska nasiona 5 g", 40, 1.95, "23")
         ' This one maps the unit: PCE is SZT.
         Assert.Equal("SZT", d.Pozycje(0).JM)
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("VILMORIN GARDEN Sp. z o.o. (np. 01526A18.xml)", "vilmorin_garden.xml", Function(t) VILMORIN_GARDEN_SP_ZOO(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(3, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -180,6 +189,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "S520-A", "5905123450013", "Cienkopis Pentel S520 czarny", 144, 1.62, "23")
         Pozycja(d.Pozycje(1), "BL77-C", "5905123450020", "Pióro kulkowe żelowe BL77 niebieskie", 60, 4.05, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("Pentel (np. 20190124_122006_5900001442302_INVOIC_FV11809608.xml)", "pentel.xml", Function(t) Pentel(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -207,6 +219,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "VP-6112", "5901234000314", "Brelok odblaskowy kot", 50, 3.2, "23")
         Pozycja(d.Pozycje(1), "VP-7780", "5901234000482", "Taśma odblaskowa na rękę 30 cm", 30, 2.9, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("Vaupe", "vaupe.xml", Function(t) Vaupe(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -217,6 +232,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "KL-BLOK-A4", "5901234000550", "Blok rysunkowy A4 20 kartek", 40, 2.45, "23")
         Pozycja(d.Pozycje(1), "KL-KRED-12", "5901234000628", "Kredki ołówkowe 12 kolorów", 25, 6.3, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("KLEKS (np. WZ-16.xml)", "kleks.xml", Function(t) KLEKS(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -230,6 +248,9 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(1), "SBS-FIL-OP", "5901234000864", "Filtr oleju OP 520", 12, 17.35, "23")
         Assert.Equal(1, d.Pozycje(0).LP)
         Assert.Equal("ZD-0101", d.Pozycje(0).Kod_u_Dostawcy)
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("SBS Sp. z o.o.", "sbs.xml", Function(t) SBS_Sp_z_oo(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -247,6 +268,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "BRT-WKR-M8", "5901234000932", "Wkręt do drewna 8x80 ocynk op. 100 szt.", 15, 22.4, "23")
         Pozycja(d.Pozycje(1), "BRT-KOL-6", "5901234001090", "Kołek rozporowy 6x40 op. 200 szt.", 10, 14.9, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("BERTUS", "bertus.xml", Function(t) BERTUS(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -257,6 +281,9 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "TR-PUZ-1000", "5901234001168", "Puzzle 1000 elementów Kraków nocą", 1, 34.9, "23")
         Pozycja(d.Pozycje(1), "TR-GRA-CHI", "5901234001236", "Gra planszowa Chińczyk", 1, 19.5, "23")
+        ' Comments between the elements are skipped.
+        d = Jeden(Wczytaj("TRYUMF sp. z o. o.", "tryumf.xml", Function(t) TryImport(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
     <Fact>
@@ -270,6 +297,9 @@ Public Class FormatyTests
             Assert.Equal(2, d.Pozycje.Length)
             Pozycja(d.Pozycje(0), "X2-KAB-HDMI", "5901234001304", "Kabel HDMI 2.0 1,5 m", 8, 12.3, "23")
             Pozycja(d.Pozycje(1), "X2-LAD-USB", "5901234001472", "Ładowarka sieciowa USB-C 20 W", 5, 29.99, "23")
+            ' Comments between the elements are skipped.
+            d = Jeden(Wczytaj("XML 2 (np. 35660302.xml)", "xml2.xml", Function(t) ImportXmlFormat2(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+            Assert.Equal(2, d.Pozycje.Length)
         Finally
             JK_Rejestry.Rejestr_Zapisz(Klucz, Poprzedni, False)
         End Try
