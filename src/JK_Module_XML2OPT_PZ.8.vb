@@ -11,9 +11,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Public Function ParseTextDocument(dok As String, Optional Czy_Test As Boolean = False) As Boolean
         Dim Sukces As Boolean = False
         Dim naglowek As String = dok
-        ' The header is everything before the first item column header "L.p.<tab>Kod". These
-        ' splits run before the Try, so an exception here reaches the caller instead of the
-        ' structure message.
+        ' The header is everything before the first item column header "L.p.<tab>Kod". A file
+        ' without it fails here and gets the structure message.
+        Try
         naglowek = Mid(naglowek, 1, InStr(naglowek, "L.p.	Kod", CompareMethod.Binary) - 1).Trim
         Dim Tablica_naglowek() As String = naglowek.Split(Chr(9))
         Dim Pozycje As String = Mid(dok, InStr(dok, "L.p.	Kod", CompareMethod.Binary))
@@ -23,7 +23,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
         ' The text is split on CR only. A following LF stays at the start of each piece and is
         ' removed by the Trim calls below.
         Dim Tablica_Pozycje() As String = Pozycje.Split(Chr(13))
-        Try
             ' Header fields are taken by fixed tab index: 0 number, 18 name, 24 tax id, 30
             ' address, 46 issue date, 73 due date, 79 payment form. A shorter header throws
             ' IndexOutOfRange and is reported as a structure error.

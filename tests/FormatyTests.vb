@@ -722,6 +722,8 @@ Public Class FormatyTests
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "CDC-TUSZ-302", Nothing, "", 6, 24.9, "23")
         Pozycja(d.Pozycje(1), "CDC-BEB-2", Nothing, "", 2, 89, "23")
+        ' A file without the item column header: the file test answers False instead of throwing.
+        Program.Wykonaj(Sub() Assert.False(ParseTextDocument(File.ReadAllText(Path.Combine(Folder, "lis_pol.xml")), True)))
     End Sub
 
     <Fact>
