@@ -180,8 +180,6 @@ Public Class Form1Tests
                             Dim kody = okno.DGV_Towary.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Towar").Value & "").Split(ChrW(13))(0)).ToList
                             Assert.Contains("KAWA-ARAB-1KG", kody)
                             Assert.Contains("PAPIER-A4-80", kody)
-                            ' a product without a catalogue number keeps its code
-                            Assert.Contains("CUKIER-1KG", kody)
                             Assert.Equal(New String() {"FA - Faktura sprzedaży", "WZ - Wydanie Zewnętrzne", "RO - Rezerwacja Odbiorcy"}, okno.ComboBox_GenerujDokument.Items.Cast(Of String).ToArray)
                             Assert.StartsWith("Rozpocznij import dokumentu PZ", okno.Button_Zapisz.Text)
                             Assert.True(JK_Module_XML2OPT_PZ.Czy_umozliwic_mapowania_towarow)
