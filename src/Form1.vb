@@ -20,6 +20,7 @@ Partial Public Class Form1
     Dim parametry_Form6 As New ArrayList
 
     Dim Czy_Zmiana_Firmy As Boolean = False
+    Dim Podmioty
     Public _numer_aktualnego_dokumentu As Integer = 0
 
     Public WithEvents Button_DodajTowar_Wiele As System.Windows.Forms.Button
