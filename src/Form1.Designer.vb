@@ -36,8 +36,8 @@ Partial Class Form1
         Me.Label1 = New System.Windows.Forms.Label()
         Me.ComboBox_TypPliku = New System.Windows.Forms.ComboBox()
         Me.DGV_Pozycje = New System.Windows.Forms.DataGridView()
-        Me.ItemCodeColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.ItemNameColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.DGV_Pozycje_Kod = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.DGV_Pozycje_Nazwa = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DGV_Pozycje_IloscCena = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DGV_Pozycje_JM = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DGV_Pozycje_VAT = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -216,7 +216,7 @@ Partial Class Form1
         DataGridViewCellStyle2.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
         Me.DGV_Pozycje.ColumnHeadersDefaultCellStyle = DataGridViewCellStyle2
         Me.DGV_Pozycje.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.DGV_Pozycje.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.ItemCodeColumn, Me.ItemNameColumn, Me.DGV_Pozycje_IloscCena, Me.DGV_Pozycje_JM, Me.DGV_Pozycje_VAT, Me.DGV_Pozycje_FormatCalkowity, Me.DGV_Pozycje_KodUDostawcy, Me.DGV_Pozycje_MPP, Me.DGV_Pozycje_GTU, Me.DGV_Pozycje_Grupa, Me.DGV_Pozycje_Status, Me.DGV_Pozycje_ID, Me.DGV_Pozycje_Status_Mapowanie})
+        Me.DGV_Pozycje.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DGV_Pozycje_Kod, Me.DGV_Pozycje_Nazwa, Me.DGV_Pozycje_IloscCena, Me.DGV_Pozycje_JM, Me.DGV_Pozycje_VAT, Me.DGV_Pozycje_FormatCalkowity, Me.DGV_Pozycje_KodUDostawcy, Me.DGV_Pozycje_MPP, Me.DGV_Pozycje_GTU, Me.DGV_Pozycje_Grupa, Me.DGV_Pozycje_Status, Me.DGV_Pozycje_ID, Me.DGV_Pozycje_Status_Mapowanie})
         Me.DGV_Pozycje.EditMode = System.Windows.Forms.DataGridViewEditMode.EditProgrammatically
         Me.DGV_Pozycje.Location = New System.Drawing.Point(3, 241)
         Me.DGV_Pozycje.MultiSelect = False
@@ -229,29 +229,29 @@ Partial Class Form1
         Me.DGV_Pozycje.Size = New System.Drawing.Size(695, 171)
         Me.DGV_Pozycje.TabIndex = 92
         '
-        'ItemCodeColumn
+        'DGV_Pozycje_Kod
         '
-        Me.ItemCodeColumn.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells
-        Me.ItemCodeColumn.DataPropertyName = "Kod"
+        Me.DGV_Pozycje_Kod.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.AllCells
+        Me.DGV_Pozycje_Kod.DataPropertyName = "Kod"
         DataGridViewCellStyle4.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle4.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
-        Me.ItemCodeColumn.DefaultCellStyle = DataGridViewCellStyle4
-        Me.ItemCodeColumn.HeaderText = "Kod towaru / EAN / Nr Kat / Nr dostawcy"
-        Me.ItemCodeColumn.Name = "DGV_Pozycje_Kod"
-        Me.ItemCodeColumn.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
-        Me.ItemCodeColumn.Width = 113
+        Me.DGV_Pozycje_Kod.DefaultCellStyle = DataGridViewCellStyle4
+        Me.DGV_Pozycje_Kod.HeaderText = "Kod towaru / EAN / Nr Kat / Nr dostawcy"
+        Me.DGV_Pozycje_Kod.Name = "DGV_Pozycje_Kod"
+        Me.DGV_Pozycje_Kod.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
+        Me.DGV_Pozycje_Kod.Width = 113
         '
-        'ItemNameColumn
+        'DGV_Pozycje_Nazwa
         '
-        Me.ItemNameColumn.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.Fill
-        Me.ItemNameColumn.DataPropertyName = "Nazwa"
+        Me.DGV_Pozycje_Nazwa.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.Fill
+        Me.DGV_Pozycje_Nazwa.DataPropertyName = "Nazwa"
         DataGridViewCellStyle5.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle5.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
-        Me.ItemNameColumn.DefaultCellStyle = DataGridViewCellStyle5
-        Me.ItemNameColumn.HeaderText = "Nazwa towaru"
-        Me.ItemNameColumn.MinimumWidth = 50
-        Me.ItemNameColumn.Name = "DGV_Pozycje_Nazwa"
-        Me.ItemNameColumn.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
+        Me.DGV_Pozycje_Nazwa.DefaultCellStyle = DataGridViewCellStyle5
+        Me.DGV_Pozycje_Nazwa.HeaderText = "Nazwa towaru"
+        Me.DGV_Pozycje_Nazwa.MinimumWidth = 50
+        Me.DGV_Pozycje_Nazwa.Name = "DGV_Pozycje_Nazwa"
+        Me.DGV_Pozycje_Nazwa.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         '
         'DGV_Pozycje_IloscCena
         '

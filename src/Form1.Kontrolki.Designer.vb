@@ -59,8 +59,8 @@ Partial Class Form1
     Friend WithEvents DataGridViewTextBoxColumn18 As System.Windows.Forms.DataGridViewTextBoxColumn
     Public WithEvents Button_Odswiez As System.Windows.Forms.Button
     Friend WithEvents DGV_Towary As System.Windows.Forms.DataGridView
-    Friend WithEvents ItemCodeColumn As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents ItemNameColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DGV_Pozycje_Kod As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DGV_Pozycje_Nazwa As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DGV_Pozycje_IloscCena As DataGridViewTextBoxColumn
     Friend WithEvents DGV_Pozycje_JM As DataGridViewTextBoxColumn
     Friend WithEvents DGV_Pozycje_VAT As DataGridViewTextBoxColumn
