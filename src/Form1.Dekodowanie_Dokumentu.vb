@@ -293,7 +293,7 @@ Partial Public Class Form1
             Dim Tbl2 As DataTable
             Tbl2 = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("Twr_Stawka, Twr_JMCalkowite, Twr_SplitPay,JK_XML2OPT_PZ_Mapowania_Wartosc1, JK_XML2OPT_PZ_Mapowania.JK_XML2OPT_PZ_Mapowania_Wartosc2, CDN.Towary.Twr_TwGGIDNumer, '[' + CDN.TwrGrupy.TwG_Kod + '] ' + char(13) + char(10) + CDN.TwrGrupy.TwG_Nazwa AS nazwa, CDN.Towary.Twr_JM, CDN.TwrJMZ.TwJZ_JM, CDN.TwrJMZ.TwJZ_JMPrzelicznikL, CDN.TwrJMZ.TwJZ_JMPrzelicznikM, CDN.TwrEan.TwE_EAN, CDN.TwrEan.TwE_JM, CDN.Towary.Twr_EAN" _
                                                 , "CDN.TwrJMZ INNER JOIN CDN.TwrEan ON CDN.TwrJMZ.TwJZ_JM = CDN.TwrEan.TwE_JM RIGHT OUTER JOIN JK_XML2OPT_PZ_Mapowania INNER JOIN CDN.Towary ON JK_XML2OPT_PZ_Mapowania.JK_XML2OPT_PZ_Mapowania_Wartosc2 = CDN.Towary.Twr_Kod INNER JOIN CDN.TwrGrupy ON CDN.Towary.Twr_TwGGIDNumer = CDN.TwrGrupy.TwG_GIDNumer ON CDN.TwrEan.TwE_TwrID = CDN.Towary.Twr_TwrId AND CDN.TwrJMZ.TwJZ_TwrID = CDN.Towary.Twr_TwrId" _
-                                                , "(JK_XML2OPT_PZ_Mapowania_Format = " & _Wybrany_Format & ") AND (JK_XML2OPT_PZ_Mapowania_Typ = " & CInt(1) & ")"
+                                                , "(JK_XML2OPT_PZ_Mapowania_Format = " & _Wybrany_Format & ") AND (JK_XML2OPT_PZ_Mapowania_Typ = " & 1 & ")"
                                                 )
             Dim Tbl2_RowFilter As New DataView(Tbl2)
 

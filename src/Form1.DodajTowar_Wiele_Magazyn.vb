@@ -58,7 +58,7 @@ Partial Public Class Form1
             Button_OstatniDokument.Enabled = JK_Dokumenty.Count > 1 And _numer_aktualnego_dokumentu + 1 <= JK_Dokumenty.Count - 1
 
             ' Example: index 1 of 5 documents shows "(2 z 5)".
-            Label11.Text = "Numer dokumentu:" & vbCrLf & "(" & CStr((_numer_aktualnego_dokumentu + 1)) & " z " & CStr(JK_Dokumenty.Count) & ")"
+            Label11.Text = "Numer dokumentu:" & vbCrLf & "(" & (_numer_aktualnego_dokumentu + 1) & " z " & JK_Dokumenty.Count & ")"
 
             ' Each document is decoded before its positions are scanned below.
             Dekodowanie_Dokumentu(JK_Dokumenty.Item(_numer_aktualnego_dokumentu), _Wybrany_Format, False)
@@ -109,7 +109,7 @@ Partial Public Class Form1
                 Button_NastępnyDokument.Enabled = JK_Dokumenty.Count > 1 And _numer_aktualnego_dokumentu + 1 <= JK_Dokumenty.Count - 1
                 Button_OstatniDokument.Enabled = JK_Dokumenty.Count > 1 And _numer_aktualnego_dokumentu + 1 <= JK_Dokumenty.Count - 1
 
-                Label11.Text = "Numer dokumentu:" & vbCrLf & "(" & CStr((_numer_aktualnego_dokumentu + 1)) & " z " & CStr(JK_Dokumenty.Count) & ")"
+                Label11.Text = "Numer dokumentu:" & vbCrLf & "(" & (_numer_aktualnego_dokumentu + 1) & " z " & JK_Dokumenty.Count & ")"
 
                 Dekodowanie_Dokumentu(JK_Dokumenty.Item(_numer_aktualnego_dokumentu), _Wybrany_Format, False)
 

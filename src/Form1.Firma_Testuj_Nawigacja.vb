@@ -18,10 +18,10 @@ Partial Public Class Form1
                                        "",
                                        "||Skopiowano nazwę do wyszukiwania.")
             ElseIf DGV_Pozycje.Columns(e.ColumnIndex).Name = "DGV_Pozycje_Kod" Then
-                Dim kod As String = CStr(DGV_Pozycje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & "")
+                Dim kod As String = DGV_Pozycje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & ""
                 ' The code cell holds up to three parts separated by CR: main code, then EAN, then
                 ' catalogue number.
-                Dim kod_t() As String = kod.ToString.Split(Chr(13))
+                Dim kod_t() As String = kod.Split(Chr(13))
                 Dim kod_glowny As String = kod_t(0).Trim
                 Dim kod_ean As String = kod_t(1).Trim
                 Dim kod_katalogowy As String = kod_t(2).Trim
@@ -71,7 +71,7 @@ Partial Public Class Form1
                 Else
                     ' Only one part is filled here, so Trim removes the CR separators around it.
                     ' For example, CR & "590123" & CR becomes "590123".
-                    TextBox2.Text = CStr(DGV_Pozycje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & "").ToString.Trim
+                    TextBox2.Text = CStr(DGV_Pozycje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value & "").Trim
                     Me.Button_Towary_Filtruj.PerformClick()
                     JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(_Tlo.Zielony,
                                        _Ikona.Informacja,
@@ -110,7 +110,7 @@ Partial Public Class Form1
             ' authentication or the stored SQL user and password.
             Dim connStr As String = "Data Source=" + Module_JK_Tabele._Serwer +
           ";Initial Catalog=" +
-         CType(ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value +
+         ComboBox_Bazy_Wielofirmowosc.SelectedItem.value +
            ";" +
            IIf(Module_JK_Tabele._Serwer_Integrated_Security,
                "Integrated Security=True",
@@ -166,11 +166,11 @@ Partial Public Class Form1
         ' The registry key includes the database name, so each company keeps its own choice. The
         ' list position is stored, not Mag_MagId, and it defaults to the first entry. A position
         ' beyond the list selects the last warehouse, or none when there is none.
-        ComboBox_Magazyn.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany magazyn " & CType(Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value, "0")), ComboBox_Magazyn.Items.Count - 1)
+        ComboBox_Magazyn.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany magazyn " & Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem.value, "0")), ComboBox_Magazyn.Items.Count - 1)
 
         ' Setting SelectedIndex on an empty list would throw, so the stored file type is restored
         ' only when types exist; a stored type beyond the list selects the last one.
-        If ComboBox_TypPliku.Items.Count > 0 Then ComboBox_TypPliku.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany typ pliku " & CType(Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem, Object).value, "0")), ComboBox_TypPliku.Items.Count - 1)
+        If ComboBox_TypPliku.Items.Count > 0 Then ComboBox_TypPliku.SelectedIndex = Math.Min(CInt(Rejestr_Odczytaj_DopiszJakNieMa("Wybrany typ pliku " & Me.ComboBox_Bazy_Wielofirmowosc.SelectedItem.value, "0")), ComboBox_TypPliku.Items.Count - 1)
 
         oo()
         Czy_Zmiana_Firmy = False

@@ -60,7 +60,7 @@ Partial Public Class Form1
         JK_Module_XML2OPT_PZ.Czy_umozliwic_mapowania_towarow = (Rejestr_Odczytaj("Czy umożliwić mapowania towarów", False).ToString.Trim.ToUpper = "TAK")
         Panel_Dokumenty_Dodatkowe.Enabled = (Rejestr_Odczytaj("Włącz generowanie dokumentu dodatkowych", False).ToString.Trim.ToUpper = "TAK")
         Przepisuj_nazwe_towaru_z_pliku_do_pozycji = (Rejestr_Odczytaj("Przepisuj nazwę towaru z pliku do pozycji", False).ToString.Trim.ToUpper = "TAK")
-        JK_Module_XML2OPT_PZ.co_zakladac_Towary_Uslugi = CType(Rejestr_Odczytaj("Zakładane pozycje cennika to:", False), String)
+        JK_Module_XML2OPT_PZ.co_zakladac_Towary_Uslugi = Rejestr_Odczytaj("Zakładane pozycje cennika to:", False)
 
         ' Ustawienia formatów  1,1,0,0
         Dim f4 As New Form4
@@ -72,7 +72,7 @@ Partial Public Class Form1
         For i = 1 To wsz_pozycji - 1
             domyslne += ",1"
         Next i
-        Dim T() As String = Rejestr_Odczytaj_DopiszJakNieMa("Ustawienia formatów", domyslne).ToString.Split(CType(",", Char))
+        Dim T() As String = Rejestr_Odczytaj_DopiszJakNieMa("Ustawienia formatów", domyslne).ToString.Split(","c)
         ReDim Preserve T(99 - T.Length + 1)
         For i = 0 To T.Length - 1
             If IsNothing(T(i)) Then
@@ -81,7 +81,7 @@ Partial Public Class Form1
         Next
         '
         Dim Ustawienia_formatow As String = Rejestr_Odczytaj("Ustawienia formatów", False).ToString
-        Dim D As Integer = CType(Ustawienia_formatow.Split(CType(",", Char)).Length, Integer)
+        Dim D As Integer = Ustawienia_formatow.Split(","c).Length
         ' Pads the stored list when it has fewer entries than formats. With 57 stored entries and
         ' wsz_pozycji 59 this writes the setting three times; it runs zero times when the stored
         ' list is already long enough.
@@ -90,7 +90,7 @@ Partial Public Class Form1
             Rejestr_Zapisz("Ustawienia formatów", Ustawienia_formatow, False)
         Next i
         '
-        T = Rejestr_Odczytaj("Ustawienia formatów", False).ToString.Split(CType(",", Char))
+        T = Rejestr_Odczytaj("Ustawienia formatów", False).ToString.Split(","c)
         ComboBox_TypPliku.Items.Clear()
 
         ' A flag's position is the format's identity: entry n always drives the nth line below, so
@@ -177,13 +177,13 @@ Partial Public Class Form1
         JK_Module_XML2OPT_PZ.Rodzaj_dokumentu_sprzedazy = CInt(Rejestr_Odczytaj("Rodzaj dokumentu sprzedaży", False).ToString.Trim)
         JK_Module_XML2OPT_PZ.Typ_dokumentu_sprzedazy = CInt(Rejestr_Odczytaj("Typ dokumentu sprzedaży", False).ToString.Trim)
         JK_Module_XML2OPT_PZ.Symbol_dokumentu_sprzedazy = Rejestr_Odczytaj("Symbol dokumentu sprzedaży", False).ToString.Trim
-        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Rodzaje = CType(Rejestr_Odczytaj("Rodzaje dokumentów dodatkowych", False), String)
-        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Typy = CType(Rejestr_Odczytaj("Typy dokumentów dodatkowych", False), String)
-        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Symbole = CType(Rejestr_Odczytaj("Symbole dokumentów dodatkowych <FA,WZ,RO>", False), String)
-        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Nazwy = CType(Rejestr_Odczytaj("Nazwy dokumentów dodatkowych <FA - Faktura sprzedaży,WZ - Wydanie Zewnętrzne,RO - Rezerwacja Odbiorcy>", False), String)
+        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Rodzaje = Rejestr_Odczytaj("Rodzaje dokumentów dodatkowych", False)
+        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Typy = Rejestr_Odczytaj("Typy dokumentów dodatkowych", False)
+        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Symbole = Rejestr_Odczytaj("Symbole dokumentów dodatkowych <FA,WZ,RO>", False)
+        JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Nazwy = Rejestr_Odczytaj("Nazwy dokumentów dodatkowych <FA - Faktura sprzedaży,WZ - Wydanie Zewnętrzne,RO - Rezerwacja Odbiorcy>", False)
         ' Split always returns at least one element, so index 0 below exists whenever the setting
         ' is not Nothing.
-        ComboBox_GenerujDokument.Items.AddRange(JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Nazwy.Split(CType(",", Char)))
+        ComboBox_GenerujDokument.Items.AddRange(JK_Module_XML2OPT_PZ.Dokumenty_dodatkowe_Nazwy.Split(","c))
         ComboBox_GenerujDokument.SelectedIndex = 0
 
         ' Lets pending window messages run before the product grid refresh is triggered.
@@ -195,8 +195,8 @@ Partial Public Class Form1
         ' Uzupełnianie "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>" wg typów jednostki miar <Gru_Typ = 32> z tabeli <CDN.Grupy>.
         Dim T0 As DataTable = Tabela_Select("Gru_Nazwa", "CDN.Grupy", "(Gru_Typ = 32)", "", False, 0)
         ' Entries are separated by "#" and each is "SOURCE^TARGET".
-        Dim M = CStr(Rejestr_Odczytaj_DopiszJakNieMa("Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR"))
-        Dim Pozycje_M() As String = M.Split(CType("#", Char))
+        Dim M = Rejestr_Odczytaj_DopiszJakNieMa("Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR")
+        Dim Pozycje_M() As String = M.Split("#"c)
         For Each R As DataRow In T0.Rows
             Dim Czy_dopisac As Boolean = True
             For Each poz As String In Pozycje_M
@@ -210,7 +210,7 @@ Partial Public Class Form1
             If Czy_dopisac Then
                 ' Re-read before each append because every append writes the setting; reusing M
                 ' from before the loop would drop units appended earlier in the same loop.
-                M = CStr(Rejestr_Odczytaj("Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", False))
+                M = Rejestr_Odczytaj("Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", False)
                 Rejestr_Zapisz("Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", M & "#" & (R("Gru_Nazwa") & "^" & R("Gru_Nazwa")).ToString.ToUpper, False)
             End If
         Next
