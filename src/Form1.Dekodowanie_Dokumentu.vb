@@ -6,9 +6,6 @@ Partial Public Class Form1
                                     , ByVal DGV_Pozycje_Visible As Boolean)
 
 
-        Dim Pozycje_Widoczne As Boolean = False
-        Dim Pozycje_VisibleX As Boolean = True
-
         ' DoEvents lets the progress label repaint before the slow lookups start.
         JK_Progres.Label.Text = "Dekodowanie danych kontrahenta..." : Application.DoEvents()
 
@@ -51,7 +48,7 @@ Partial Public Class Form1
         DGV_Pozycje.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.None
         ' The grid stays hidden while rows are added and auto-sizing is off, so it is not re-laid
         ' out per row. Both are restored after filling.
-        DGV_Pozycje.Visible = Pozycje_Widoczne And DGV_Pozycje_Visible
+        DGV_Pozycje.Visible = False
         Dim DGV_Pozycje_ID As Integer
 
 
@@ -373,7 +370,7 @@ Partial Public Class Form1
         DGV_Pozycje.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
         DGV_Pozycje.Columns("DGV_Pozycje_Grupa").Width = 80
         ' The grid is shown at the end only if the caller asked for it.
-        DGV_Pozycje.Visible = Pozycje_VisibleX And DGV_Pozycje_Visible
+        DGV_Pozycje.Visible = DGV_Pozycje_Visible
 
 
         JK_Progres.Label.Text = "Podstawienie wartości razem z pliku..." : Application.DoEvents()

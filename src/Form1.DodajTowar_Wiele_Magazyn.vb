@@ -133,15 +133,9 @@ Partial Public Class Form1
 
     Private Sub ToolStripMenuItem2_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem2.Click
 
-        Dim _licencje As String
-        Dim _ComboBox_Bazy_Wielofirmowosc As ComboBox
-
-        _licencje = "KB;HA"
-        _ComboBox_Bazy_Wielofirmowosc = ComboBox_Bazy_Wielofirmowosc
-
         ' One login covers the whole batch. Logout follows only after every row has been
         ' processed.
-        If JK_CDN_Logowanie_OPT(_licencje, _ComboBox_Bazy_Wielofirmowosc, New CDNBase.Application, JK_OPT_Login, False, Nothing, False) = True Then
+        If JK_CDN_Logowanie_OPT("KB;HA", ComboBox_Bazy_Wielofirmowosc, New CDNBase.Application, JK_OPT_Login, False, Nothing, False) = True Then
             For Each row As DataGridViewRow In DGV_Pozycje.Rows
                 ' DodajTowar takes no row argument, so the row is made the only selected one before
                 ' the call.

@@ -227,8 +227,6 @@ Partial Public Class Form1
             Exit Sub
         End If
 
-        Dim _numer_aktualnego_dokumentu_temp As Integer = _numer_aktualnego_dokumentu
-
         Dim ciag() As String
         ciag = DGV_Pozycje.Rows.Item(DGV_Pozycje.SelectedCells.Item(0).RowIndex).Cells("DGV_Pozycje_Kod").Value.ToString.Split(vbCrLf)
 
