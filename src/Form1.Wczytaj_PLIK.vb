@@ -20,8 +20,8 @@ Partial Public Class Form1
         Button_Porownaj_z_ZD.Enabled = False
         Button_ZapiszDokumeny.Enabled = False
 
-        ' Code page 65001 is UTF-8. It stays the default for every format not listed below.
-        Dim kodowanie As Encoding = Encoding.GetEncoding(65001)
+        ' UTF-8 stays the default for every format not listed below.
+        Dim kodowanie As Encoding = Encoding.UTF8
 
         Dim FileFilter As String = "Plik XML|*.xml"
         Dim Filename As String = "*.xml"
