@@ -12,7 +12,7 @@ Partial Public Class Form1
 
 #Region "Przeksztłtenie na nr z nazwy"
     ''' <summary>
-    ''' Maps a format label to its number, one per label. ZIBI_nowy was given 58 after 0 to 57 were in use.
+    ''' Maps a format label to its number. Numbers run 0 to 58 without gaps, one per label.
     ''' </summary>
     Private Function Oddaj_Numer_Formatu(ByVal pom As String) As Integer
         ' A name that matches no case, including Nothing or an empty string, keeps this 0. That is
