@@ -376,7 +376,7 @@ Partial Public Class Form1
         JK_Progres.Label.Text = "Podstawienie wartości razem z pliku..." : Application.DoEvents()
 
 
-        Label1_Netto.Text = Format(_Dokument.Naglowek.RazemNetto, "### ##0.00")
+        Label_Netto.Text = Format(_Dokument.Naglowek.RazemNetto, "### ##0.00")
         Label_VAT.Text = Format(_Dokument.Naglowek.RazemVAT, "### ##0.00")
         Label_Brutto.Text = Format(_Dokument.Naglowek.RazemBrutto, "### ##0.00")
     End Sub

@@ -75,7 +75,7 @@ Partial Class Form1
         Me.Label11 = New System.Windows.Forms.Label()
         Me.Label_Brutto = New System.Windows.Forms.Label()
         Me.Label_VAT = New System.Windows.Forms.Label()
-        Me.Label1_Netto = New System.Windows.Forms.Label()
+        Me.Label_Netto = New System.Windows.Forms.Label()
         Me.Label9 = New System.Windows.Forms.Label()
         Me.Label8 = New System.Windows.Forms.Label()
         Me.Label7 = New System.Windows.Forms.Label()
@@ -443,7 +443,7 @@ Partial Class Form1
         Me.SplitContainer1.Panel1.Controls.Add(Me.Label11)
         Me.SplitContainer1.Panel1.Controls.Add(Me.Label_Brutto)
         Me.SplitContainer1.Panel1.Controls.Add(Me.Label_VAT)
-        Me.SplitContainer1.Panel1.Controls.Add(Me.Label1_Netto)
+        Me.SplitContainer1.Panel1.Controls.Add(Me.Label_Netto)
         Me.SplitContainer1.Panel1.Controls.Add(Me.Label9)
         Me.SplitContainer1.Panel1.Controls.Add(Me.Label8)
         Me.SplitContainer1.Panel1.Controls.Add(Me.Label7)
@@ -735,17 +735,17 @@ Partial Class Form1
         Me.Label_VAT.TabIndex = 110
         Me.Label_VAT.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
-        'Label1_Netto
+        'Label_Netto
         '
-        Me.Label1_Netto.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Label1_Netto.BackColor = System.Drawing.Color.White
-        Me.Label1_Netto.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.Label1_Netto.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.Label1_Netto.Location = New System.Drawing.Point(624, 124)
-        Me.Label1_Netto.Name = "Label1_Netto"
-        Me.Label1_Netto.Size = New System.Drawing.Size(74, 22)
-        Me.Label1_Netto.TabIndex = 109
-        Me.Label1_Netto.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.Label_Netto.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.Label_Netto.BackColor = System.Drawing.Color.White
+        Me.Label_Netto.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.Label_Netto.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.Label_Netto.Location = New System.Drawing.Point(624, 124)
+        Me.Label_Netto.Name = "Label_Netto"
+        Me.Label_Netto.Size = New System.Drawing.Size(74, 22)
+        Me.Label_Netto.TabIndex = 109
+        Me.Label_Netto.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
         'Label9
         '

@@ -21,7 +21,7 @@ Partial Class Form1
     Public WithEvents Button_MapowanieUsun As System.Windows.Forms.Button
     Friend WithEvents Label_Brutto As System.Windows.Forms.Label
     Friend WithEvents Label_VAT As System.Windows.Forms.Label
-    Friend WithEvents Label1_Netto As System.Windows.Forms.Label
+    Friend WithEvents Label_Netto As System.Windows.Forms.Label
     Friend WithEvents Label9 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents Label7 As System.Windows.Forms.Label
