@@ -21,7 +21,7 @@ Public Class Form31
     Dim pom_tab_KNT As New DataTable
     Public _Czy_Wiele_Towarow As Boolean
 
-    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Form31_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Me.SS_Dolny.Visible = False
         Me.SS_Gorny.Visible = True
@@ -179,7 +179,7 @@ Public Class Form31
 
         GridController.Ukryj_Menu_Tylko_Odczyt_Danych()
 
-        ' Button_Zapisz starts disabled in Form2_Load and is enabled only while rows are checked.
+        ' Button_Zapisz starts disabled in Form31_Load and is enabled only while rows are checked.
         GridController.Dodaj_Control_Do_EnabledAfterCheck(Button_Zapisz) 'dodaje button do enabled po zaznaczeniu wiersza w grid
 
         'Załadowanie danych do grid---------------------------------------------------------------------------------------
@@ -422,7 +422,7 @@ Public Class Form31
                     If JK_CheckBox8.Checked Then
                         If ComboBox_KNT.Text <> "" Then
                             ' SelectedValue is knt_kntid because of the ValueMember set in
-                            ' Form2_Load.
+                            ' Form31_Load.
                             pa_towar.DostawcaID = ComboBox_KNT.SelectedValue
                         End If
                     End If

@@ -30,7 +30,7 @@ Public Class Form6
     Public Czy_kasowac_brakujace_pozycje As Boolean = False
     Public Czy_dodawac_nadmiarowe_pozycje As Boolean = False
     Public Czy_Pokazac_Dokumenty_Jedenego_Dostawcy As Boolean = False
-    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub Form6_Load(sender As Object, e As EventArgs) Handles Me.Load
         SS_Dolny.Visible = False
         SS_Gorny.Visible = True
         DGV_DOK.AutoGenerateColumns = False
