@@ -569,23 +569,23 @@ Public Class Form31
     ''' <summary>
     ''' Each option box enables its matching input only while it is ticked.
     ''' </summary>
-    Private Sub JK_CheckBox10_Load(ByVal e As System.EventArgs) Handles JK_CheckBox10.Checked_Event
+    Private Sub JK_CheckBox10_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox10.Checked_Event
         TreeView_Grupy.Enabled = JK_CheckBox10.Checked
     End Sub
 
-    Private Sub JK_CheckBox8_Load(ByVal e As System.EventArgs) Handles JK_CheckBox8.Checked_Event
+    Private Sub JK_CheckBox8_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox8.Checked_Event
         ComboBox_KNT.Enabled = JK_CheckBox8.Checked
     End Sub
 
-    Private Sub JK_CheckBox9_Load(ByVal e As System.EventArgs) Handles JK_CheckBox9.Checked_Event
+    Private Sub JK_CheckBox9_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox9.Checked_Event
         ComboBox_GTU.Enabled = JK_CheckBox9.Checked
     End Sub
 
-    Private Sub JK_CheckBox12_Load(ByVal e As System.EventArgs) Handles JK_CheckBox12.Checked_Event
+    Private Sub JK_CheckBox12_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox12.Checked_Event
         ComboBox_JM.Enabled = JK_CheckBox12.Checked
     End Sub
 
-    Private Sub JK_CheckBox11_Load(ByVal e As System.EventArgs) Handles JK_CheckBox11.Checked_Event
+    Private Sub JK_CheckBox11_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox11.Checked_Event
         ComboBox_StawkaVAT.Enabled = JK_CheckBox11.Checked
     End Sub
 
