@@ -264,8 +264,6 @@ Public Class Form31
             JK_OPT_Sesja = JK_OPT_Login.CreateSession
             Dim pa_towary As CDNTwrb1.Towary = JK_OPT_Sesja.CreateObject("CDN.Towary")
 
-            Dim jj As Integer
-
             Dim pa_towar As CDNTwrb1.Towar
 
             ''----------------------------------------------------------------------------
@@ -273,7 +271,6 @@ Public Class Form31
 
             For Each pom_klucz_wartosci In GridController.GetChecked_Dictionary
 
-                jj = CInt(pom_klucz_wartosci.Key)
                 ' The checked row is matched to its product by the grid's auto-increment ID, not
                 ' by the dictionary key.
                 pTowar_Class = pTowary_Class.OddajTowar_AutoIncrement_ID(pom_klucz_wartosci.Value.Column_ID_AutoIncrement_Value)
