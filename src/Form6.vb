@@ -118,12 +118,10 @@ Public Class Form6
                                                                  "Trn_Bufor = 0 and Trn_TypDokumentu = 309 and TrN_ZwroconoCalaIlosc <= 2 and Knt_Nip = '" & Tekst_SQL(pom_Numer_NIP) & "' and  Knt_NipKraj = '" & Tekst_SQL(pom_Numer_NIP_kraj) & "' ",
                                                                  "", False, 0)
 
-            ' True is -1 in VB, so 1 And -1 = 1 and 1 And 0 = 0. The button is enabled exactly
-            ' when the form is not preview-only.
-            Button_OK.Enabled = 1 And (Not Tylko_Podglad)
+            Button_OK.Enabled = Not Tylko_Podglad
         ElseIf Czy_Pokazac_Dokumenty_Jedenego_Dostawcy = False AndAlso DGV_DOK.SelectedRows.Count > 0 Then
             DGV_Elem.DataSource = Module_JK_Tabele.Tabela_Select("*", "cdn.traelem", "Tre_TrnID = " & DGV_DOK.SelectedRows(0).Cells("DGV_DOK_ID").Value, "", False, 0)
-            Button_OK.Enabled = 1 And (Not Tylko_Podglad)
+            Button_OK.Enabled = Not Tylko_Podglad
         Else
             Button_OK.Enabled = False
         End If
