@@ -387,9 +387,9 @@ Public Class Form4
         ' Lets the grid repaint the cleared results before the file is read.
         Application.DoEvents()
 
-        ' Code page 65001 is UTF-8. Every file is decoded as UTF-8 whatever its real encoding, and
+        ' Every file is decoded as UTF-8 whatever its real encoding, and
         ' all parsers receive that same text.
-        Dim enc As Text.Encoding = System.Text.Encoding.GetEncoding(65001)
+        Dim enc As Text.Encoding = System.Text.Encoding.UTF8
 
         Dim plik As New StreamReader(Open.FileName, enc)
         Dim dok As String = plik.ReadToEnd()
