@@ -60,7 +60,7 @@ Public Class Form5
     Private Sub Wczytaj_Dokument()
         Try
             JK_OPT_Sesja = JK_OPT_Login.CreateSession()
-            Dim Dokument As CDNHlmn.DokumentHaMag = JK_OPT_Sesja.CreateObject("CDN.DokumentyHaMag").Item(CInt(DokumentID))
+            Dim Dokument As CDNHlmn.DokumentHaMag = JK_OPT_Sesja.CreateObject("CDN.DokumentyHaMag").Item(DokumentID)
             DateTimePicker_DataWys.Value = Dokument.DataWys
             DateTimePicker_DataOpe.Value = Dokument.DataSprzedazy
             MagazynID = Dokument.MagazynZrodlowyID
