@@ -21,7 +21,7 @@ Public Class Form31
     Dim pom_tab_KNT As New DataTable
     Public _Czy_Wiele_Towarow As Boolean
 
-    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Form31_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Me.SS_Dolny.Visible = False
         Me.SS_Gorny.Visible = True
@@ -179,7 +179,7 @@ Public Class Form31
 
         GridController.Ukryj_Menu_Tylko_Odczyt_Danych()
 
-        ' Button_Zapisz starts disabled in Form2_Load and is enabled only while rows are checked.
+        ' Button_Zapisz starts disabled in Form31_Load and is enabled only while rows are checked.
         GridController.Dodaj_Control_Do_EnabledAfterCheck(Button_Zapisz) 'dodaje button do enabled po zaznaczeniu wiersza w grid
 
         'Załadowanie danych do grid---------------------------------------------------------------------------------------
@@ -264,8 +264,6 @@ Public Class Form31
             JK_OPT_Sesja = JK_OPT_Login.CreateSession
             Dim pa_towary As CDNTwrb1.Towary = JK_OPT_Sesja.CreateObject("CDN.Towary")
 
-            Dim jj As Integer
-
             Dim pa_towar As CDNTwrb1.Towar
 
             ''----------------------------------------------------------------------------
@@ -273,7 +271,6 @@ Public Class Form31
 
             For Each pom_klucz_wartosci In GridController.GetChecked_Dictionary
 
-                jj = CInt(pom_klucz_wartosci.Key)
                 ' The checked row is matched to its product by the grid's auto-increment ID, not
                 ' by the dictionary key.
                 pTowar_Class = pTowary_Class.OddajTowar_AutoIncrement_ID(pom_klucz_wartosci.Value.Column_ID_AutoIncrement_Value)
@@ -422,7 +419,7 @@ Public Class Form31
                     If JK_CheckBox8.Checked Then
                         If ComboBox_KNT.Text <> "" Then
                             ' SelectedValue is knt_kntid because of the ValueMember set in
-                            ' Form2_Load.
+                            ' Form31_Load.
                             pa_towar.DostawcaID = ComboBox_KNT.SelectedValue
                         End If
                     End If
@@ -569,23 +566,23 @@ Public Class Form31
     ''' <summary>
     ''' Each option box enables its matching input only while it is ticked.
     ''' </summary>
-    Private Sub JK_CheckBox10_Load(ByVal e As System.EventArgs) Handles JK_CheckBox10.Checked_Event
+    Private Sub JK_CheckBox10_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox10.Checked_Event
         TreeView_Grupy.Enabled = JK_CheckBox10.Checked
     End Sub
 
-    Private Sub JK_CheckBox8_Load(ByVal e As System.EventArgs) Handles JK_CheckBox8.Checked_Event
+    Private Sub JK_CheckBox8_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox8.Checked_Event
         ComboBox_KNT.Enabled = JK_CheckBox8.Checked
     End Sub
 
-    Private Sub JK_CheckBox9_Load(ByVal e As System.EventArgs) Handles JK_CheckBox9.Checked_Event
+    Private Sub JK_CheckBox9_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox9.Checked_Event
         ComboBox_GTU.Enabled = JK_CheckBox9.Checked
     End Sub
 
-    Private Sub JK_CheckBox12_Load(ByVal e As System.EventArgs) Handles JK_CheckBox12.Checked_Event
+    Private Sub JK_CheckBox12_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox12.Checked_Event
         ComboBox_JM.Enabled = JK_CheckBox12.Checked
     End Sub
 
-    Private Sub JK_CheckBox11_Load(ByVal e As System.EventArgs) Handles JK_CheckBox11.Checked_Event
+    Private Sub JK_CheckBox11_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox11.Checked_Event
         ComboBox_StawkaVAT.Enabled = JK_CheckBox11.Checked
     End Sub
 
