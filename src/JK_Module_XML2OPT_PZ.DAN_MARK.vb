@@ -25,7 +25,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
    ''' </summary>
    Public Function DAN_MARK_Joanna_Danys(dok As String, Optional Czy_Test As Boolean = False) As Boolean
       ' This is only a flag. It becomes True on the first Line-Item, whatever its contents.
-      Dim Ilosc_zaimportowanych_pozycji As Boolean = False
+      Dim Czy_Sa_Pozycje As Boolean = False
       Try
          Dim XMLDoc1 As New Xml.XmlDocument
          ' Malformed XML throws here and is reported by the outer handler as a structure error.
@@ -131,7 +131,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     ' The line is added only after all of its child elements have
                                     ' been read.
                                     JK_Dokument.DodajPozycje(Poz)
-                                    Ilosc_zaimportowanych_pozycji = True
+                                    Czy_Sa_Pozycje = True
                                  End If
                               Next
                            End If
@@ -150,7 +150,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Form1.Button_Porownaj_z_ZD.Enabled = True
             Form1.Button_ZapiszDokumeny.Enabled = True
             ' Outside test mode this is True even when no lines were found.
-            Return IIf(Czy_Test, Ilosc_zaimportowanych_pozycji, True)
+            Return IIf(Czy_Test, Czy_Sa_Pozycje, True)
          Catch ex As Exception
             ' The progress display is hidden on every failure, but the message box and button text
             ' are left unchanged in test mode.

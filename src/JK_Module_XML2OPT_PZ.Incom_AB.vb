@@ -11,7 +11,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     '=============================================================================================================================================
     Public Function Incom_Group_S_A(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
 
-        Dim dd As Boolean
+        Dim Czy_Sa_Pozycje As Boolean
         Try
             Dim m_xmld As XmlDocument = New XmlDocument()
             m_xmld.LoadXml(dok)
@@ -126,9 +126,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                     End Select
                                                 Next
                                                 JK_Dokument.DodajPozycje(Pozycja_)
-                                                ' dd becomes True only once at least one item line
-                                                ' has been added. Only test mode returns it.
-                                                dd = True
+                                                ' Czy_Sa_Pozycje becomes True only once at least one item
+                                                ' line has been added. Only test mode returns it.
+                                                Czy_Sa_Pozycje = True
                                             End If
                                         Next
                                     End If
@@ -146,7 +146,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
                 ' Outside test mode, success is reported even when no item lines were found.
-                Return CBool(IIf(Czy_Test, dd, True))
+                Return CBool(IIf(Czy_Test, Czy_Sa_Pozycje, True))
 
 
             Catch ex As Exception
@@ -180,7 +180,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' </summary>
     Public Function AB_SPOLKA_AKCYJNA(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
 
-        Dim dd As Boolean
+        Dim Czy_Sa_Pozycje As Boolean
         Try
             Dim m_xmld As XmlDocument = New XmlDocument()
             m_xmld.LoadXml(dok)
@@ -260,7 +260,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                                 End Select
                                                             Next
                                                             JK_Dokument.DodajPozycje(Pozycja_)
-                                                            dd = True
+                                                            Czy_Sa_Pozycje = True
                                                         End If
                                                     Next
                                             End Select
@@ -280,7 +280,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_ZapiszDokumeny.Enabled = True
                 ' As in the other format, test mode returns whether any item line was read, and
                 ' normal mode returns True.
-                Return CBool(IIf(Czy_Test, dd, True))
+                Return CBool(IIf(Czy_Test, Czy_Sa_Pozycje, True))
 
 
             Catch ex As Exception
