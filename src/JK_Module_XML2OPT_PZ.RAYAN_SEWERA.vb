@@ -14,14 +14,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' after their z1Lpf1 in document order.
     ''' </summary>
     Private Sub RAYAN_pom(pom0 As Xml.XmlElement, FieldName As String)
-        Dim pom_ok As Boolean = False
 
         For Each pom In pom0
             'pom1 niewiadomo w sumie co zawiera, ale niech bedzie  wraz z jego dziecmi
             If TypeOf (pom) Is Xml.XmlElement Then
                 'pom1 jest elementem, biore go
                 Dim pom1 As Xml.XmlElement = pom
-                Dim pom_Nazwa As Object = pom1.Name
                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
 
                 'FormattedReportObject to nagłowek i pozycje
@@ -51,7 +49,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         Next
 
                         'obsługa naglowka
-                        Dim PC As Object = ObjectName
                         JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                         Select Case ObjectName.ToUpper
                             Case "z1VObrotNettof1".ToUpper
@@ -95,7 +92,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 'dopisuje zgromadzony pozycje do dokumentu jeżeli istaniej
                                 If Not IsNothing(pom_pozycja_RAYAN) Then
                                     JK_Dokument.DodajPozycje(pom_pozycja_RAYAN)
-                                    pom_ok = True
                                 End If
 
                                 'usuwam poprzednią pozycje
@@ -116,7 +112,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             ' FlagaVAT is derived from the rate just parsed.
                             Case "z1StawkaVATf1".ToUpper : pom_pozycja_RAYAN.StawkaVAT = CDbl(FormattedValue.Trim.Replace(".", ",")) : pom_pozycja_RAYAN.FlagaVAT = Sprawdz_Flage_VAT(pom_pozycja_RAYAN.StawkaVAT)
                             Case Else
-                                Dim pomStr As Object = ObjectName
                                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                         End Select
 

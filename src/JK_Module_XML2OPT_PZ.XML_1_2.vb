@@ -76,8 +76,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                                             If e3.Name = "SellerParty" Then
 
-                                                Dim p As New InvoiceLine
-
                                                 For Each e4 As System.Xml.XmlElement In e3
 
                                                     Select Case e4.Name
