@@ -157,20 +157,19 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         JK_Dokumenty.Add(JK_Dokument)
                     End If
                 Next
-                Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbCrLf & "liczba pozycji: " & CStr(JK_Dokument.Pozycje.Length)
+                Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbCrLf & "liczba pozycji: " & JK_Dokument.Pozycje.Length
                 Form1.Button_Zapisz.Refresh()
                 Form1.Button_Zapisz.Enabled = True
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
                 ' Test mode reports whether any item lines were found, not just whether the parse
                 ' succeeded.
-                Return CBool(IIf(Czy_Test, pozycja_linia, True))
+                Return IIf(Czy_Test, pozycja_linia, True)
             Catch ex As Exception
                 ' Hide the progress display before any message box is shown.
                 JK_Progres_Ukryj(JK_Progres)
                 ' In test mode failures stay silent and the button text is left unchanged.
-                If Czy_Test Then
-                Else
+                If Not Czy_Test Then
                     JK_Komunikat(_Tlo.Tlo_1, _Ikona.Ikona_20, "Błąd dekodowania danych pliku XML", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                     Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                 End If
@@ -183,8 +182,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             ' Reached when LoadXml rejects the text itself, not its content, hence the separate
             ' "structure" message.
             JK_Progres_Ukryj(JK_Progres)
-            If Czy_Test Then
-            Else
+            If Not Czy_Test Then
                 JK_Komunikat(_Tlo.Tlo_1, _Ikona.Ikona_20, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
