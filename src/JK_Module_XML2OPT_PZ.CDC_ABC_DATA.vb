@@ -15,14 +15,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
         ' without it fails here and gets the structure message.
         Try
         naglowek = Mid(naglowek, 1, InStr(naglowek, "L.p.	Kod", CompareMethod.Binary) - 1).Trim
-        Dim Tablica_naglowek() As String = naglowek.Split(Chr(9))
+        Dim Tablica_naglowek() As String = naglowek.Split(ControlChars.Tab)
         Dim Pozycje As String = Mid(dok, InStr(dok, "L.p.	Kod", CompareMethod.Binary))
         ' Items end at the last occurrence of the summary column header, so the VAT summary rows
         ' are not read as items.
         Pozycje = Mid(Pozycje, 1, InStrRev(Pozycje, "Wartość netto	% VAT	VAT", -1, CompareMethod.Binary) - 1)
         ' The text is split on CR only. A following LF stays at the start of each piece and is
         ' removed by the Trim calls below.
-        Dim Tablica_Pozycje() As String = Pozycje.Split(Chr(13))
+        Dim Tablica_Pozycje() As String = Pozycje.Split(ControlChars.Cr)
             ' Header fields are taken by fixed tab index: 0 number, 18 name, 24 tax id, 30
             ' address, 46 issue date, 73 due date, 79 payment form. A shorter header throws
             ' IndexOutOfRange and is reported as a structure error.
@@ -45,7 +45,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             For i As Integer = 2 To Tablica_Pozycje.Length - 1 Step 3
                 Dim P As String = Tablica_Pozycje(i)
                 If P.Trim <> "" Then
-                    Dim T() As String = P.Trim.Split(Chr(9))
+                    Dim T() As String = P.Trim.Split(ControlChars.Tab)
                     pozycja = New InvoiceLine
                     pozycja.KodTowaru = T(2)
                     pozycja.Nazwa = ""
