@@ -178,7 +178,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 module_jk_progres.JK_Progres_Ukryj(JK_Progres)
                 If Czy_Test = False Then
 
-                    Module_Komunikat.JK_Komunikat(1, 20, "Błąd dekodowania danych pliku XML", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                    Module_Komunikat.JK_Komunikat(_Tlo.Tlo_1, _Ikona.Ikona_20, "Błąd dekodowania danych pliku XML", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                     Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " + Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                 End If
 
@@ -192,7 +192,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
             ' filled.
             module_jk_progres.JK_Progres_Ukryj(JK_Progres)
             If Czy_Test = False Then
-                Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury XML", "Błąd struktury XML " + ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                Module_Komunikat.JK_Komunikat(_Tlo.Tlo_1, _Ikona.Ikona_20, "Błąd struktury XML", "Błąd struktury XML " + ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " + Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
 
@@ -369,7 +369,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 module_jk_progres.JK_Progres_Ukryj(JK_Progres)
                 If Czy_Test = False Then
 
-                    Module_Komunikat.JK_Komunikat(1, 20, "Błąd dekodowania danych pliku XML", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                    Module_Komunikat.JK_Komunikat(_Tlo.Tlo_1, _Ikona.Ikona_20, "Błąd dekodowania danych pliku XML", ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                     Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " + Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
                 End If
 
@@ -379,7 +379,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
             module_jk_progres.JK_Progres_Ukryj(JK_Progres)
             If Czy_Test = False Then
-                Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury XML", "Błąd struktury XML " + ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                Module_Komunikat.JK_Komunikat(_Tlo.Tlo_1, _Ikona.Ikona_20, "Błąd struktury XML", "Błąd struktury XML " + ex.Message, "", _Button_Ikona.OK, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
                 Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " + Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
 
