@@ -76,7 +76,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
             My.Forms.Form1.Button_Porownaj_z_ZD.Enabled = True
             My.Forms.Form1.Button_ZapiszDokumeny.Enabled = True
             JK_Dokumenty.Add(JK_Dokument)
-            ' IIf returns Object, which is converted back to Boolean here.
             Return IIf(Czy_Test, Sukces, True)
         Catch ex As Exception
             module_jk_progres.JK_Progres_Ukryj(JK_Progres)

@@ -190,7 +190,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
 
-                ' IIf returns Object, which is converted to Boolean on return.
                 Return IIf(Czy_Test, Czy_Sa_Pozycje, True)
 
             Catch ex As Exception

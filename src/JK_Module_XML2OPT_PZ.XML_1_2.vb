@@ -215,9 +215,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
 
-                ' IIf returns Object and Return converts it to Boolean. Test mode still enables
-                ' the buttons and appends to JK_Dokumenty. It only changes the result and
-                ' suppresses the message.
+                ' Test mode still enables the buttons and appends to JK_Dokumenty. It only
+                ' changes the result and suppresses the message.
                 Return IIf(Czy_Test, Czy_Jest_Min_Jedna_Pozycja, True)
 
             Catch ex As Exception
