@@ -224,7 +224,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
             'dane wiersza i sumowanie wartości 
             Dim PZ As New InvoiceLine
-            Dim Licznik As Integer = 1
             ' Item rows start at the second line and stop before the last split piece, which is
             ' the text after the final line feed.
             For i = 1 To pliki.Length - 2
@@ -252,8 +251,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                 JK_Dokument.DodajPozycje(PZ)
                 Pom = True
-
-                Licznik += 1
             Next
             Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbNewLine _
                 & "liczba pozycji: " & JK_Dokument.Pozycje.Length

@@ -57,7 +57,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.NumerObcy = tmp_data(0).Replace(Chr(34), "")
 
             Dim _Pozycja As New InvoiceLine
-            Dim LP As Integer = 1
 
             ' Starts at 2, so the header row is also read as an item. The last element is skipped
             ' because text ending in a line feed leaves an empty entry after the final split.
@@ -88,7 +87,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 JK_Dokument.DodajPozycje(_Pozycja)
 
                 test = True
-                LP += 1
             Next
 
             Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbCrLf & "liczba pozycji: " & JK_Dokument.Pozycje.Length
@@ -140,7 +138,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.NumerObcy = ""
 
             Dim _Pozycja As New InvoiceLine
-            Dim LP As Integer = 1
 
             ' The first line, index 0, is a column header and is skipped. Fields are split on
             ' every comma, so a value containing a comma shifts the columns.
@@ -169,7 +166,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 JK_Dokument.DodajPozycje(_Pozycja)
 
                 test = True
-                LP += 1
             Next
 
             Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbCrLf & "liczba pozycji: " & JK_Dokument.Pozycje.Length
@@ -215,7 +211,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.NumerObcy = ""
 
             Dim _Pozycja As New InvoiceLine
-            Dim LP As Integer = 1
 
             For i As Integer = 1 To tablica.Length - 2
 
@@ -238,7 +233,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 JK_Dokument.DodajPozycje(_Pozycja)
 
                 test = True
-                LP += 1
             Next
 
             Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbCrLf & "liczba pozycji: " & JK_Dokument.Pozycje.Length
