@@ -216,11 +216,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.Podmiot.Miasto = ""
             ' Header line fields used: 0 NIP, 1 number, 3 issue and sale date, 4 due term. Fewer
             ' fields throw and end in the Catch.
-            JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(ln(0).ToString.Trim.Replace(" ", "").Replace("-", ""))
-            JK_Dokument.Naglowek.DataWystawienia = ln(3).ToString.Trim
-            JK_Dokument.Naglowek.DataSprzedazy = ln(3).ToString.Trim
-            JK_Dokument.Naglowek.NumerObcy = ln(1).ToString.Trim
-            JK_Dokument.Naglowek.Termin = ln(4).ToString.Trim
+            JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(ln(0).Trim.Replace(" ", "").Replace("-", ""))
+            JK_Dokument.Naglowek.DataWystawienia = ln(3).Trim
+            JK_Dokument.Naglowek.DataSprzedazy = ln(3).Trim
+            JK_Dokument.Naglowek.NumerObcy = ln(1).Trim
+            JK_Dokument.Naglowek.Termin = ln(4).Trim
 
             'dane wiersza i sumowanie wartości 
             Dim PZ As New InvoiceLine
