@@ -3,7 +3,6 @@ Imports JK_Bibliotekax_4.JK_Funkcje_Graficzne
 
 Partial Public Module JK_Module_XML2OPT_PZ
 
-    Private czy_blad As Boolean = False
     Public JK_Progres As New JK_Progress
     Public DefaultUnit As String
     Public Czy_umozliwic_mapowania_towarow As Boolean
