@@ -14,14 +14,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' after their z1Lpf1 in document order.
     ''' </summary>
     Private Sub RAYAN_pom(pom0 As Xml.XmlElement, FieldName As String)
-        Dim pom_ok As Boolean = False
 
         For Each pom In pom0
             'pom1 niewiadomo w sumie co zawiera, ale niech bedzie  wraz z jego dziecmi
             If TypeOf (pom) Is Xml.XmlElement Then
                 'pom1 jest elementem, biore go
                 Dim pom1 As Xml.XmlElement = pom
-                Dim pom_Nazwa As Object = pom1.Name
                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
 
                 'FormattedReportObject to nagłowek i pozycje
@@ -51,7 +49,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         Next
 
                         'obsługa naglowka
-                        Dim PC As Object = ObjectName
                         JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                         Select Case ObjectName.ToUpper
                             Case "z1VObrotNettof1".ToUpper
@@ -95,7 +92,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 'dopisuje zgromadzony pozycje do dokumentu jeżeli istaniej
                                 If Not IsNothing(pom_pozycja_RAYAN) Then
                                     JK_Dokument.DodajPozycje(pom_pozycja_RAYAN)
-                                    pom_ok = True
                                 End If
 
                                 'usuwam poprzednią pozycje
@@ -116,7 +112,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             ' FlagaVAT is derived from the rate just parsed.
                             Case "z1StawkaVATf1".ToUpper : pom_pozycja_RAYAN.StawkaVAT = CDbl(FormattedValue.Trim.Replace(".", ",")) : pom_pozycja_RAYAN.FlagaVAT = Sprawdz_Flage_VAT(pom_pozycja_RAYAN.StawkaVAT)
                             Case Else
-                                Dim pomStr As Object = ObjectName
                                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                         End Select
 
@@ -221,15 +216,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.Podmiot.Miasto = ""
             ' Header line fields used: 0 NIP, 1 number, 3 issue and sale date, 4 due term. Fewer
             ' fields throw and end in the Catch.
-            JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(ln(0).ToString.Trim.Replace(" ", "").Replace("-", ""))
-            JK_Dokument.Naglowek.DataWystawienia = ln(3).ToString.Trim
-            JK_Dokument.Naglowek.DataSprzedazy = ln(3).ToString.Trim
-            JK_Dokument.Naglowek.NumerObcy = ln(1).ToString.Trim
-            JK_Dokument.Naglowek.Termin = ln(4).ToString.Trim
+            JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(ln(0).Trim.Replace(" ", "").Replace("-", ""))
+            JK_Dokument.Naglowek.DataWystawienia = ln(3).Trim
+            JK_Dokument.Naglowek.DataSprzedazy = ln(3).Trim
+            JK_Dokument.Naglowek.NumerObcy = ln(1).Trim
+            JK_Dokument.Naglowek.Termin = ln(4).Trim
 
             'dane wiersza i sumowanie wartości 
             Dim PZ As New InvoiceLine
-            Dim Licznik As Integer = 1
             ' Item rows start at the second line and stop before the last split piece, which is
             ' the text after the final line feed.
             For i = 1 To pliki.Length - 2
@@ -257,8 +251,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                 JK_Dokument.DodajPozycje(PZ)
                 Pom = True
-
-                Licznik += 1
             Next
             Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbNewLine _
                 & "liczba pozycji: " & JK_Dokument.Pozycje.Length
