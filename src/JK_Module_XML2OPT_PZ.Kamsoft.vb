@@ -252,24 +252,18 @@ Partial Public Module JK_Module_XML2OPT_PZ
 				If linia.Trim <> "" Then
 					' Resets the reused line so no value carries over from the previous row.
 					pozycja = Nothing
-					Dim wart As String = Mid(linia, 441, 11).Trim
 					pozycja.KodTowaru = Mid(linia, 441, 11).Trim
 					pozycja.Nazwa = Mid(linia, 35, 81).Trim
 					' The text export carries no unit, so every line gets "szt", mapped the same
 					' way as in the XML import.
 					pozycja.JM = Oddaj_Mapowanie_JM("szt", DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
 
-					wart = Mid(linia, 279, 11).Trim.Replace(".", ",")
 					pozycja.Ilosc = CDbl(Mid(linia, 279, 11).Trim.Replace(".", ","))
 
-					wart = Mid(linia, 307, 12).Trim.Replace(".", ",")
 					pozycja.Cena = CDbl(Mid(linia, 307, 12).Trim.Replace(".", ","))
-					wart = Mid(linia, 361, 5).Trim.Replace(".", ",")
 					pozycja.StawkaVAT = CDbl(Mid(linia, 361, 5).Trim.Replace(".", ","))
 					pozycja.FlagaVAT = Sprawdz_Flage_VAT(pozycja.StawkaVAT)
-					wart = Mid(linia, 426, 15).Trim
 					pozycja.EAN = Mid(linia, 426, 15).Trim
-					wart = Mid(linia, 338, 16).Trim.Replace(".", ",")
 
 					' Totals add onto whatever the header already holds, so the caller must pass a
 					' fresh document or the sums of an earlier import remain.
