@@ -190,7 +190,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 				' message.
 				JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
 				If Czy_Test = False Then
-					JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd dekodowania danych pliku XML", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+					JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Tlo_1, JK_Funkcje_Graficzne._Ikona.Ikona_20, "Błąd dekodowania danych pliku XML", ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
 					My.Forms.Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
 				End If
 				' A failed import leaves no document, so the caller has to create a new one before
@@ -201,7 +201,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
 			JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
 			If Czy_Test = False Then
-                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Tlo_1, JK_Funkcje_Graficzne._Ikona.Ikona_20, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
                 My.Forms.Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
             JK_Dokument = Nothing
@@ -292,7 +292,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
 			JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
 			If Czy_Test = False Then
-                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury pliku", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Tlo_1, JK_Funkcje_Graficzne._Ikona.Ikona_20, "Błąd struktury pliku", ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
                 My.Forms.Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
             JK_Dokument = Nothing
