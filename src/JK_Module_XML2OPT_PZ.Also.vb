@@ -35,11 +35,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                         Case "SaleDate"
                                             JK_Dokument.Naglowek.DataSprzedazy = CDate(el.InnerText.Trim)
                                         Case "InvoiceId"
-                                            JK_Dokument.Naglowek.NumerObcy = CStr(el.InnerText.Trim)
+                                            JK_Dokument.Naglowek.NumerObcy = el.InnerText.Trim
                                         Case "DueDate"
                                             JK_Dokument.Naglowek.Termin = CDate(el.InnerText.Trim)
                                         Case "Currency"
-                                            JK_Dokument.Naglowek.Waluta = CStr(el.InnerText.Trim)
+                                            JK_Dokument.Naglowek.Waluta = el.InnerText.Trim
                                         Case "PaymentMethod"
                                             JK_Dokument.Naglowek.FormaPlat = el.InnerText.Trim
                                         Case "Seller"
