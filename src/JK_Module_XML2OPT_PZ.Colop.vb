@@ -28,7 +28,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         ' Every child of the root is cast to XmlElement. A comment or text node
                         ' here fails the cast and is reported through the decoding-error handler
                         ' below.
-                        For Each el2 As System.Xml.XmlElement In CType(el, IEnumerable)
+                        For Each el2 As System.Xml.XmlElement In el
 
                             ' Both sides are uppercased, so element names match regardless of
                             ' case.
