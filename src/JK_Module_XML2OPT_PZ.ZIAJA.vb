@@ -9,7 +9,7 @@ Partial Module JK_Module_XML2OPT_PZ
 
 #Region "Funkcje dla danych XML"
     Public Function ZIAJA_XML(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
-        Dim CoDzialanie As Boolean = False
+        Dim Czy_Sa_Pozycje As Boolean = False
         Try
             Dim doc = New Xml.XmlDocument()
             ' External DTDs and entities named in the file are not resolved or fetched while
@@ -73,7 +73,7 @@ Partial Module JK_Module_XML2OPT_PZ
                                             JK_Dokument.DodajPozycje(POZ)
                                             ' In test mode success means at least one line was
                                             ' read; a document with no lines returns False.
-                                            CoDzialanie = True
+                                            Czy_Sa_Pozycje = True
                                         End If
                                     Next
                                 End If
@@ -91,7 +91,7 @@ Partial Module JK_Module_XML2OPT_PZ
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
 
-                Return IIf(Czy_Test, CoDzialanie, True)
+                Return IIf(Czy_Test, Czy_Sa_Pozycje, True)
             Catch ex As Exception
                 JK_Progres_Ukryj(JK_Progres)
                 If Czy_Test = False Then
