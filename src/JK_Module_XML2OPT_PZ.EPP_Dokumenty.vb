@@ -10,7 +10,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
 #Region "FUNKCJE EPP"
     Private Function EPP_Dokumenty_Rozpoznaj(dok As String, _Podmioty As JK_Bibliotekax_4.JK_Struktury.Podmioty_Class, _Towary As Towary_Class) As JK_Bibliotekax_4.JK_Struktury.Dokumenty_HA_Class
-        Dim wynik As JK_Bibliotekax_4.JK_Struktury.Dokumenty_HA_Class 'Zwracane wartości 
         Dim jajo As Integer = Len(dok)
         ' The first name in this list that occurs anywhere wins, not the one that comes earliest
         ' in the file. Document sections after the chosen header are never read. With none of
