@@ -300,7 +300,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                     JK_Module_XML2OPT_PZ.mapowania_elementy_USTAW_byKEY(zm_Podmiot.Regon, przetwarzaj_Kolumny, Słownik_Pola_idx, "Podmiot.Regon")
                 Else
-                    Dim x_xxx As Object = przetwarzaj_Kolumny
                     JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                 End If
                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
