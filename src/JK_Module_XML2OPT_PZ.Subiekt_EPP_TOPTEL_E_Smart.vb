@@ -134,7 +134,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
             JK_Dokument.Naglowek.NumerObcy = ""
 
             Dim Pozycja As New InvoiceLine
-            Dim Numer_Pozycji As Integer = 1
 
             ' Starts at 1 to skip the header row and skips blank rows, such as the empty element
             ' after a closing LF. A row with fewer than 7 fields throws, and the whole import fails.
@@ -165,7 +164,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 JK_Dokument.DodajPozycje(Pozycja)
 
                 Jest_Dok = True
-                Numer_Pozycji += 1
             Next
 
             Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim & vbNewLine & "liczba pozycji: " & JK_Dokument.Pozycje.Length
