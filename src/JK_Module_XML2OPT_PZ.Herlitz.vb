@@ -14,7 +14,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Public Function Herlitz(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
         Dim Pozycja_XML As InvoiceLine
 
-        Dim Czy_Weszlo_Na_Podstawie_Sumy As Boolean = False
+        Dim Czy_Sa_Pozycje As Boolean = False
         Try
 
             Dim doc As New XmlDocument()
@@ -127,7 +127,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                 ' One position is added per Line-Item even if some
                                                 ' of its fields were absent.
                                                 JK_Dokument.DodajPozycje(Pozycja_XML)
-                                                Czy_Weszlo_Na_Podstawie_Sumy = True
+                                                Czy_Sa_Pozycje = True
                                             End If
                                         Next
                                     End If
@@ -151,7 +151,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 My.Forms.Form1.Button_ZapiszDokumeny.Enabled = True
                 ' In test mode this returns True only if at least one Line-Item was added. Outside
                 ' test mode it returns True even when the invoice has no lines.
-                Return IIf(Czy_Test, Czy_Weszlo_Na_Podstawie_Sumy, True)
+                Return IIf(Czy_Test, Czy_Sa_Pozycje, True)
             Catch ex As Exception
                 ' This catch handles errors while reading values, and the outer one handles text
                 ' that is not valid XML. Both hide the progress display, warn only outside test
