@@ -46,7 +46,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                             End If
                             If p1.Name.ToUpper = "Invoice-Header".ToUpper Then
                                 For Each P1_1 As XmlElement In p1.SelectNodes("*")
-                                    Select Case P1_1.Name.ToUpper.ToString
+                                    Select Case P1_1.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             JK_Dokument.Naglowek.DataWystawienia = P1_1.InnerText.Trim
                                         Case "SalesDate".ToUpper
