@@ -124,7 +124,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     If TypeOf _Element Is Xml.XmlElement Then
                         ' Pobranie specyfikacji XML z pliku
                         For Each _Linia As System.Xml.XmlElement In DirectCast(_Element, System.Xml.XmlElement).SelectNodes("*")
-                            If DirectCast(_Linia, System.Xml.XmlElement).Name.ToUpper = "Summary".ToUpper Then
+                            If _Linia.Name.ToUpper = "Summary".ToUpper Then
                                 For Each Header As System.Xml.XmlElement In _Linia.SelectNodes("*")
                                     Select Case Header.Name.ToUpper
                                         Case "TotalNetValue".ToUpper
@@ -139,7 +139,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 Next
                             End If
 
-                            If DirectCast(_Linia, System.Xml.XmlElement).Name.ToUpper = "Header".ToUpper Then
+                            If _Linia.Name.ToUpper = "Header".ToUpper Then
                                 For Each Header As System.Xml.XmlElement In _Linia.SelectNodes("*")
                                     Select Case Header.Name.ToUpper
                                         Case "InvoiceDate".ToUpper : JK_Dokument.Naglowek.DataWystawienia = Header.InnerText.Trim
@@ -150,7 +150,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                         Case "DueDate".ToUpper, "InvoicePaymentDueDate".ToUpper : JK_Dokument.Naglowek.Termin = Header.InnerText.Trim
                                         Case "Currency".ToUpper : JK_Dokument.Naglowek.Waluta = Header.InnerText.Trim
                                         Case "Seller".ToUpper
-                                            For Each xxx As System.Xml.XmlElement In DirectCast(Header, System.Xml.XmlElement).SelectNodes("*")
+                                            For Each xxx As System.Xml.XmlElement In Header.SelectNodes("*")
                                                 Select Case xxx.Name.ToUpper
                                                     Case "Name".ToUpper : JK_Dokument.Naglowek.Podmiot.Nazwa = xxx.InnerText.Trim
                                                     Case "Address".ToUpper : JK_Dokument.Naglowek.Podmiot.Adres = xxx.InnerText.Trim
@@ -166,9 +166,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                                 Next
                             End If
-                            If DirectCast(_Linia, System.Xml.XmlElement).Name.ToUpper = "Lines".ToUpper Then
-                                For Each z As System.Xml.XmlElement In DirectCast(_Linia, System.Xml.XmlElement).SelectNodes("*")
-                                    If DirectCast(z, System.Xml.XmlElement).Name.ToUpper = "Line".ToUpper() Then
+                            If _Linia.Name.ToUpper = "Lines".ToUpper Then
+                                For Each z As System.Xml.XmlElement In _Linia.SelectNodes("*")
+                                    If z.Name.ToUpper = "Line".ToUpper() Then
                                         ' Each Line starts a new position. Tags that are missing
                                         ' leave that field unset, and the position is still added.
                                         Dim Pozycja_Body As New InvoiceLine
