@@ -150,15 +150,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                         Case "DueDate".ToUpper, "InvoicePaymentDueDate".ToUpper : JK_Dokument.Naglowek.Termin = Header.InnerText.Trim
                                         Case "Currency".ToUpper : JK_Dokument.Naglowek.Waluta = Header.InnerText.Trim
                                         Case "Seller".ToUpper
-                                            For Each xxx As System.Xml.XmlElement In Header.SelectNodes("*")
-                                                Select Case xxx.Name.ToUpper
-                                                    Case "Name".ToUpper : JK_Dokument.Naglowek.Podmiot.Nazwa = xxx.InnerText.Trim
-                                                    Case "Address".ToUpper : JK_Dokument.Naglowek.Podmiot.Adres = xxx.InnerText.Trim
-                                                    Case "PostalCode".ToUpper : JK_Dokument.Naglowek.Podmiot.KodPocztowy = xxx.InnerText.Trim
-                                                    Case "City".ToUpper : JK_Dokument.Naglowek.Podmiot.Miasto = xxx.InnerText.Trim
+                                            For Each Pole_Sprzedawcy As System.Xml.XmlElement In Header.SelectNodes("*")
+                                                Select Case Pole_Sprzedawcy.Name.ToUpper
+                                                    Case "Name".ToUpper : JK_Dokument.Naglowek.Podmiot.Nazwa = Pole_Sprzedawcy.InnerText.Trim
+                                                    Case "Address".ToUpper : JK_Dokument.Naglowek.Podmiot.Adres = Pole_Sprzedawcy.InnerText.Trim
+                                                    Case "PostalCode".ToUpper : JK_Dokument.Naglowek.Podmiot.KodPocztowy = Pole_Sprzedawcy.InnerText.Trim
+                                                    Case "City".ToUpper : JK_Dokument.Naglowek.Podmiot.Miasto = Pole_Sprzedawcy.InnerText.Trim
                                                     ' Spaces and hyphens are removed from the tax number
                                                     ' before it is stored.
-                                                    Case "TaxID".ToUpper : JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(xxx.InnerText.Trim().Replace(" ", "").Replace("-", ""))
+                                                    Case "TaxID".ToUpper : JK_Dokument.Naglowek.Podmiot.Ustaw_NIP(Pole_Sprzedawcy.InnerText.Trim().Replace(" ", "").Replace("-", ""))
                                                     Case Else : oo()
                                                 End Select
                                             Next
