@@ -14,7 +14,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         ' The text before the first section header is the info line. Line breaks are removed, so
         ' nagl(0) holds "[INFO]" joined to the first value. If no header exists, the length is -1
         ' and Mid throws.
-        Dim NAG As String = (Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1)).Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), "")
+        Dim NAG As String = (Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1)).Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
         Dim nagl() As String = NAG.Split(",")
 
         Dim aaa As Integer = Len(dok)
@@ -168,7 +168,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
             ' CR becomes a space and LF is dropped, so a value broken across lines stays in one
             ' column.
-            Dim pola_wiersza() As String = (Wiersz_new.Replace(Chr(13), " ").Replace(Chr(10), "")).Split(",")
+            Dim pola_wiersza() As String = (Wiersz_new.Replace(vbCr, " ").Replace(vbLf, "")).Split(",")
             Dim ToTowar As New JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_Class
 
             ' A row shorter than a mapped position throws here. Fields from that point on stay
