@@ -199,14 +199,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' Copies the mapped column of the row into _Obiekt. A missing key gives index 0. Any error,
     ''' such as an index past the row end, leaves _Obiekt unchanged.
     ''' </summary>
-    Private Sub mapowania_elementy_USTAW_byKEY(ByRef _Obiekt As Object, ByRef pppPozRows() As String, ByRef _Dictionary As Object, _Key As String)
+    Private Sub mapowania_elementy_USTAW_byKEY(ByRef _Obiekt As Object, ByRef Kolumny_Wiersza() As String, ByRef _Dictionary As Object, _Key As String)
         Dim e As Integer
         Try
-            Dim h As Object = Nothing
             _Dictionary.TryGetValue(_Key, e)
             If e > -1 Then
-                h = pppPozRows(e)
-                _Obiekt = h
+                _Obiekt = Kolumny_Wiersza(e)
             End If
         Catch ex As Exception
             Oo()
@@ -221,9 +219,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Private Function mapowania_elementy_oddaj_byKEY(ByRef _Dictionary As Object, _Key As String) As Object
         Dim e As Object = Nothing
         Try
-            Dim h As Object = Nothing
-            _Dictionary.TryGetValue(_Key, h)
-            e = h
+            _Dictionary.TryGetValue(_Key, e)
         Catch ex As Exception
             Oo()
         End Try
