@@ -17,13 +17,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Dim NAG As String = (Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1)).Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
         Dim nagl() As String = NAG.Split(",")
 
-        Dim aaa As Integer = Len(dok)
-        If InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) > 0 Then aaa = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) - 1
+        Dim start_sekcji As Integer = Len(dok)
+        If InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) > 0 Then start_sekcji = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) - 1
 
-        ' aaa is the marker's 1-based position minus 1, so the kept text begins with the marker's
-        ' closing quote. The content itself is found later by [ZAWARTOSC]. Without the section
-        ' aaa stays Len(dok) and no text is kept.
-        dok = Mid(dok, aaa + Len("[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34))).Trim()
+        ' start_sekcji is the marker's 1-based position minus 1, so the kept text begins with the
+        ' marker's closing quote. The content itself is found later by [ZAWARTOSC]. Without the
+        ' section start_sekcji stays Len(dok) and no text is kept.
+        dok = Mid(dok, start_sekcji + Len("[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34))).Trim()
         Dim bbb As Integer = 0
         ' This list alone takes the first listed name found anywhere in the rest of the text, even
         ' past a nearer section, so the nearest header found after it sets the end.
