@@ -14,16 +14,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
         ' The text before the first section header is the info line. Line breaks are removed, so
         ' nagl(0) holds "[INFO]" joined to the first value. If no header exists, the length is -1
         ' and Mid throws.
-        Dim NAG As String = (Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1)).Replace(vbCrLf, "").Replace(Chr(13), "").Replace(Chr(10), "")
+        Dim NAG As String = (Mid(dok, 1, InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34), CompareMethod.Binary) - 1)).Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "")
         Dim nagl() As String = NAG.Split(",")
 
-        Dim aaa As Integer = Len(dok)
-        If InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) > 0 Then aaa = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) - 1
+        Dim start_sekcji As Integer = Len(dok)
+        If InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) > 0 Then start_sekcji = InStr(dok, "[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34), CompareMethod.Binary) - 1
 
-        ' aaa is the marker's 1-based position minus 1, so the kept text begins with the marker's
-        ' closing quote. The content itself is found later by [ZAWARTOSC]. Without the section
-        ' aaa stays Len(dok) and no text is kept.
-        dok = Mid(dok, aaa + Len("[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34))).Trim()
+        ' start_sekcji is the marker's 1-based position minus 1, so the kept text begins with the
+        ' marker's closing quote. The content itself is found later by [ZAWARTOSC]. Without the
+        ' section start_sekcji stays Len(dok) and no text is kept.
+        dok = Mid(dok, start_sekcji + Len("[NAGLOWEK]" & vbCrLf & Chr(34) & "TOWARY" & Chr(34))).Trim()
         Dim bbb As Integer = 0
         ' This list alone takes the first listed name found anywhere in the rest of the text, even
         ' past a nearer section, so the nearest header found after it sets the end.
@@ -168,7 +168,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
             ' CR becomes a space and LF is dropped, so a value broken across lines stays in one
             ' column.
-            Dim pola_wiersza() As String = (Wiersz_new.Replace(Chr(13), " ").Replace(Chr(10), "")).Split(",")
+            Dim pola_wiersza() As String = (Wiersz_new.Replace(vbCr, " ").Replace(vbLf, "")).Split(",")
             Dim ToTowar As New JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_Class
 
             ' A row shorter than a mapped position throws here. Fields from that point on stay
@@ -199,14 +199,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' Copies the mapped column of the row into _Obiekt. A missing key gives index 0. Any error,
     ''' such as an index past the row end, leaves _Obiekt unchanged.
     ''' </summary>
-    Private Sub mapowania_elementy_USTAW_byKEY(ByRef _Obiekt As Object, ByRef pppPozRows() As String, ByRef _Dictionary As Object, _Key As String)
+    Private Sub mapowania_elementy_USTAW_byKEY(ByRef _Obiekt As Object, ByRef Kolumny_Wiersza() As String, ByRef _Dictionary As Object, _Key As String)
         Dim e As Integer
         Try
-            Dim h As Object = Nothing
             _Dictionary.TryGetValue(_Key, e)
             If e > -1 Then
-                h = pppPozRows(e)
-                _Obiekt = h
+                _Obiekt = Kolumny_Wiersza(e)
             End If
         Catch ex As Exception
             Oo()
@@ -221,9 +219,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Private Function mapowania_elementy_oddaj_byKEY(ByRef _Dictionary As Object, _Key As String) As Object
         Dim e As Object = Nothing
         Try
-            Dim h As Object = Nothing
-            _Dictionary.TryGetValue(_Key, h)
-            e = h
+            _Dictionary.TryGetValue(_Key, e)
         Catch ex As Exception
             Oo()
         End Try

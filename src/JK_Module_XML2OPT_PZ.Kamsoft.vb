@@ -190,7 +190,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 				' message.
 				JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
 				If Czy_Test = False Then
-					JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd dekodowania danych pliku XML", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+					JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Tlo_1, JK_Funkcje_Graficzne._Ikona.Ikona_20, "Błąd dekodowania danych pliku XML", ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
 					My.Forms.Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
 				End If
 				' A failed import leaves no document, so the caller has to create a new one before
@@ -201,7 +201,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
 			JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
 			If Czy_Test = False Then
-                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Tlo_1, JK_Funkcje_Graficzne._Ikona.Ikona_20, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
                 My.Forms.Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
             JK_Dokument = Nothing
@@ -252,24 +252,18 @@ Partial Public Module JK_Module_XML2OPT_PZ
 				If linia.Trim <> "" Then
 					' Resets the reused line so no value carries over from the previous row.
 					pozycja = Nothing
-					Dim wart As String = Mid(linia, 441, 11).Trim
 					pozycja.KodTowaru = Mid(linia, 441, 11).Trim
 					pozycja.Nazwa = Mid(linia, 35, 81).Trim
 					' The text export carries no unit, so every line gets "szt", mapped the same
 					' way as in the XML import.
 					pozycja.JM = Oddaj_Mapowanie_JM("szt", DefaultUnit, "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
 
-					wart = Mid(linia, 279, 11).Trim.Replace(".", ",")
 					pozycja.Ilosc = CDbl(Mid(linia, 279, 11).Trim.Replace(".", ","))
 
-					wart = Mid(linia, 307, 12).Trim.Replace(".", ",")
 					pozycja.Cena = CDbl(Mid(linia, 307, 12).Trim.Replace(".", ","))
-					wart = Mid(linia, 361, 5).Trim.Replace(".", ",")
 					pozycja.StawkaVAT = CDbl(Mid(linia, 361, 5).Trim.Replace(".", ","))
 					pozycja.FlagaVAT = Sprawdz_Flage_VAT(pozycja.StawkaVAT)
-					wart = Mid(linia, 426, 15).Trim
 					pozycja.EAN = Mid(linia, 426, 15).Trim
-					wart = Mid(linia, 338, 16).Trim.Replace(".", ",")
 
 					' Totals add onto whatever the header already holds, so the caller must pass a
 					' fresh document or the sums of an earlier import remain.
@@ -298,7 +292,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Catch ex As Exception
 			JK_Bibliotekax_4.module_jk_progres.JK_Progres_Ukryj(JK_Progres)
 			If Czy_Test = False Then
-                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury pliku", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Tlo_1, JK_Funkcje_Graficzne._Ikona.Ikona_20, "Błąd struktury pliku", ex.Message, "", JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
                 My.Forms.Form1.Button_Zapisz.Text = "Rozpocznij import dokumentu " & JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
             End If
             JK_Dokument = Nothing
