@@ -18,10 +18,10 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Public Function BERTUS(dok As String, Optional Czy_Test As Boolean = False) As Boolean
         Dim czypobrano As Boolean = False
         Try
-            Dim Naglowek As New Xml.XmlDocument
-            Naglowek.LoadXml(dok)
+            Dim Dokument_XML As New Xml.XmlDocument
+            Dokument_XML.LoadXml(dok)
             Try
-                For Each wezeldok As Object In Naglowek
+                For Each wezeldok As Object In Dokument_XML
                     If TypeOf wezeldok Is XmlElement Then
                         ' Only the element children are taken, here and in every section, so a
                         ' comment or text node among them is skipped.

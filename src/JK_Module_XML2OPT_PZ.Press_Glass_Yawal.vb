@@ -13,16 +13,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Try
 
 
-            Dim httpRequest As New Xml.XmlDocument
+            Dim Dokument_XML As New Xml.XmlDocument
 
 
             ' A malformed XML string fails here and reaches the outer Catch ("Błąd struktury
             ' XML"). Errors while reading values reach the inner Catch instead.
-            httpRequest.LoadXml(dok)
+            Dokument_XML.LoadXml(dok)
             Try
                 ' Only element nodes are processed, so the XML declaration and comments at
                 ' document level are skipped.
-                For Each xmlNode1 As Object In httpRequest
+                For Each xmlNode1 As Object In Dokument_XML
                     If (TypeOf xmlNode1 Is Xml.XmlElement) Then
 
                         For Each xmlElement As Xml.XmlElement In xmlNode1
@@ -186,12 +186,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Try
 
 
-            Dim httpRequest As New Xml.XmlDocument
+            Dim Dokument_XML As New Xml.XmlDocument
 
 
-            httpRequest.LoadXml(dok)
+            Dokument_XML.LoadXml(dok)
             Try
-                For Each xmlNode1 As Object In httpRequest
+                For Each xmlNode1 As Object In Dokument_XML
 
                     If (TypeOf xmlNode1 Is Xml.XmlElement) Then
                         For Each xmlElement As Xml.XmlElement In xmlNode1

@@ -14,15 +14,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Dim czy_pozy_ok As Boolean = False
 
         Try
-            Dim XX As New XmlDocument()
+            Dim Dokument_XML As New XmlDocument()
             ' LoadXml throws on malformed XML, which reaches the outer Catch ("Błąd struktury
             ' XML"). Conversion errors during reading reach the inner Catch instead.
-            XX.LoadXml(dok)
+            Dokument_XML.LoadXml(dok)
 
             Try
                 ' Enumerating the document yields its top-level nodes, such as the XML declaration
                 ' and the root. Only element nodes are processed.
-                For Each node1 In XX
+                For Each node1 In Dokument_XML
                     If TypeOf node1 Is XmlElement Then
                         ' Only the element children are taken, here and in every section, so a
                         ' comment or text node among them is skipped.

@@ -22,16 +22,16 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Try
 
       ' pobranie danych XML
-      Dim ff As New XmlDocument
+      Dim Dokument_XML As New XmlDocument
       ' A malformed document fails here and reaches the outer handler ("Błąd struktury XML").
       ' Failures while reading fields reach the inner handler instead.
-      ff.LoadXml(dok)
+      Dokument_XML.LoadXml(dok)
 
       Try
-        With ff
+        With Dokument_XML
           ' Only element nodes at the top level are read, so the XML declaration and comments are
           ' skipped. Tag names are compared upper-cased on both sides, so case does not matter.
-          For Each wpis_xml As Object In ff
+          For Each wpis_xml As Object In Dokument_XML
             If TypeOf wpis_xml Is XmlElement Then
               For Each wpis_el As XmlElement In wpis_xml.SelectNodes("*")
                 Select Case wpis_el.Name.ToUpper
