@@ -25,11 +25,11 @@ Partial Public Module JK_Module_XML2OPT_PZ
                     If TypeOf wezeldok Is XmlElement Then
                         ' Only the element children are taken, here and in every section, so a
                         ' comment or text node among them is skipped.
-                        For Each Podmiot As XmlElement In wezeldok.SelectNodes("*")
+                        For Each sekcja As XmlElement In wezeldok.SelectNodes("*")
                             ' Element names are compared in upper case, so the tag spelling
                             ' may differ in letter case.
-                            If Podmiot.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Summary".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Tax-Summary".ToUpper Then
                                         ' Only the first summary lines count. Each amount read
                                         ' adds one to i, so once a line has given all three
@@ -62,8 +62,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     End If
                                 Next
                             End If
-                            If Podmiot.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Parties".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Seller".ToUpper Then
                                         For Each w4 As XmlElement In wezel.SelectNodes("*")
                                             Select Case w4.Name.ToUpper
@@ -84,8 +84,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     End If
                                 Next
                             End If
-                            If Podmiot.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Header".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     Select Case wezel.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             JK_Dokument.Naglowek.DataWystawienia = wezel.InnerText.Trim
@@ -100,8 +100,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     End Select
                                 Next
                             End If
-                            If Podmiot.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Lines".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Line".ToUpper Then
                                         For Each wyrob As XmlElement In wezel.SelectNodes("*")
                                             If wyrob.Name.ToUpper = "Line-Item".ToUpper Then
