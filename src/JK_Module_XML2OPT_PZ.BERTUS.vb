@@ -156,7 +156,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_Zapisz.Enabled = True
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
-                Return CType(IIf(Czy_Test, czypobrano, True), Boolean)
+                Return IIf(Czy_Test, czypobrano, True)
             Catch ex As Exception
                 ' The progress display is hidden on every failure, but messages and button
                 ' text change only outside test mode.

@@ -18,7 +18,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 					If TypeOf element2 Is System.Xml.XmlElement Then
 						' Each child is cast to XmlElement, so a comment node among the children
 						' throws and ends up in the decoding-error branch.
-						For Each element2_child As System.Xml.XmlElement In CType(element2, System.Collections.IEnumerable)
+						For Each element2_child As System.Xml.XmlElement In element2
 							' Names include their namespace prefix, so only the literal cbc:/cac:
 							' prefixes match.
 							Select Case element2_child.Name.ToUpper
@@ -117,7 +117,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 																	' the rate, e.g. "23.00" becomes "23", before the
 																	' VAT flag is looked up.
 																	poz.StawkaVAT = CStr(CDbl(element5.InnerText.Trim.Replace(".", ",")))
-																	poz.FlagaVAT = JK_XML2OPT_PZ.JK_Module_XML2OPT_PZ.Sprawdz_Flage_VAT(poz.StawkaVAT)
+																	poz.FlagaVAT = Sprawdz_Flage_VAT(poz.StawkaVAT)
 																End If
 															Next
 														Case "cac:SellersItemIdentification".ToUpper

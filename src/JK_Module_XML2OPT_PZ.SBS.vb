@@ -171,9 +171,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_ZapiszDokumeny.Enabled = True
 
 
-                ' Both IIf branches are Boolean, so the CBool only converts the returned Object
-                ' back.
-                Return CBool(IIf(Czy_Test, czy_pozy_ok, True))
+                Return IIf(Czy_Test, czy_pozy_ok, True)
             Catch ex As Exception
                 JK_Progres_Ukryj(JK_Progres)
                 If Not Czy_Test Then
