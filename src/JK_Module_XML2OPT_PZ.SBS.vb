@@ -33,7 +33,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 For Each node3 As XmlElement In node2.SelectNodes("*")
                                     If node3.Name.ToUpper = "Tax-Summary".ToUpper Then
 
-                                        Dim ile As Integer = 0
                                         For Each node4 As XmlElement In node3.SelectNodes("*")
                                             ' There is one Tax-Summary-Line per VAT rate, so the
                                             ' amounts of every line are added up into the totals.
@@ -42,17 +41,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                                                     Select Case node5.Name.ToUpper
                                                         Case "TaxableAmount".ToUpper
-                                                            ile += 1
                                                             ' The dot is swapped for a comma before CDbl, which
                                                             ' parses with the current culture. So "123.45" reads
                                                             ' as 123.45 only where the comma is the decimal
                                                             ' separator.
                                                             JK_Dokument.Naglowek.RazemNetto += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                         Case "TaxAmount".ToUpper
-                                                            ile += 1
                                                             JK_Dokument.Naglowek.RazemVAT += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                         Case "GrossAmount".ToUpper
-                                                            ile += 1
                                                             JK_Dokument.Naglowek.RazemBrutto += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                     End Select
                                                 Next
