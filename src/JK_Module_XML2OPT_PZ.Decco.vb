@@ -10,7 +10,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' </summary>
     Public Function Decco_S_A_(dok As String, Optional Czy_Test As Boolean = False) As Boolean
 
-        Dim _test_Nie_ma_pozycji As Boolean = False
+        Dim Czy_Dodano_pozycje As Boolean = False
 
         Dim indeksować_CENY = False
         ' Only the value "TAK" turns price indexing on, ignoring case and surrounding spaces.
@@ -165,7 +165,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                                     oo()
                                                 Else
                                                     JK_Dokument.DodajPozycje(Pozycja)
-                                                    _test_Nie_ma_pozycji = True
+                                                    Czy_Dodano_pozycje = True
                                                 End If
 
                                             End If
@@ -193,14 +193,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     ' total 1000, one line is 10 × 25 = 250, giving 25.0 %. With a
                                     ' surcharge of 50, that line takes 12.50, which is 1.25 per
                                     ' unit, so its price becomes 26.25.
-                                    Dim VAT_proc As Double = Math.Round(pozyc.Ilosc * pozyc.Cena * 100 / (suma_NETTO_Pozycji - Do_Indeksacji_Netto), 1, MidpointRounding.AwayFromZero)
-                                    Dim Priorytet_Bilans_VAT_proc As Double = Math.Round(VAT_proc / 100 * Do_Indeksacji_Netto, 4, MidpointRounding.AwayFromZero)
-                                    Dim Kwota_Jednostkowa = Priorytet_Bilans_VAT_proc / pozyc.Ilosc
-                                    Dim Cena_z_Dodatkiem_VAT_Proc = Math.Round(pozyc.Cena + Kwota_Jednostkowa, 4, MidpointRounding.AwayFromZero)
-                                    Module_Form_Status.Form_Status_Dodaj_Opis_Debug("    pozycja: " + pozyc.KodTowaru + " cena: " + Format$(pozyc.Cena, "### ### ##0.0000") + " wartość dodana: " + Format$(Math.Round(Kwota_Jednostkowa, 4, MidpointRounding.AwayFromZero), "### ### ##0.0000") + " cena łączna: " + Format$(Math.Round(Cena_z_Dodatkiem_VAT_Proc, 4, MidpointRounding.AwayFromZero), "### ### ##0.0000"), False, "", False)
+                                    Dim Udzial_proc As Double = Math.Round(pozyc.Ilosc * pozyc.Cena * 100 / (suma_NETTO_Pozycji - Do_Indeksacji_Netto), 1, MidpointRounding.AwayFromZero)
+                                    Dim Kwota_Udzialu As Double = Math.Round(Udzial_proc / 100 * Do_Indeksacji_Netto, 4, MidpointRounding.AwayFromZero)
+                                    Dim Kwota_Jednostkowa = Kwota_Udzialu / pozyc.Ilosc
+                                    Dim Cena_z_Dodatkiem = Math.Round(pozyc.Cena + Kwota_Jednostkowa, 4, MidpointRounding.AwayFromZero)
+                                    Module_Form_Status.Form_Status_Dodaj_Opis_Debug("    pozycja: " + pozyc.KodTowaru + " cena: " + Format$(pozyc.Cena, "### ### ##0.0000") + " wartość dodana: " + Format$(Math.Round(Kwota_Jednostkowa, 4, MidpointRounding.AwayFromZero), "### ### ##0.0000") + " cena łączna: " + Format$(Math.Round(Cena_z_Dodatkiem, 4, MidpointRounding.AwayFromZero), "### ### ##0.0000"), False, "", False)
                                     ' Prices are kept to 4 places, while line values in the check
                                     ' sum below are rounded to 2.
-                                    pozyc.Cena = Math.Round(Cena_z_Dodatkiem_VAT_Proc, 4, MidpointRounding.AwayFromZero)
+                                    pozyc.Cena = Math.Round(Cena_z_Dodatkiem, 4, MidpointRounding.AwayFromZero)
                                     sumaNETTO_pozycji_po_indeksacji += Math.Round(pozyc.Cena * pozyc.Ilosc, 2, MidpointRounding.AwayFromZero)
 
                                     JK_Dokument.Pozycje(ind) = pozyc
@@ -250,7 +250,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                 ' In test mode the result is True only if at least one line was added to the
                 ' document.
-                Decco_S_A_ = IIf(Czy_Test, _test_Nie_ma_pozycji, True)
+                Decco_S_A_ = IIf(Czy_Test, Czy_Dodano_pozycje, True)
 
 
             Catch ex As Exception
