@@ -23,12 +23,12 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Try
                 ' Enumerating the document also yields the declaration and comments, so only the
                 ' root element is walked.
-                For Each XmlElement In inv 'Dokument
-                    If TypeOf (XmlElement) Is XmlElement Then
+                For Each _XmlElement_0 In inv 'Dokument
+                    If TypeOf (_XmlElement_0) Is XmlElement Then
                         ' Each loop variable is typed XmlElement, so a comment or text node at any
                         ' walked level throws an InvalidCastException. This aborts the whole file
                         ' through the inner handler.
-                        For Each _XmlElement_1 As XmlElement In XmlElement 'Invoice_Doc_1
+                        For Each _XmlElement_1 As XmlElement In _XmlElement_0 'Invoice_Doc_1
                             ' Element names are compared in upper case, so matching ignores the
                             ' case used in the file.
                             If _XmlElement_1.Name.ToUpper = "Invoices".ToUpper Then
@@ -213,9 +213,9 @@ Partial Public Module JK_Module_XML2OPT_PZ
             Try
                 Dim NIP As String = ""
                 Dim PelnaNazwa As String = ""
-                For Each XmlElement In inv 'Dokument
-                    If TypeOf (XmlElement) Is XmlElement Then
-                        For Each _XmlElement_1 As XmlElement In XmlElement 'Invoice_Doc_1
+                For Each _XmlElement_0 In inv 'Dokument
+                    If TypeOf (_XmlElement_0) Is XmlElement Then
+                        For Each _XmlElement_1 As XmlElement In _XmlElement_0 'Invoice_Doc_1
 
                             '=============================================
                             If _XmlElement_1.Name.ToUpper = "Podmiot1".ToUpper Then
