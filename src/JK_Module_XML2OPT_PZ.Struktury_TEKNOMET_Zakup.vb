@@ -32,13 +32,13 @@ Partial Public Module JK_Module_XML2OPT_PZ
                         ' the boxed copy, which is then unboxed back into the array. Setting the
                         ' field on an unboxed InvoiceLine would change only a temporary copy. Only
                         ' the first line with a matching row ID is updated.
-                        Dim Pz_1 = CType(Pozycje(i), System.ValueType)
-                        Dim Pz = Pz_1.GetType()
+                        Dim Kopia = CType(Pozycje(i), System.ValueType)
+                        Dim Typ = Kopia.GetType()
                         ' An unknown field name makes GetField return Nothing. The SetValue call
                         ' then throws, so the error is reported and the line keeps its old values.
-                        Dim field As System.Reflection.FieldInfo = Pz.GetField(Zmienna)
-                        field.SetValue(Pz_1, Wartosc)
-                        Pozycje(i) = CType(Pz_1, InvoiceLine)
+                        Dim field As System.Reflection.FieldInfo = Typ.GetField(Zmienna)
+                        field.SetValue(Kopia, Wartosc)
+                        Pozycje(i) = CType(Kopia, InvoiceLine)
                         Pozycja_Ustaw_wartosc_pola = Pozycje(i)
                         Exit For
                     Catch ex As Exception
