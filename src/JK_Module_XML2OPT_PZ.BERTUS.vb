@@ -18,18 +18,18 @@ Partial Public Module JK_Module_XML2OPT_PZ
     Public Function BERTUS(dok As String, Optional Czy_Test As Boolean = False) As Boolean
         Dim czypobrano As Boolean = False
         Try
-            Dim Naglowek As New Xml.XmlDocument
-            Naglowek.LoadXml(dok)
+            Dim Dokument_XML As New Xml.XmlDocument
+            Dokument_XML.LoadXml(dok)
             Try
-                For Each wezeldok As Object In Naglowek
+                For Each wezeldok As Object In Dokument_XML
                     If TypeOf wezeldok Is XmlElement Then
                         ' Only the element children are taken, here and in every section, so a
                         ' comment or text node among them is skipped.
-                        For Each Podmiot As XmlElement In wezeldok.SelectNodes("*")
+                        For Each sekcja As XmlElement In wezeldok.SelectNodes("*")
                             ' Element names are compared in upper case, so the tag spelling
                             ' may differ in letter case.
-                            If Podmiot.Name.ToUpper = "Invoice-Summary".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Summary".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Tax-Summary".ToUpper Then
                                         ' Only the first summary lines count. Each amount read
                                         ' adds one to i, so once a line has given all three
@@ -62,8 +62,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     End If
                                 Next
                             End If
-                            If Podmiot.Name.ToUpper = "Invoice-Parties".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Parties".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Seller".ToUpper Then
                                         For Each w4 As XmlElement In wezel.SelectNodes("*")
                                             Select Case w4.Name.ToUpper
@@ -84,8 +84,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     End If
                                 Next
                             End If
-                            If Podmiot.Name.ToUpper = "Invoice-Header".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Header".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     Select Case wezel.Name.ToUpper
                                         Case "InvoiceDate".ToUpper
                                             JK_Dokument.Naglowek.DataWystawienia = wezel.InnerText.Trim
@@ -100,8 +100,8 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                     End Select
                                 Next
                             End If
-                            If Podmiot.Name.ToUpper = "Invoice-Lines".ToUpper Then
-                                For Each wezel As XmlElement In Podmiot.SelectNodes("*")
+                            If sekcja.Name.ToUpper = "Invoice-Lines".ToUpper Then
+                                For Each wezel As XmlElement In sekcja.SelectNodes("*")
                                     If wezel.Name.ToUpper = "Line".ToUpper Then
                                         For Each wyrob As XmlElement In wezel.SelectNodes("*")
                                             If wyrob.Name.ToUpper = "Line-Item".ToUpper Then
@@ -156,7 +156,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_Zapisz.Enabled = True
                 Form1.Button_Porownaj_z_ZD.Enabled = True
                 Form1.Button_ZapiszDokumeny.Enabled = True
-                Return CType(IIf(Czy_Test, czypobrano, True), Boolean)
+                Return IIf(Czy_Test, czypobrano, True)
             Catch ex As Exception
                 ' The progress display is hidden on every failure, but messages and button
                 ' text change only outside test mode.

@@ -14,15 +14,15 @@ Partial Public Module JK_Module_XML2OPT_PZ
         Dim czy_pozy_ok As Boolean = False
 
         Try
-            Dim XX As New XmlDocument()
+            Dim Dokument_XML As New XmlDocument()
             ' LoadXml throws on malformed XML, which reaches the outer Catch ("Błąd struktury
             ' XML"). Conversion errors during reading reach the inner Catch instead.
-            XX.LoadXml(dok)
+            Dokument_XML.LoadXml(dok)
 
             Try
                 ' Enumerating the document yields its top-level nodes, such as the XML declaration
                 ' and the root. Only element nodes are processed.
-                For Each node1 In XX
+                For Each node1 In Dokument_XML
                     If TypeOf node1 Is XmlElement Then
                         ' Only the element children are taken, here and in every section, so a
                         ' comment or text node among them is skipped.
@@ -33,7 +33,6 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 For Each node3 As XmlElement In node2.SelectNodes("*")
                                     If node3.Name.ToUpper = "Tax-Summary".ToUpper Then
 
-                                        Dim ile As Integer = 0
                                         For Each node4 As XmlElement In node3.SelectNodes("*")
                                             ' There is one Tax-Summary-Line per VAT rate, so the
                                             ' amounts of every line are added up into the totals.
@@ -42,17 +41,14 @@ Partial Public Module JK_Module_XML2OPT_PZ
 
                                                     Select Case node5.Name.ToUpper
                                                         Case "TaxableAmount".ToUpper
-                                                            ile += 1
                                                             ' The dot is swapped for a comma before CDbl, which
                                                             ' parses with the current culture. So "123.45" reads
                                                             ' as 123.45 only where the comma is the decimal
                                                             ' separator.
                                                             JK_Dokument.Naglowek.RazemNetto += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                         Case "TaxAmount".ToUpper
-                                                            ile += 1
                                                             JK_Dokument.Naglowek.RazemVAT += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                         Case "GrossAmount".ToUpper
-                                                            ile += 1
                                                             JK_Dokument.Naglowek.RazemBrutto += CDbl(node5.InnerText.Trim.Replace(".", ","))
                                                     End Select
                                                 Next
@@ -171,9 +167,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                 Form1.Button_ZapiszDokumeny.Enabled = True
 
 
-                ' Both IIf branches are Boolean, so the CBool only converts the returned Object
-                ' back.
-                Return CBool(IIf(Czy_Test, czy_pozy_ok, True))
+                Return IIf(Czy_Test, czy_pozy_ok, True)
             Catch ex As Exception
                 JK_Progres_Ukryj(JK_Progres)
                 If Not Czy_Test Then
