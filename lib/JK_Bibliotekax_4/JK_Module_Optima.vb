@@ -49,7 +49,7 @@ Public Module JK_Module_Optima
                 Polaczenie.Password = If(Module_JK_Tabele._Serwer_Haslo, "")
             End If
 
-            Dim Operator_Optimy As String = JK_Rejestry.Rejestr_Odczytaj_DopiszJakNieMa("Operator Optimy", "ADMIN").ToString.Trim
+            Dim Operator_Optimy As String = JK_Rejestry.Rejestr_Odczytaj_DopiszJakNieMa("Operator Optimy", "ADMIN").Trim
 
             Dim App As CDNBase.ApplicationClass = TryCast(Aplikacja, CDNBase.ApplicationClass)
             If IsNothing(App) Then App = New CDNBase.ApplicationClass

@@ -58,7 +58,7 @@ Public Module Module_JK_Tabele
     Public Function Tabela_Select(Kolumny As String, Z As String, Warunek As String, Optional Sortuj As String = "", Optional Opcja As Boolean = False, Optional Ile_Wierszy As Integer = 0) As DataTable
         Dim Tabela As New DataTable
         Dim Sql As String = "SELECT " & IIf(Ile_Wierszy > 0, "TOP (" & Ile_Wierszy & ") ", "").ToString & Kolumny & " FROM " & Z
-        If Warunek IsNot Nothing AndAlso Warunek.ToString.Trim <> "" Then Sql &= " WHERE " & Warunek.ToString
+        If Warunek IsNot Nothing AndAlso Warunek.Trim <> "" Then Sql &= " WHERE " & Warunek
         If Sortuj IsNot Nothing AndAlso Sortuj.Trim <> "" Then Sql &= " ORDER BY " & Sortuj
         Try
             Using Polecenie As New SqlCommand(Sql, Connection_Baza)
