@@ -33,7 +33,7 @@ Public Module Module_JK_Tabele
                 Throw New ApplicationException("Brak ustawień połączenia z serwerem SQL (Serwer, Serwer_Baza).")
             End If
             Dim Polaczenie As String = "Data Source=" & _Serwer & ";Initial Catalog=" & Baza & ";" &
-                IIf(_Serwer_Integrated_Security, "Integrated Security=True", "user id=" & _Serwer_User & ";password=" & _Serwer_Haslo).ToString
+                If(_Serwer_Integrated_Security, "Integrated Security=True", "user id=" & _Serwer_User & ";password=" & _Serwer_Haslo)
             Try
                 If Connection_Baza IsNot Nothing Then Connection_Baza.Close()
             Catch
@@ -57,7 +57,7 @@ Public Module Module_JK_Tabele
     ''' </summary>
     Public Function Tabela_Select(Kolumny As String, Z As String, Warunek As String, Optional Sortuj As String = "", Optional Opcja As Boolean = False, Optional Ile_Wierszy As Integer = 0) As DataTable
         Dim Tabela As New DataTable
-        Dim Sql As String = "SELECT " & IIf(Ile_Wierszy > 0, "TOP (" & Ile_Wierszy & ") ", "").ToString & Kolumny & " FROM " & Z
+        Dim Sql As String = "SELECT " & If(Ile_Wierszy > 0, "TOP (" & Ile_Wierszy & ") ", "") & Kolumny & " FROM " & Z
         If Warunek IsNot Nothing AndAlso Warunek.Trim <> "" Then Sql &= " WHERE " & Warunek
         If Sortuj IsNot Nothing AndAlso Sortuj.Trim <> "" Then Sql &= " ORDER BY " & Sortuj
         Try
