@@ -244,8 +244,7 @@ Public Class JKDGV_Class
         If Czy_Przeladuj OrElse _Dane Is Nothing Then
             Dim zaznaczone As New HashSet(Of Integer)
             If Czy_Zachowac_Zaznaczenia Then zaznaczone.UnionWith(GetChecked_Dictionary().Keys)
-            Dim dane As DataTable = If(_Typ = DataSource_Type_Enum.Tabela_w_SQL, Tabela_Z_Listy(zaznaczone), Tabela_Z_Bazy())
-            _Dane = dane
+            _Dane = If(_Typ = DataSource_Type_Enum.Tabela_w_SQL, Tabela_Z_Listy(zaznaczone), Tabela_Z_Bazy())
             _Widok = New DataView(_Dane)
             If _Sortuj.Trim <> "" AndAlso _Dane.Columns.Contains(_Sortuj.Trim) Then _Widok.Sort = "[" & Nazwa_W_Wyrazeniu(_Sortuj.Trim) & "]"
             DGV.AutoGenerateColumns = True
