@@ -504,20 +504,20 @@ Public Class Session
         If TypeOf ex Is TranslateException Then Return DirectCast(ex, TranslateException).Number
         If TypeOf ex IsNot PostgresException Then Return 50000
         Select Case DirectCast(ex, PostgresException).SqlState
-            Case "42P01", "3F000" : Return 208
-            Case "42703" : Return 207
-            Case "42601" : Return 102
-            Case "42883" : Return 4121
-            Case "42P07", "42723", "42710" : Return 2714
-            Case "23505" : Return 2627
-            Case "23502" : Return 515
-            Case "23503" : Return 547
-            Case "22P02", "22007", "22008" : Return 245
-            Case "22003" : Return 8115
-            Case "22001" : Return 8152
-            Case "22012" : Return 8134
-            Case "3D000" : Return 911
-            Case "42804", "42846" : Return 206
+            Case PostgresErrorCodes.UndefinedTable, PostgresErrorCodes.InvalidSchemaName : Return 208
+            Case PostgresErrorCodes.UndefinedColumn : Return 207
+            Case PostgresErrorCodes.SyntaxError : Return 102
+            Case PostgresErrorCodes.UndefinedFunction : Return 4121
+            Case PostgresErrorCodes.DuplicateTable, PostgresErrorCodes.DuplicateFunction, PostgresErrorCodes.DuplicateObject : Return 2714
+            Case PostgresErrorCodes.UniqueViolation : Return 2627
+            Case PostgresErrorCodes.NotNullViolation : Return 515
+            Case PostgresErrorCodes.ForeignKeyViolation : Return 547
+            Case PostgresErrorCodes.InvalidTextRepresentation, PostgresErrorCodes.InvalidDatetimeFormat, PostgresErrorCodes.DatetimeFieldOverflow : Return 245
+            Case PostgresErrorCodes.NumericValueOutOfRange : Return 8115
+            Case PostgresErrorCodes.StringDataRightTruncation : Return 8152
+            Case PostgresErrorCodes.DivisionByZero : Return 8134
+            Case PostgresErrorCodes.InvalidCatalogName : Return 911
+            Case PostgresErrorCodes.DatatypeMismatch, PostgresErrorCodes.CannotCoerce : Return 206
         End Select
         Return 50000
     End Function
@@ -595,9 +595,9 @@ Public Class Session
                 If _tx IsNot Nothing Then _tx.Release("jk_stmt")
                 If tr.Kind = "CREATE" OrElse tr.Kind = "DROP" OrElse tr.Kind = "ALTER" Then Return -1
                 Return count
-            Catch ex As PostgresException When _tx IsNot Nothing OrElse (ex.SqlState = "42P18" AndAlso attempt = 1)
+            Catch ex As PostgresException When _tx IsNot Nothing OrElse (ex.SqlState = PostgresErrorCodes.IndeterminateDatatype AndAlso attempt = 1)
                 If _tx IsNot Nothing Then _tx.Rollback("jk_stmt")
-                If Not (ex.SqlState = "42P18" AndAlso attempt = 1) Then Throw
+                If Not (ex.SqlState = PostgresErrorCodes.IndeterminateDatatype AndAlso attempt = 1) Then Throw
             End Try
         Next
         Return -1
