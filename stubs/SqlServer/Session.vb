@@ -22,7 +22,6 @@ Public Class Session
     Public Shared LogSql As Boolean
 
     Private Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34}   ' SQL_Latin1_General_CP1_CI_AS
-    Private Shared ReadOnly Latin1 As Encoding = Encoding.GetEncoding(28591)
     Private Const DONE As Byte = &HFD, DONEPROC As Byte = &HFE, DONEINPROC As Byte = &HFF
 
     Private ReadOnly _client As TcpClient
@@ -432,7 +431,7 @@ Public Class Session
                     prm.Type = NpgsqlDbType.Bytea : prm.Value = If(data, CObj(DBNull.Value))
                 Else
                     prm.Type = NpgsqlDbType.Unknown
-                    prm.Value = If(data Is Nothing, DBNull.Value, CObj(If(t = &HE7 OrElse t = &HEF, Encoding.Unicode, Latin1).GetString(data)))
+                    prm.Value = If(data Is Nothing, DBNull.Value, CObj(If(t = &HE7 OrElse t = &HEF, Encoding.Unicode, Encoding.Latin1).GetString(data)))
                 End If
             Case &H28
                 Dim len = m(p) : p += 1
