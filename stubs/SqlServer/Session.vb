@@ -74,7 +74,7 @@ Public Class Session
         For Each f In Directory.GetFiles(dir, "*.sql")
             For Each m As Match In Regex.Matches(File.ReadAllText(f), "CREATE TABLE\s+\w+\.(\w+)\s*\((.*?)\n\);", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
                 Spell.TryAdd(m.Groups(1).Value.ToLowerInvariant(), m.Groups(1).Value)
-                For Each line In m.Groups(2).Value.Split(ChrW(10))
+                For Each line In m.Groups(2).Value.Split(ControlChars.Lf)
                     Dim c = Regex.Match(line, "^\s*(\w+)\s")
                     If c.Success AndAlso Not {"PRIMARY", "CONSTRAINT", "UNIQUE", "FOREIGN", "CHECK"}.Contains(c.Groups(1).Value.ToUpperInvariant()) Then
                         Spell.TryAdd(c.Groups(1).Value.ToLowerInvariant(), c.Groups(1).Value)

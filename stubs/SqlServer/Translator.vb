@@ -63,7 +63,7 @@ Public Module Lexer
             If Char.IsWhiteSpace(c) Then
                 i += 1
             ElseIf c = "-"c AndAlso i + 1 < n AndAlso sql(i + 1) = "-"c Then
-                While i < n AndAlso sql(i) <> vbLf(0) : i += 1 : End While
+                While i < n AndAlso sql(i) <> ControlChars.Lf : i += 1 : End While
             ElseIf c = "/"c AndAlso i + 1 < n AndAlso sql(i + 1) = "*"c Then
                 Dim e = sql.IndexOf("*/", i + 2, StringComparison.Ordinal)
                 i = If(e < 0, n, e + 2)
