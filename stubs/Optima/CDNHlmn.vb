@@ -1018,7 +1018,7 @@ Namespace CDNHlmn
                     Pierwszy = False
                 End If
                 For Each Pozycja As ElementHaMagClass In Zamowienie.Elementy.Lista
-                    CType(Nowy.Elementy.AddNew(), ElementHaMagClass).Kopiuj(Pozycja)
+                    Nowy.Elementy.AddNew().Kopiuj(Pozycja)
                 Next
                 Nowy.Zrodla.Add(Id)
             Next
