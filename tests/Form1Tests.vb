@@ -166,7 +166,7 @@ Public Class Form1Tests
 #Region "Zadania okna głównego"
 
     <Fact>
-    Public Sub Zadanie02_Start_pokazuje_firme_formaty_magazyny_i_towary()
+    Public Sub Start_pokazuje_firme_formaty_magazyny_i_towary()
         Dim okno = Program.Form1()
         Program.Wykonaj(Sub()
                             Assert.StartsWith("Import PZ z XML [DEMO ver.", okno.Text)
@@ -189,7 +189,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie02_Start_po_wylaczeniu_formatu_gdy_zapamietany_byl_ostatni()
+    Public Sub Start_po_wylaczeniu_formatu_gdy_zapamietany_byl_ostatni()
         Dim okno = Program.Form1()
         Dim flagi = Rejestry_Odczytaj("Ustawienia formatów"), wybrany = Rejestry_Odczytaj("Wybrany typ pliku CDN_Demo")
         Dim ostatni = Na_Oknie(Function() okno.ComboBox_TypPliku.Items.Count - 1)
@@ -211,7 +211,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie03_Zmiana_firmy_w_demo_przywraca_magazyn_i_format_zapamietane_dla_firmy()
+    Public Sub Zmiana_firmy_w_demo_przywraca_magazyn_i_format_zapamietane_dla_firmy()
         Dim okno = Program.Form1()
         Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Program.Wykonaj(Sub()
@@ -242,7 +242,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie03_Zmiana_firmy_gdy_zapamietane_pozycje_sa_poza_lista()
+    Public Sub Zmiana_firmy_gdy_zapamietane_pozycje_sa_poza_lista()
         Dim okno = Program.Form1()
         Program.Wykonaj(Sub()
                             Dim typy = okno.ComboBox_TypPliku.Items.Count
@@ -262,7 +262,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie03_Zmiana_firmy_za_licencja_laczy_z_baza_wybranej_firmy()
+    Public Sub Zmiana_firmy_za_licencja_laczy_z_baza_wybranej_firmy()
         Dim okno = Program.Form1()
         Program.Wykonaj(Sub()
                             Dim demo = Indeks_Bazy(okno, "CDN_Demo"), demo2 = Indeks_Bazy(okno, "CDN_Demo2")
@@ -290,7 +290,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie04_Wybor_formatu_zapamietany_dla_firmy_i_czysci_wczytany_plik()
+    Public Sub Wybor_formatu_zapamietany_dla_firmy_i_czysci_wczytany_plik()
         Dim okno = Program.Form1()
         Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Program.Wykonaj(Sub()
@@ -307,7 +307,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie05_Wybor_magazynu_zapamietany_dla_firmy()
+    Public Sub Wybor_magazynu_zapamietany_dla_firmy()
         Dim okno = Program.Form1()
         Program.Wykonaj(Sub()
                             Dim byl = okno.ComboBox_Magazyn.SelectedIndex
@@ -322,7 +322,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie06_Wczytaj_pokazuje_kontrahenta_i_pozycje_dopasowane_do_towarow_Optimy()
+    Public Sub Wczytaj_pokazuje_kontrahenta_i_pozycje_dopasowane_do_towarow_Optimy()
         Dim okno = Program.Form1()
         Dim komunikaty = Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Assert.DoesNotContain(komunikaty, Function(t) t.Contains("Błąd"))
@@ -350,7 +350,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie07_Plik_z_dwoma_dokumentami_przechodzi_sie_przyciskami()
+    Public Sub Plik_z_dwoma_dokumentami_przechodzi_sie_przyciskami()
         Dim okno = Program.Form1()
         Dim komunikaty = Wczytaj(okno, Format_AR, "ar_dwa_dokumenty.xml")
         Assert.Contains(komunikaty, Function(t) t.Contains("Ilość wczytanych dokumentów: 2"))
@@ -382,7 +382,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie08_Tylko_brakujace_w_Optimie()
+    Public Sub Tylko_brakujace_w_Optimie()
         Dim okno = Program.Form1()
         Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Program.Wykonaj(Sub()
@@ -394,7 +394,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie09_Dwuklik_kopiuje_nazwe_albo_wybrana_czesc_kodu_do_wyszukiwania_towarow()
+    Public Sub Dwuklik_kopiuje_nazwe_albo_wybrana_czesc_kodu_do_wyszukiwania_towarow()
         Dim okno = Program.Form1()
         Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Program.Wykonaj(Sub()
@@ -420,7 +420,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie10_11_Mapowanie_zapisane_dziala_przy_nastepnym_wczytaniu_i_daje_sie_usunac()
+    Public Sub Mapowanie_zapisane_dziala_przy_nastepnym_wczytaniu_i_daje_sie_usunac()
         Dim okno = Program.Form1()
         Usun_Mapowania("F1-NIEZNANY-01")
         Try
@@ -444,7 +444,7 @@ Public Class Form1Tests
             Assert.Equal(New String() {"CUKIER-1KG", "HERB-CZARNA-100", "WODA-NGAZ-15", "PAPIER-A4-80"}, Statusy(okno))
             Assert.Equal(Color.LightBlue, Kolor_Statusu(okno, 3))
 
-            ' removing it (job 11)
+            ' removing it
             Program.Wykonaj(Sub()
                                 Kliknij_Komorke(okno.DGV_Pozycje, 3, "DGV_Pozycje_Kod")
                                 Assert.True(okno.Button_MapowanieUsun.Enabled)
@@ -463,7 +463,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie12_Przyciski_mapowania_zaleza_od_zaznaczonej_pozycji_i_towaru()
+    Public Sub Przyciski_mapowania_zaleza_od_zaznaczonej_pozycji_i_towaru()
         Dim okno = Program.Form1()
         Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Program.Wykonaj(Sub()
@@ -486,7 +486,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie21_Testuj_plik_sprawdza_plik_wszystkimi_formatami()
+    Public Sub Testuj_plik_sprawdza_plik_wszystkimi_formatami()
         Dim okno = Program.Form1()
         Wczytaj(okno, Format_AB, "ab_hurtpol.xml")
         Dim wyniki As New Dictionary(Of String, String)
@@ -516,7 +516,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Zadanie22_Ikona_konfiguracji_wlacza_i_wylacza_formaty()
+    Public Sub Ikona_konfiguracji_wlacza_i_wylacza_formaty()
         Dim okno = Program.Form1()
         Dim bylo = Rejestry_Odczytaj("Ustawienia formatów")
         Dim wiersz As Integer = -1
@@ -557,7 +557,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub G8_Dokument_o_numerze_z_listy_pomijanych_nie_jest_importowany()
+    Public Sub Dokument_o_numerze_z_listy_pomijanych_nie_jest_importowany()
         Dim okno = Program.Form1()
         Assert.Contains("PSK", Rejestry_Odczytaj("Pomijaj dokumenty zawierające w numerze dokumentu ciąg znaków").Split(";"c))
         Dim zapisz = Function(Nazwa As String) As List(Of String)
