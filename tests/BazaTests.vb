@@ -32,7 +32,7 @@ Public Class BazaTests
         End Using
     End Function
 
-    ''' <summary>The products' statement of Form1.5.vb (Aktualizacja_Towarow_W_Innych_Bazach) for one product and database.</summary>
+    ''' <summary>The products' statement of Aktualizacja_Towarow_W_Innych_Bazach for one product and database.</summary>
     Private Shared Function Polecenie_Aktualizacji(Baza_SQL As String, Pole_Odszukaj As String, Wartosc_Odnalezienia As String, Pole_Aktualizuj() As String) As String
         Dim Sql As String = ""
         For Each Pole_Sql As String In Pole_Aktualizuj
@@ -51,7 +51,7 @@ Public Class BazaTests
         Program.Form1()
         Program.Wykonaj(Sub()
                             Using k As New Okna
-                                ' Form1.13.vb:69-77: '+', CASE, nested RIGHT OUTER JOIN .. INNER JOIN .. ON .. ON.
+                                ' Form1.Dekodowanie_Dokumentu: '+', CASE, nested RIGHT OUTER JOIN .. INNER JOIN .. ON .. ON.
                                 Dim Towary As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Flaga, Twr_Stawka, Twr_Nazwa, Twr_KodDostawcy, Twr_NumerKat" _
                                    & ", Twr_Kod, Twr_TwGGIDNumer, '[' + CDN.TwrGrupy.TwG_Kod + '] ' + CDN.TwrGrupy.TwG_Nazwa as nazwa, Twr_EAN" _
                                    & ", Twr_JM, TwE_EAN, TwE_JM" _
@@ -67,7 +67,7 @@ Public Class BazaTests
                                 Assert.Equal(1, CInt(Towary.Select("TwE_EAN = '5901234123457'")(0)("TwJZ_JMPrzelicznikL")))
                                 Assert.Equal(6, CInt(Towary.Select("TwE_EAN = '5905550002014'")(0)("TwJZ_JMPrzelicznikL")))
 
-                                ' Form1.10.vb:39-45: ISNULL over TOP(1) in a correlated subquery, in the condition and in the columns.
+                                ' Form1.Button_Edytuj_Click: ISNULL over TOP(1) in a correlated subquery, in the condition and in the columns.
                                 Dim Szukaj_Twr_Kod As String = "(ISNULL ((SELECT  top(1)  TwE_EAN FROM CDN.TwrEan AS TwrEan_1 WHERE (TwE_TwrID = CDN.Towary.Twr_TwrId) AND (TwE_JM = CDN.TwrJMZ.TwJZ_JM)), '') = '5905550002014') OR (CDN.Towary.Twr_EAN = '5905550002014')"
                                 Dim TablicaJM As DataTable = Module_JK_Tabele.Tabela_Select("CDN.Towary.Twr_JM, CDN.TwrJMZ.TwJZ_JM, CDN.TwrJMZ.TwJZ_JMPrzelicznikL, CDN.TwrJMZ.TwJZ_JMPrzelicznikM, CDN.Towary.Twr_EAN, ISNULL ((SELECT top(1) TwE_EAN FROM CDN.TwrEan WHERE (TwE_TwrID = CDN.Towary.Twr_TwrId) AND (TwE_JM = CDN.TwrJMZ.TwJZ_JM)), '') AS TwE_EAN, CDN.Towary.Twr_Kod",
                                   "CDN.TwrJMZ RIGHT OUTER JOIN CDN.Towary ON CDN.TwrJMZ.TwJZ_TwrID = CDN.Towary.Twr_TwrId",
@@ -77,7 +77,7 @@ Public Class BazaTests
                                 Assert.Equal("OPAK", TablicaJM.Rows(0)("TwJZ_JM"))
                                 Assert.Equal("5905550002014", TablicaJM.Rows(0)("TwE_EAN"))
 
-                                ' Form31.vb:194-200: CASE over CAST, SUBSTRING and LTRIM, LIKE, ORDER BY a CAST.
+                                ' Form31.Wypelnij_StawkiVAT: CASE over CAST, SUBSTRING and LTRIM, LIKE, ORDER BY a CAST.
                                 Dim Stawki As DataTable = Module_JK_Tabele.Tabela_Select("case CAST(SUBSTRING(Kon_Wartosc, 7,1 ) AS int) when 2 then cast( cast( cast( ltrim(SUBSTRING(Kon_Wartosc, 1, 4) ) as decimal(10,0)) as int) as nvarchar(5)) when 4 then 'np' when 1 then 'zw' end AS Stawka ",
                                                                                     "CDN.Konfig",
                                                                                     "(Kon_Numer = 301) and Kon_Wartosc like '%PL' ",
@@ -86,7 +86,7 @@ Public Class BazaTests
                                 Assert.Equal({"23", "8", "5"}, Lista.Take(3))
                                 Assert.Equal({"0", "np", "zw"}, Lista.Skip(3).OrderBy(Function(s) s, StringComparer.Ordinal))
 
-                                ' Form1.9.vb:276 ({fn UCASE}), Form3.vb:286 (LEN, MAX), Form1.7.vb:192 (N'', [brackets]),
+                                ' Form1.DodajTowar ({fn UCASE}), Form3.GenerujEAN (LEN, MAX), Form1.Sprawdz_Tabele (N'', [brackets]),
                                 ' the library's company list (a three-part name).
                                 Dim JM As DataTable = Module_JK_Tabele.Tabela_Select("{ fn UCASE(Gru_Nazwa) } + ' (1/1)' as JM", "CDN.Grupy", "Gru_Typ = 32", "Gru_Nazwa", False, 0)
                                 Assert.Contains("SZT (1/1)", JM.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("JM"))))
@@ -105,7 +105,7 @@ Public Class BazaTests
     Public Sub Mapowanie_zapisane_odczytane_i_usuniete()
         Const Format As Integer = 9301
         Dim Kod_Pliku As String = Nowy_Kod("BT'ŻÓŁW-")
-        ' Form1.13.vb:294-296: the mappings of a format with their products (CHAR(13) + CHAR(10), nested joins).
+        ' Form1.Dekodowanie_Dokumentu: the mappings of a format with their products (CHAR(13) + CHAR(10), nested joins).
         Dim Mapowania As Func(Of DataRow()) = Function() Module_JK_Tabele.Tabela_Select("Twr_Stawka, Twr_JMCalkowite, Twr_SplitPay,JK_XML2OPT_PZ_Mapowania_Wartosc1, JK_XML2OPT_PZ_Mapowania.JK_XML2OPT_PZ_Mapowania_Wartosc2, CDN.Towary.Twr_TwGGIDNumer, '[' + CDN.TwrGrupy.TwG_Kod + '] ' + char(13) + char(10) + CDN.TwrGrupy.TwG_Nazwa AS nazwa, CDN.Towary.Twr_JM, CDN.TwrJMZ.TwJZ_JM, CDN.TwrJMZ.TwJZ_JMPrzelicznikL, CDN.TwrJMZ.TwJZ_JMPrzelicznikM, CDN.TwrEan.TwE_EAN, CDN.TwrEan.TwE_JM, CDN.Towary.Twr_EAN" _
                                                 , "CDN.TwrJMZ INNER JOIN CDN.TwrEan ON CDN.TwrJMZ.TwJZ_JM = CDN.TwrEan.TwE_JM RIGHT OUTER JOIN JK_XML2OPT_PZ_Mapowania INNER JOIN CDN.Towary ON JK_XML2OPT_PZ_Mapowania.JK_XML2OPT_PZ_Mapowania_Wartosc2 = CDN.Towary.Twr_Kod INNER JOIN CDN.TwrGrupy ON CDN.Towary.Twr_TwGGIDNumer = CDN.TwrGrupy.TwG_GIDNumer ON CDN.TwrEan.TwE_TwrID = CDN.Towary.Twr_TwrId AND CDN.TwrJMZ.TwJZ_TwrID = CDN.Towary.Twr_TwrId" _
                                                 , "(JK_XML2OPT_PZ_Mapowania_Format = " & Format & ") AND (JK_XML2OPT_PZ_Mapowania_Typ = " & CInt(1) & ")"
@@ -114,7 +114,7 @@ Public Class BazaTests
         Program.Wykonaj(Sub()
                             Using k As New Okna
                                 Try
-                                    ' Form1.9.vb:107
+                                    ' Form1.Button_Mapuj_Click
                                     Module_JK_Tabele.Tabela_Insert("JK_XML2OPT_PZ_Mapowania", "JK_XML2OPT_PZ_Mapowania_Format, JK_XML2OPT_PZ_Mapowania_Typ, JK_XML2OPT_PZ_Mapowania_Wartosc1, JK_XML2OPT_PZ_Mapowania_Wartosc2", Format & "," & 1 & ",N'" & Replace(Kod_Pliku, "'", "''") & "',N'" & Replace("KAWA-ARAB-1KG" & "", "'", "''") & "'", "JK_XML2OPT_PZ_Mapowania_ID", "JK_XML2OPT_PZ_Mapowania_ID", False, 0)
                                     Dim Wiersze As DataRow() = Mapowania()
                                     Assert.Single(Wiersze)
@@ -123,7 +123,7 @@ Public Class BazaTests
                                     Assert.Equal("OPAK", Wiersze(0)("TwJZ_JM"))
                                     Assert.Equal("5905550002014", Wiersze(0)("TwE_EAN"))
 
-                                    ' Form1.10.vb:122
+                                    ' Form1.Button_MapowanieUsun_Click
                                     Assert.Equal(1, Module_JK_Tabele.Tabela_WykonajPolecenie("delete from JK_XML2OPT_PZ_Mapowania where JK_XML2OPT_PZ_Mapowania_Format = " & Format &
                                                                        " and JK_XML2OPT_PZ_Mapowania_Wartosc1 = '" & Kod_Pliku.Trim.Replace("'", "''") & "'" &
                                                                        " and JK_XML2OPT_PZ_Mapowania_Wartosc2 = '" & "KAWA-ARAB-1KG".Trim.Replace("'", "''") & "'" &
@@ -220,7 +220,7 @@ Public Class BazaTests
                                 ' Form1 has made it at the start (Sprawdz_Tabele); a second call finds it and does nothing.
                                 Module_JK_Tabele.Dodaj_Funkcje_SQL_JK_EANx("")
                                 Assert.Equal(1, Module_JK_Tabele.Tabela_Select("name", "sys.objects", "object_id = OBJECT_ID(N'[dbo].[JK_EAN_x]') AND type = N'FN'").Rows.Count)
-                                ' Form1.3.vb:51's column.
+                                ' The Eany column of Form1_Load.
                                 Dim Eany As DataTable = Module_JK_Tabele.Tabela_Select("Twr_Kod, replace(dbo.JK_EAN_x(CDN.Towary.Twr_TwrId),';','; ') AS Eany", "CDN.Towary", "Twr_Kod IN ('KAWA-ARAB-1KG', 'CUKIER-1KG', 'TRANSPORT')", "Twr_Kod")
                                 Assert.Equal({"5905550001017", "5901234123457; 5905550002014", ""}, Eany.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Eany"))))
                                 Assert.Empty(k.Komunikaty)

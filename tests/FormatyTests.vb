@@ -7,7 +7,7 @@ Imports JK_XML2OPT_PZ.JK_Module_XML2OPT_PZ
 
 ''' <summary>
 ''' Every supplier format reads its sample file (tests/data/formaty) the way Wczytaj_PLIK
-''' (Form1.6.vb) reads it: the text in the encoding of the format, with "&amp;amp;" turned into a
+''' reads it: the text in the encoding of the format, with "&amp;amp;" turned into a
 ''' space, a fresh document whose symbol, kind and type come from the settings, and the parser
 ''' called with Czy_Test False on the forms' thread. One test per parser; formats that share a
 ''' parser share its test. The Excel formats get the file's path, as there.

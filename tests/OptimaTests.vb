@@ -12,7 +12,7 @@ Public Class OptimaTests
 
 #Region "Pomocnicze"
 
-    ''' <summary>Form1.7.vb:34, with Form1's company combo; the company must be the program's database.</summary>
+    ''' <summary>The login of Form1.Button_Zapisz_Click, with Form1's company combo; the company must be the program's database.</summary>
     Private Shared Function Zaloguj() As Boolean
         Dim Okno As JK_XML2OPT_PZ.Form1 = JK_XML2OPT_PZ.My.MyProject.Forms.Form1
         Assert.Equal(Module_JK_Tabele.Connection_Baza.Database, CStr(Okno.ComboBox_Bazy_Wielofirmowosc.SelectedItem.value))
@@ -36,7 +36,7 @@ Public Class OptimaTests
 
 #End Region
 
-    ''' <summary>Form1.4.vb (Dodaj_PZ, a new document): header, supplier by code, two lines, one in an extra unit.</summary>
+    ''' <summary>Form1.Dodaj_PZ, a new document: header, supplier by code, two lines, one in an extra unit.</summary>
     <Fact>
     Public Sub PZ_z_dwoma_pozycjami_zapisany_i_odczytany()
         Dim Numer_Obcy As String = BazaTests.Nowy_Kod("BT-FV/")
@@ -100,7 +100,7 @@ Public Class OptimaTests
                         End Sub)
     End Sub
 
-    ''' <summary>Form1.4.vb:89-126: the approved sample ZD aggregated into a PZ, found also through the ZD's relations, then saved.</summary>
+    ''' <summary>Form1.Dodaj_PZ with Czy_ZD: the approved sample ZD aggregated into a PZ, found also through the ZD's relations, then saved.</summary>
     <Fact>
     Public Sub AgregujDokumenty2_zamienia_ZD_na_PZ()
         Dim Numer_Obcy As String = BazaTests.Nowy_Kod("BT-ZD/")
@@ -157,7 +157,7 @@ Public Class OptimaTests
                         End Sub)
     End Sub
 
-    ''' <summary>Form31.vb:239-470: a product filled and saved through CDN.Towary, its EAN in CDN.TwrEan.</summary>
+    ''' <summary>Form31.Button_Zapisz_Click: a product filled and saved through CDN.Towary, its EAN in CDN.TwrEan.</summary>
     <Fact>
     Public Sub Towar_zapisany_przez_CDN_Towary_jest_w_Towary_i_TwrEan()
         Dim Kod As String = BazaTests.Nowy_Kod("BT-TWR-")
@@ -218,7 +218,7 @@ Public Class OptimaTests
     End Sub
 
     ''' <summary>
-    ''' JK_OPT_Odszukaj_Kontrahenta as Form1.4.vb:354-366 calls it: a sample contractor found by its
+    ''' JK_OPT_Odszukaj_Kontrahenta as Form1.Dodaj_PZ calls it: a sample contractor found by its
     ''' NIP written in any way (hyphens, a country prefix), none created then; a missing one created
     ''' from the Podmiot with its address, and found by the next call instead of created again.
     ''' </summary>
@@ -274,7 +274,7 @@ Public Class OptimaTests
     ''' <summary>
     ''' The errors the jobs above meet: a login to a company that does not exist is reported and
     ''' gives False; saving a product under a code that exists fails and writes nothing (Form31
-    ''' catches it); a line given an unknown product code fails there (Form1.4 catches it per line).
+    ''' catches it); a line given an unknown product code fails there (Form1.Dodaj_PZ catches it per line).
     ''' </summary>
     <Fact>
     Public Sub Bledy_logowania_zapisu_i_pozycji()
