@@ -26,7 +26,7 @@ Public Class FormatyTests
             Case "Rejs Sp. z o.o. (csv)"
                 Return Encoding.GetEncoding("Unicode")
             Case Else
-                Return Encoding.GetEncoding(65001)
+                Return Encoding.UTF8
         End Select
     End Function
 
@@ -1079,7 +1079,7 @@ Public Class FormatyTests
                                 For Each r As DataGridViewRow In f.DGV.Rows
                                     Dim Nazwa = CStr(r.Cells("DGV_Formaty_Nazwa").Value)
                                     Dim Plik = Path.Combine(Folder, Probki(Nazwa))
-                                    Dim Tekst = File.ReadAllText(Plik, Encoding.GetEncoding(65001))
+                                    Dim Tekst = File.ReadAllText(Plik, Encoding.UTF8)
                                     If Not CBool(Testuj.Invoke(f, {Tekst, Plik, Probki(Nazwa), Nazwa})) Then Odrzucone.Add(Nazwa)
                                 Next
                                 ' A sample of another layout is refused.
