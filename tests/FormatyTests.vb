@@ -7,7 +7,7 @@ Imports JK_XML2OPT_PZ.JK_Module_XML2OPT_PZ
 
 ''' <summary>
 ''' Every supplier format reads its sample file (tests/data/formaty) the way Wczytaj_PLIK
-''' (Form1.6.vb) reads it: the text in the encoding of the format, with "&amp;amp;" turned into a
+''' reads it: the text in the encoding of the format, with "&amp;amp;" turned into a
 ''' space, a fresh document whose symbol, kind and type come from the settings, and the parser
 ''' called with Czy_Test False on the forms' thread. One test per parser; formats that share a
 ''' parser share its test. The Excel formats get the file's path, as there.
@@ -26,7 +26,7 @@ Public Class FormatyTests
             Case "Rejs Sp. z o.o. (csv)"
                 Return Encoding.GetEncoding("Unicode")
             Case Else
-                Return Encoding.GetEncoding(65001)
+                Return Encoding.UTF8
         End Select
     End Function
 
@@ -1079,7 +1079,7 @@ Public Class FormatyTests
                                 For Each r As DataGridViewRow In f.DGV.Rows
                                     Dim Nazwa = CStr(r.Cells("DGV_Formaty_Nazwa").Value)
                                     Dim Plik = Path.Combine(Folder, Probki(Nazwa))
-                                    Dim Tekst = File.ReadAllText(Plik, Encoding.GetEncoding(65001))
+                                    Dim Tekst = File.ReadAllText(Plik, Encoding.UTF8)
                                     If Not CBool(Testuj.Invoke(f, {Tekst, Plik, Probki(Nazwa), Nazwa})) Then Odrzucone.Add(Nazwa)
                                 Next
                                 ' A sample of another layout is refused.
