@@ -142,7 +142,7 @@ Partial Public Class Form1
                         Case "Pentel (np. 20190124_122006_5900001442302_INVOIC_FV11809608.xml)"
                             Pentel(Zawartość, False)
                         Case "CDC (np. FV.txt)"
-                            ParseTextDocument(Zawartość, False)
+                            CDC_TXT(Zawartość, False)
                         Case "ZIBI (np. zibi.csv)"
                             ZIBI(Zawartość, False)
                         Case "ZIBI_nowy"
@@ -195,7 +195,7 @@ Partial Public Class Form1
                         Case "Yawal S.A."
                             Yawal(Zawartość, False)
                         Case "TRYUMF sp. z o. o."
-                            TryImport(Zawartość, False)
+                            TRYUMF(Zawartość, False)
                         Case "BERTUS"
                             BERTUS(Zawartość, False)
                         Case "Peppol_eu"

@@ -508,7 +508,7 @@ Public Class Form4
                 Case "Pentel (np. 20190124_122006_5900001442302_INVOIC_FV11809608.xml)"
                     Wynik = JK_Module_XML2OPT_PZ.Pentel(dok, True)
                 Case "CDC (np. FV.txt)"
-                    Wynik = JK_Module_XML2OPT_PZ.ParseTextDocument(dok, True)
+                    Wynik = JK_Module_XML2OPT_PZ.CDC_TXT(dok, True)
                 Case "ZIBI (np. zibi.csv)"
                     Wynik = JK_Module_XML2OPT_PZ.ZIBI(dok, True)
                 Case "ZIBI_nowy"
@@ -561,7 +561,7 @@ Public Class Form4
                 Case "Yawal S.A."
                     Wynik = JK_Module_XML2OPT_PZ.Yawal(dok, True)
                 Case "TRYUMF sp. z o. o."
-                    Wynik = JK_Module_XML2OPT_PZ.TryImport(dok, True)
+                    Wynik = JK_Module_XML2OPT_PZ.TRYUMF(dok, True)
                 Case "BERTUS"
                     Wynik = JK_Module_XML2OPT_PZ.BERTUS(dok, True)
                 Case "Peppol_eu"

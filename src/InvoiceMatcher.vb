@@ -13,8 +13,4 @@ Public Class InvoiceMatcher
     Public Function MatchesNumerObcy(dokument As JK_Module_XML2OPT_PZ._Dokument) As Boolean
         Return dokument.Naglowek.NumerObcy = NumerObcy2
     End Function
-
-    Public Function MatchesNumerObcyDocument(dokument As JK_Module_XML2OPT_PZ._Dokument) As Boolean
-        Return MatchesNumerObcy(dokument)
-    End Function
 End Class

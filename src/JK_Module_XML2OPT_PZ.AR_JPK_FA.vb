@@ -314,7 +314,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
                                 k = JK_Dokumenty.FindIndex(AddressOf Matcher.MatchesNumerObcy)
                                 If k >= 0 Then
                                     Dim _Dokument As JK_Module_XML2OPT_PZ._Dokument
-                                    _Dokument = JK_Dokumenty.Find(AddressOf Matcher.MatchesNumerObcyDocument)
+                                    _Dokument = JK_Dokumenty.Find(AddressOf Matcher.MatchesNumerObcy)
                                     _Dokument.DodajPozycje(_Pozycja)
                                     Items = True
                                     ' Net is accumulated from the rows as price times quantity,

@@ -8,7 +8,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     ''' Czy_Test it shows no message and returns True only if at least one line item was read.
     ''' Otherwise any successful parse returns True.
     ''' </summary>
-    Public Function ParseTextDocument(dok As String, Optional Czy_Test As Boolean = False) As Boolean
+    Public Function CDC_TXT(dok As String, Optional Czy_Test As Boolean = False) As Boolean
         Dim Sukces As Boolean = False
         Dim naglowek As String = dok
         ' The header is everything before the first item column header "L.p.<tab>Kod". A file
@@ -90,7 +90,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
     End Function
     ''' <summary>
     ''' Parses the XML invoice format (Header, Lines, Summary under the root) into JK_Dokument.
-    ''' Return and test-mode rules match ParseTextDocument.
+    ''' Return and test-mode rules match CDC_TXT.
     ''' </summary>
     Public Function ABC_DATA_SA(dok As String, Optional Czy_Test As Boolean = False) As Boolean
         Dim Sukces As Boolean = False

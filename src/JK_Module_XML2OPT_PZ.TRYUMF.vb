@@ -16,7 +16,7 @@ Partial Public Module JK_Module_XML2OPT_PZ
   ''' call. In test mode it returns True only if at least one invoice line was added; otherwise any
   ''' successful parse returns True, even with no lines.
   ''' </summary>
-  Public Function TryImport(ByVal dok As String,
+  Public Function TRYUMF(ByVal dok As String,
                  Optional Czy_Test As Boolean = False) As Boolean
     Dim Czy_Dodano As Boolean = False
     Try

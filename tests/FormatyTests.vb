@@ -274,15 +274,15 @@ Public Class FormatyTests
     End Sub
 
     <Fact>
-    Public Sub TryImport_czyta_probke_TRYUMF()
+    Public Sub TRYUMF_czyta_probke()
         ' The price is read from NetAmount, the line's net value; the sample's lines hold 1 piece each.
-        Dim d = Jeden(Wczytaj("TRYUMF sp. z o. o.", "tryumf.xml", Function(t) TryImport(t, False)))
+        Dim d = Jeden(Wczytaj("TRYUMF sp. z o. o.", "tryumf.xml", Function(t) TRYUMF(t, False)))
         Naglowek(d, "TRYUMF sp. z o. o.", "7251902330", "TR/FV/24/01893", New Date(2024, 3, 21), New Date(2024, 3, 21), 54.4, 12.52, 66.92)
         Assert.Equal(2, d.Pozycje.Length)
         Pozycja(d.Pozycje(0), "TR-PUZ-1000", "5901234001168", "Puzzle 1000 elementów Kraków nocą", 1, 34.9, "23")
         Pozycja(d.Pozycje(1), "TR-GRA-CHI", "5901234001236", "Gra planszowa Chińczyk", 1, 19.5, "23")
         ' Comments between the elements are skipped.
-        d = Jeden(Wczytaj("TRYUMF sp. z o. o.", "tryumf.xml", Function(t) TryImport(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
+        d = Jeden(Wczytaj("TRYUMF sp. z o. o.", "tryumf.xml", Function(t) TRYUMF(t.Replace(">" & vbLf, "><!-- -->" & vbLf), False)))
         Assert.Equal(2, d.Pozycje.Length)
     End Sub
 
@@ -713,9 +713,9 @@ Public Class FormatyTests
     End Sub
 
     <Fact>
-    Public Sub ParseTextDocument_czyta_probke_CDC_txt()
+    Public Sub CDC_TXT_czyta_probke()
         ' Tab-separated print: the header by field position, the names of the lines are not taken.
-        Dim d = Jeden(Wczytaj("CDC (np. FV.txt)", "cdc_fv.txt", Function(t) ParseTextDocument(t, False)))
+        Dim d = Jeden(Wczytaj("CDC (np. FV.txt)", "cdc_fv.txt", Function(t) CDC_TXT(t, False)))
         Naglowek(d, "CDC Sp. z o.o.", "5840233111", "FV/2024/03/00123", New Date(2024, 3, 15), New Date(2024, 3, 15), 327.4, 75.3, 402.7)
         Assert.Equal(New Date(2024, 3, 29), d.Naglowek.Termin)
         Assert.Equal("przelew", d.Naglowek.FormaPlat)
@@ -723,7 +723,7 @@ Public Class FormatyTests
         Pozycja(d.Pozycje(0), "CDC-TUSZ-302", Nothing, "", 6, 24.9, "23")
         Pozycja(d.Pozycje(1), "CDC-BEB-2", Nothing, "", 2, 89, "23")
         ' A file without the item column header: the file test answers False instead of throwing.
-        Program.Wykonaj(Sub() Assert.False(ParseTextDocument(File.ReadAllText(Path.Combine(Folder, "lis_pol.xml")), True)))
+        Program.Wykonaj(Sub() Assert.False(CDC_TXT(File.ReadAllText(Path.Combine(Folder, "lis_pol.xml")), True)))
     End Sub
 
     <Fact>
