@@ -387,8 +387,8 @@ Public Class Form4
         ' Lets the grid repaint the cleared results before the file is read.
         Application.DoEvents()
 
-        ' Every file is decoded as UTF-8 whatever its real encoding, and
-        ' all parsers receive that same text.
+        ' Every file is decoded as UTF-8 whatever its real encoding, and all parsers receive that
+        ' same text.
         Dim enc As Text.Encoding = System.Text.Encoding.UTF8
 
         Dim plik As New StreamReader(Open.FileName, enc)
