@@ -233,7 +233,11 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button_TestujPlik_Click(sender As Object, e As EventArgs) Handles Button_TestujPlik.Click
-        ' This resets the same state as a company switch before the file is opened in test mode.
+        Dim f_f As New Form4
+        f_f.Czy_Testowanie = True
+        f_f.ShowDialog(Me)
+        ' This resets the same state as a company switch after the file is tested, since the
+        ' parsers in test mode leave their documents and turn the import buttons on.
         Me.Button_Zapisz.Text = "Rozpocznij import dokumentu " & Rejestr_Odczytaj("Symbol dokumentu", False).ToString.Trim
         Me.Button_Zapisz.Enabled = False
         Me.Button_Porownaj_z_ZD.Enabled = False
@@ -242,9 +246,6 @@ Partial Public Class Form1
         JK_Dokumenty = New List(Of _Dokument)
         JK_Dokument = New _Dokument
         DGV_Pozycje.Rows.Clear()
-        Dim f_f As New Form4
-        f_f.Czy_Testowanie = True
-        f_f.ShowDialog(Me)
     End Sub
 
 
