@@ -314,6 +314,7 @@ Partial Public Class Form1
 
 
                         Dekodowanie_Dokumentu(JK_Dokumenty(0), _Wybrany_Format, True)
+                        JK_Dokument = JK_Dokumenty(_numer_aktualnego_dokumentu)
 
                         If JK_Dokumenty.Count > 1 Then
 
