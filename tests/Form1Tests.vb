@@ -357,6 +357,17 @@ Public Class Form1Tests
         ' the first document: its contractor, a matched and an unmatched line
         Assert.Equal(New String() {"YDY-3X2,5", Brak}, Statusy(okno))
         Program.Wykonaj(Sub()
+                            ' right after the load, an edit of a line goes into the document shown
+                            Kliknij_Komorke(okno.DGV_Pozycje, 0, "DGV_Pozycje_Kod")
+                            Using o As New Okna()
+                                o.Gdy(Of Form3)(Sub(f3)
+                                                    f3.NumericUpDown_Ilosc.Value = 150
+                                                    f3.Button_Zapisz.PerformClick()
+                                                End Sub)
+                                okno.Button_Edytuj.PerformClick()
+                            End Using
+                            Assert.Equal(150.0, JK_Module_XML2OPT_PZ.JK_Dokumenty(0).Pozycje(0).Ilosc)
+                            Assert.Equal(1.0, JK_Module_XML2OPT_PZ.JK_Dokumenty(1).Pozycje(0).Ilosc)
                             Assert.Equal("Dokument (1 z 2)", okno.GroupBox1.Text)
                             Assert.Equal("[ELEKTROMAX] Elektro-Max S.A.", okno.Label6.Text)
                             Assert.True(okno.Button_NastępnyDokument.Enabled And okno.Button_OstatniDokument.Enabled)
@@ -506,8 +517,9 @@ Public Class Form1Tests
                                 komunikaty.AddRange(o.Komunikaty)
                             End Using
                             f4.Sprawdz()
-                            ' the loaded file is dropped before the test
+                            ' the loaded file is dropped, and what the parsers found in test mode is not offered for import
                             Assert.Equal(0, okno.DGV_Pozycje.Rows.Count)
+                            Assert.False(okno.Button_Zapisz.Enabled Or okno.Button_Porownaj_z_ZD.Enabled Or okno.Button_ZapiszDokumeny.Enabled)
                         End Sub)
         Assert.True(tryb_testu)
         Assert.Equal("OK", wyniki(Format_AB))
