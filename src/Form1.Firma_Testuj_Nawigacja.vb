@@ -98,11 +98,15 @@ Partial Public Class Form1
         Me.Button_Porownaj_z_ZD.Enabled = False
         Me.Button_ZapiszDokumeny.Enabled = False
         Me.CheckBox_brakwOPT.Checked = False
-        ' Documents loaded under the previous company are discarded. Import, compare and save stay
-        ' disabled until a document is shown again.
+        ' Documents loaded under the previous company are discarded. Import, compare, save and the
+        ' navigation buttons stay disabled until a document is shown again.
         JK_Dokumenty = New List(Of _Dokument)
         JK_Dokument = New _Dokument
         DGV_Pozycje.Rows.Clear()
+        Me.Button_PoprzedniDokument.Enabled = False
+        Me.Button_NastępnyDokument.Enabled = False
+        Me.Button_PierwszyDokument.Enabled = False
+        Me.Button_OstatniDokument.Enabled = False
 
         ' A separate connection per selected company is opened only for licence versions above 1.
         If Module_JK_Licencja._Licencja_WersjaNr > 1 Then
@@ -246,6 +250,10 @@ Partial Public Class Form1
         JK_Dokumenty = New List(Of _Dokument)
         JK_Dokument = New _Dokument
         DGV_Pozycje.Rows.Clear()
+        Me.Button_PoprzedniDokument.Enabled = False
+        Me.Button_NastępnyDokument.Enabled = False
+        Me.Button_PierwszyDokument.Enabled = False
+        Me.Button_OstatniDokument.Enabled = False
     End Sub
 
 

@@ -250,6 +250,10 @@ Partial Public Class Form1
         Button_Zapisz.Enabled = False
         Button_Porownaj_z_ZD.Enabled = False
         Button_ZapiszDokumeny.Enabled = False
+        Button_PoprzedniDokument.Enabled = False
+        Button_NastępnyDokument.Enabled = False
+        Button_PierwszyDokument.Enabled = False
+        Button_OstatniDokument.Enabled = False
 
         If _load = False Then
             ' The choice is stored per selected company database. It is not written while _load is

@@ -389,6 +389,9 @@ Public Class Form1Tests
                             okno.Button_PierwszyDokument.PerformClick()
                             Assert.Equal("AR-F1-0001", okno.Label_Nr_z_pliku.Text)
                             Assert.Equal("Dokument (1 z 2)", okno.GroupBox1.Text)
+                            ' another format drops the documents, and the navigation buttons go off with them
+                            Wybierz_Format(okno, Format_AB)
+                            Assert.False(okno.Button_NastępnyDokument.Enabled Or okno.Button_OstatniDokument.Enabled Or okno.Button_PoprzedniDokument.Enabled Or okno.Button_PierwszyDokument.Enabled)
                         End Sub)
     End Sub
 
